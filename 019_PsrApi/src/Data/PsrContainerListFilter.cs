@@ -1,0 +1,9 @@
+using PsrApi.Data.Enums;
+
+namespace PsrApi.Data
+{
+    public class PsrContainerListFilter
+    {
+        public PsrContainerType ContainerType { get; set; }
+    }
+}
