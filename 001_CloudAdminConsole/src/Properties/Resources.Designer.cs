@@ -1827,6 +1827,15 @@ namespace CloudAdminConsole.Properties {
         }
         
         /// <summary>
+        ///   Looks up a localized string similar to The stored procedures of the database are out of date and must be updated. Do you want to update them now? Choose No to continue without the update..
+        /// </summary>
+        internal static string StoredProcUpgrade_Details {
+            get {
+                return ResourceManager.GetString("StoredProcUpgrade_Details", resourceCulture);
+            }
+        }
+        
+        /// <summary>
         ///   Looks up a localized string.
         /// </summary>
         internal static string SupportForumTitle {
