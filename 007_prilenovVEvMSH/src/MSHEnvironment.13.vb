@@ -7,21 +7,12 @@ Partial Public Class MSHEnvironment
 
 #Region "Constants"
 
-    Private Const c_HostPropertyNamesBase As String = "OverallState,Name,FullyQualifiedDomainName,ComputerName,VMPaths,VirtualizationPlatform," +
-                                                      "SupportsLiveMigration,VMHostGroup,HostCluster,VMs,DiskVolumes,RemoteStorageTotalCapacity," +
-                                                      "RemoteStorageAvailableCapacity,LocalStorageTotalCapacity,LocalStorageAvailableCapacity," +
-                                                      "TotalStorageCapacity,AvailableStorageCapacity,UsedStorageCapacity,ID,ObjectType,VirtualServerState," +
-                                                      "MinimumMemoryPerVM,MaximumMemoryPerVM,SuggestedMaximumMemoryPerVM"
-
-    Private Const c_JobPropertyNamesBase As String = "CmdletName,CurrentStep,Description,EndTime,ErrorInfo,ID,Name,ObjectType,Owner," +
-                                                     "OwnerIdentifier,Progress,ProgressValue,ResultName,ResultObjectID,ResultObjectType,ResultObjectTypeName," +
-                                                     "StartTime,Status,StatusString,Target,TargetObjectID,TargetObjectType"
 
 #End Region
 
 #Region "Get-Structure"
 
-    Public Overrides Function GetHost(ByVal hostIdentifier As String, ByVal hostType As VEStructureTypes) As vVELogic.VEStructureItem
+    Public Overrides Function GetHost(ByVal hostIdentifier As String, ByVal hostType As VEStructureTypes) As VEStructureItem
 
         ' A missing or unavailable helper triggers a reconnect. If that fails, Nothing is
         ' returned before any command runs.
@@ -238,7 +229,7 @@ Partial Public Class MSHEnvironment
 
 #Region "Permissions"
 
-    Protected Overrides Function CheckEntityPermissions(PermissionName As String, Entity As vVELogic.VEStructureItem) As Boolean
+    Protected Overrides Function CheckEntityPermissions(PermissionName As String, Entity As VEStructureItem) As Boolean
         'no permissions possible
         Return False
     End Function
@@ -247,7 +238,7 @@ Partial Public Class MSHEnvironment
 
 #Region "Task"
 
-    Public Overrides Function CancelTask(TaskIdentifier As String, TaskOwnerObject As vVELogic.VEStructureItem) As vVELogic.VEFunctionsResult
+    Public Overrides Function CancelTask(TaskIdentifier As String, TaskOwnerObject As VEStructureItem) As vVELogic.VEFunctionsResult
         Dim eReturn As VEFunctionsResult = VEFunctionsResult.Failed
         Dim lstTasksCanceled As New SortedList(Of Integer, TaskItemComplete)
 

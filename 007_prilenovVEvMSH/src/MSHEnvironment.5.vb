@@ -21,18 +21,6 @@ Imports prileno.Tools.ActiveDirectory
 Partial Public Class MSHEnvironment
     Inherits VEConnector
 
-    ''' <summary>
-    ''' String representing all properties on Job objects in SCVMM.
-    ''' </summary>
-    ''' <remarks></remarks>
-    Private Const c_JobPropertyNamesExtended As String = "CmdletName,CurrentStep,Description,EndTime,ErrorInfo,ID" & _
-                                                        ",Name,ObjectType,Owner,OwnerIdentifier,Progress,ProgressValue" & _
-                                                        ",ResultName,ResultObjectID,ResultObjectType,ResultObjectTypeName" & _
-                                                        ",StartTime,Status,StatusString,Target,TargetObjectID" & _
-                                                        ",TargetObjectType,AdditionalMessages,IsCompleted,IsFullyCached" & _
-                                                        ",IsRestartable,IsStoppable,IsViewOnly" & _
-                                                        ",IsVisible,MarkedForDeletion,RootStep,ServerConnection,SessionOwner,Source" & _
-                                                        ",Steps,StepsLoaded,WasNotifiedOfCancel"
 
     ''' <summary>
     ''' Polls every queued job until the shared task list is empty. The stage of each job is sent to
