@@ -97,6 +97,7 @@ namespace CloudAdminDataAccess
                                 // the content that could not be read is lost from the main path.
                                 File.Copy(fileLocationBak, m_FileLocation, true);
                                 m_TryBackup = true;
+                                InitializedSuccessfully = true; PwdReadError = false; m_ReadXmlException = null;
                                 return Init(doNotReadContent);
                             }
 
