@@ -18,7 +18,7 @@ namespace CloudAdminCommon.Access
     /// writes go to the store and the loaded cache. While Offline every write is also recorded in
     /// the offline change journal beside the offline copy.
     /// </summary>
-    public static class DataAccessor
+    public static partial class DataAccessor
     {
         private static IDataAccessor m_DataAccessor;
         private static readonly CacheAccessor m_Cache = new CacheAccessor { IsActive = true };

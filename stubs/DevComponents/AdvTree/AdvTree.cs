@@ -132,7 +132,7 @@ namespace DevComponents.AdvTree
             if (!SelectedNodes.Contains(node)) SelectedNodes.Insert(add ? SelectedNodes.Count : 0, node);
             if (node.SelectedCell == null) node.SelectedCell = node.Cells[0];
             m_Anchor = node;
-            if (action != eTreeAction.Code || node.TreeControl == this) ScrollIntoView(node);
+            ScrollIntoView(node);
             RaiseSelectionChanged(action);
         }
 

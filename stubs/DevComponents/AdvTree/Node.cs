@@ -182,9 +182,14 @@ namespace DevComponents.AdvTree
 
         public void Insert(int index, Node node)
         {
+            if (Owning && node.Owner != null)
+            {
+                // A node moved inside the same tree keeps its selection.
+                if (node.Owner == this && IndexOf(node) < index) index--;
+                node.Owner.Remove(node, node.Owner.OwnerTree != OwnerTree);
+            }
             if (Owning)
             {
-                node.Owner?.Remove(node);
                 node.Owner = this;
                 node.Parent = ParentNode;
             }
@@ -192,7 +197,9 @@ namespace DevComponents.AdvTree
             Changed();
         }
 
-        internal void Remove(Node node)
+        internal void Remove(Node node) => Remove(node, true);
+
+        void Remove(Node node, bool leavesTree)
         {
             if (!m_List.Remove(node)) return;
             if (Owning)
@@ -200,7 +207,7 @@ namespace DevComponents.AdvTree
                 AdvTree tree = OwnerTree;
                 node.Owner = null;
                 node.Parent = null;
-                tree?.NodeRemoved(node);
+                if (leavesTree) tree?.NodeRemoved(node);
             }
             Changed();
         }
