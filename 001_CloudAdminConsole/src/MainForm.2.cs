@@ -8,26 +8,21 @@ using CloudAdminAPI.DataObjects;
 using CloudAdminAPI;
 
 
-using CloudAdminAPI.Attributes;
-using CloudAdminAPI.Helper;
 using CloudAdminCommon.Helper;
 using CloudAdminCommon.Access;
 using CloudAdminCommon.Interfaces;
-using CloudAdminCommon.Resources;
 using CloudAdminAPI.Access;
-using CloudAdminUI.Access;
 using CloudAdminAPI.Interfaces;
 using CloudAdminUI.DockControls;
 using DevComponents.AdvTree;
 using DevComponents.DotNetBar;
-using CloudAdminCommon.Resources.Helper;
 using CloudAdminCommon;
 using TD.SandDock;
-using CloudAdminCommon.Helper.CustomAdvTree;
 using System.ComponentModel;
 using System.Drawing;
 using System.Runtime.InteropServices;
 using System.Collections.Generic;
+using BaseItem = CloudAdminAPI.DataObjects.BaseItem;
 #pragma warning restore 1591
 #endregion
 

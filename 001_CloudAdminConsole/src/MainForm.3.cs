@@ -21,9 +21,7 @@ using DevComponents.AdvTree;
 using DevComponents.DotNetBar;
 using DevComponents.Editors;
 using TD.SandDock;
-using Environment = CloudAdminCommon.Config.Environment;
 using Font = System.Drawing.Font;
-using thisApp = CloudAdminAPI.Globals;
 
 #endregion
 
@@ -31,8 +29,6 @@ namespace CloudAdminConsole
 {
     public partial class MainForm : Form, IConnectionPanel, IDesktop
     {
-        private ButtonItem buttonItemStandardEdit;
-
         private void buttonItemStandardEdit_PopupOpen(Object sender,
             PopupOpenEventArgs e)
         {

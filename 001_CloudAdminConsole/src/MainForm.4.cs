@@ -9,11 +9,7 @@ using System.Windows.Forms;
 using CloudAdminAPI;
 using CloudAdminAPI.Access;
 using CloudAdminAPI.DataObjects;
-using CloudAdminAPI.DataObjects.Connection;
 using CloudAdminAPI.Interfaces;
-using CloudAdminAPI.Log;
-using CloudAdminAPI.Portmapping;
-using CloudAdminAPI.SerialPort;
 using CloudAdminAPI.User;
 using CloudAdminCommon;
 using CloudAdminCommon.Access;
@@ -25,15 +21,12 @@ using CloudAdminCommon.Security;
 using CloudAdminConsole.Properties;
 using CloudAdminUI;
 using CloudAdminUI.DockControls;
-using CloudAdminUI.Protocols.RDP;
-using CloudAdminUI.Protocols.SPICE;
-using CloudAdminUI.Protocols.VNC;
 using CommonHelper;
 using DevComponents.AdvTree;
 using DevComponents.DotNetBar;
 using TD.SandDock;
-using UpgradeHelpers;
 using DataObjects = CloudAdminCommon.DataObjects;
+using BaseItem = DevComponents.DotNetBar.BaseItem;
 
 namespace CloudAdminConsole
 {

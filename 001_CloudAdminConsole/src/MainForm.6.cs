@@ -20,8 +20,8 @@ namespace CloudAdminConsole
     using DevComponents.DotNetBar;
     using TD.SandDock;
     using Resources = CloudAdminConsole.Properties.Resources;
+    using BaseItem = CloudAdminAPI.DataObjects.BaseItem;
 
-    [Guid("4184DC1F-23AD-4C0D-AA9D-B4EE9A7D2BEF")]
     public partial class MainForm : Form, CloudAdminCommon.Interfaces.IConnectionPanel, CloudAdminAPI.Interfaces.IDesktop
     {
         #region Private Member

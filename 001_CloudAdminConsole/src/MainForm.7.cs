@@ -17,18 +17,13 @@ using CloudAdminAPI;
 using CloudAdminAPI.BaseIds;
 using CloudAdminAPI.Interfaces;
 using CloudAdminAPI.DataObjects;
-using CloudAdminAPI.Dialogs;
-using CloudAdminAPI.Exceptions;
 using CloudAdminAPI.Access;
-using CloudAdminAPI.Misc;
-using CloudAdminAPI.PlugIn;
-using CloudAdminAPI.Enums;
-using CloudAdminAPI.Misc.Info;
 using CloudAdminConsole.Properties;
 using CloudAdminResources;
 using CloudAdminDataAccess.DataObjects;
 using CloudAdminUI.DockControls;
 using CloudAdminUI.Dialogs;
+using BaseItem = CloudAdminAPI.DataObjects.BaseItem;
 
 namespace CloudAdminConsole
 {

@@ -1,21 +1,15 @@
 #region using directives
 
 using CloudAdminAPI;
-using CloudAdminAPI.DataObjects.Interfaces;
 using CloudAdminAPI.DataObjects;
 using CloudAdminAPI.Interfaces;
-using CloudAdminAPI.Interfaces.BaseClasses;
-using CloudAdminAPI.Database;
-using CloudAdminAPI.Upgrade;
 using CloudAdminAPI.Access;
 using CloudAdminCommon;
 using CloudAdminCommon.Access;
 using CloudAdminCommon.Config;
 using CloudAdminCommon.DataObjects;
-using CloudAdminCommon.DioXml;
 using CloudAdminCommon.Helper;
 using CloudAdminCommon.Interfaces;
-using CloudAdminCommon.UI;
 using CloudAdminCommon.User;
 
 using CloudAdminResources;
@@ -23,7 +17,6 @@ using CloudAdminResources;
 using CloudAdminUI;
 using CloudAdminUI.Dialogs;
 using CloudAdminUI.DockControls;
-using CloudAdminUI.UI;
 
 using CommonHelper.Helper;
 using CommonHelper.Win32API;
@@ -41,11 +34,7 @@ using prileno.vSIT2;
 
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.SuperGrid;
-using CommonUIHelper.ConnectionTabs.Connections.RemoteDesktop;
 using System.Net;
-using CloudAdminAPI.Database.SQLite;
-using CommonUIHelper.FormsHelper;
-using CommonUIHelper.Dialogs.Pro;
 
 # endregion using directives
 

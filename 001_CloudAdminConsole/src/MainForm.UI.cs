@@ -16,13 +16,12 @@ using CloudAdminAPI.DataObjects;
 using CloudAdminAPI.Access;
 using CloudAdminCommon.Helper;
 using CloudAdminCommon.Access;
-using CloudAdminCommon.Network;
 using CloudAdminCommon.Interfaces;
 using CloudAdminAPI.Interfaces;
 using CloudAdminAPI.Security;
-using CloudAdminConsole.Dialogs;
 using System.Runtime.InteropServices;
 using CloudAdminCommon.Security;
+using IFloatExtension = CloudAdminAPI.Interfaces.IFloatExtension;
 
 namespace CloudAdminConsole
 {
@@ -39,7 +38,7 @@ namespace CloudAdminConsole
 			if (dockWinFind == null)
 			{
 				dockWinFind = new ExtendedDockWIndow();
-				this.AllowAllDocking(dockWinFind, false);
+				AllowAllDocking(dockWinFind, false);
 				this.dockWinFind.Manager = sandDockManager1;
 				this.dockWinFind.BorderStyle = TD.SandDock.Rendering.BorderStyle.Flat;
 				this.dockWinFind.Guid = GUID_FIND_WINDOW;
@@ -553,11 +552,6 @@ namespace CloudAdminConsole
 			PortableVersionDialog dialog = new PortableVersionDialog();
 			DialogResult result = dialog.ShowDialog();
 		}
-
-		[DllImport("user32.dll")]
-		static extern IntPtr GetForegroundWindow();
-		[DllImport("user32.dll")]
-		static extern IntPtr GetWindowThreadProcessId(IntPtr hWnd, out int ProcessID);
 
 		private System.Diagnostics.Process GetActiveProcess()
 		{

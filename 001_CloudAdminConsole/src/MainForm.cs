@@ -22,8 +22,6 @@ using CloudAdminAPI.Interfaces;
 using CloudAdminAPI.Access;
 using CloudAdminAPI;
 using CloudAdminConsole.Properties;
-using CloudAdminResources.Properties;
-using CloudAdminCommon.Shared;
 using System.Net;
 using System.Security.Cryptography.X509Certificates;
 using CloudAdminUI.Helper;
@@ -396,6 +394,41 @@ namespace CloudAdminConsole
            backgroundWorkerOfflineReconnect.DoWork += new DoWorkEventHandler(backgroundWorkerOfflineReconnect_DoWork);
            backgroundWorkerOfflineReconnect.RunWorkerCompleted += new RunWorkerCompletedEventHandler(backgroundWorkerOfflineReconnect_RunWorkerCompleted);
 
+        }
+
+        /// <summary>
+        /// The form of a later instance (Program): it only hands its command line on to the running
+        /// instance, so no environment is loaded.
+        /// </summary>
+        public MainForm(bool nextInstance)
+        {
+        }
+
+        /// <summary>
+        /// Runs the first argument of a later instance's command line here (Program.NewInstanceHandler):
+        /// "/instance:&lt;name&gt;" switches to that environment as the Environments command does.
+        /// </summary>
+        public void StartActionCommand(string command)
+        {
+            CmdLineArguments cmdArgs = new CmdLineArguments();
+
+            if (!cmdArgs.ReadArguments(new string[] { command }) || string.IsNullOrEmpty(cmdArgs.StartInstance) ||
+                cmdArgs.StartInstance == EnvironmentAccessor.CurrentEnvironment.EnvironmentName || !CloseCurrentEnvironment())
+            {
+                return;
+            }
+
+            DataAccessor.StartEnvironment = cmdArgs.StartInstance;
+
+            if (CloudAdminConsole.Helper.EnvironmentLogin.Login(false, cmdArgs))
+            {
+                DataAccessor.StartEnvironment = string.Empty;
+                InitializeCurrentEnvironment();
+            }
+            else
+            {
+                ExitApp();
+            }
         }
 
         void backgroundWorkerInitEnvironment_ProgressChanged(object sender, ProgressChangedEventArgs e)

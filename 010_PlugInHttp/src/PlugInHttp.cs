@@ -403,8 +403,8 @@ namespace PlugInHttp
 
         public IClientControl GetClientControl(ConnectionProtocols protocol)
         {
-            // Only HTTP gets a control. Every other protocol yields null.
-            if (protocol == ConnectionProtocols.HTTP) return new HttpClientControl();
+            // HTTP and the internal web pages (WebBrowser, Html) get a control. Every other protocol yields null.
+            if (protocol == ConnectionProtocols.HTTP || protocol == ConnectionProtocols.WebBrowser || protocol == ConnectionProtocols.Html) return new HttpClientControl();
 
             return null;
         }

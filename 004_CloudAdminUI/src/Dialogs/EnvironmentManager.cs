@@ -10,7 +10,6 @@ using CloudAdminCommon.Security;
 using CloudAdminCommon.Helper;
 using CloudAdminAPI.Access;
 using CommonHelper.Helper;
-using CommonUIHelper.Helper;
 using CloudAdminUI.Properties;
 using DevComponents.DotNetBar.Controls;
 

@@ -214,7 +214,7 @@ namespace CloudAdminUI.Dialogs
                         if (!m_CopySecurityGroupId.Equals(Guid.Empty))
                         {
                             // Move global assignments
-                            List<SecurityIdent> assignments = CloudAdminCommon.Access.DataAccessor.SecurityAssignmentsGroupItemGet(m_CopySecurityGroupId, Guid.Empty);
+                            List<string> assignments = CloudAdminCommon.Access.DataAccessor.SecurityAssignmentsGroupItemGet(m_CopySecurityGroupId, Guid.Empty);
                             SecurityGroupAssignments securityGroupAssignments = new SecurityGroupAssignments();
                             securityGroupAssignments.GroupId = securityGroup.GroupId;
                             securityGroupAssignments.SecurityIdents = assignments;

@@ -21,7 +21,7 @@ namespace CloudAdminUI.DockControls
     /// Defines the interface implemented by a dock content when the an icon should
     /// be shown in the window title when the dock content is undocked.
     /// </summary>
-    public interface IFloatExtension
+    public interface IFloatExtension : CloudAdminAPI.Interfaces.IFloatExtension
     {
         /// <summary>
         /// Gets the icon to be shown in the title of the floating dock content window.

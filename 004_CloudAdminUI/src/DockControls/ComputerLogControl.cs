@@ -171,7 +171,7 @@ namespace CloudAdminUI.DockControls
                 // DataRowView.
                 DataRow row = ((DataRowView)dataGridViewX1.SelectedRows[0].DataBoundItem).Row;
 
-                textBoxLogText.Text = Helper.GetStringFromDataRow(row, "Details");
+                textBoxLogText.Text = CommonHelper.Helper.Helper.GetStringFromDataRow(row, "Details");
                 buttonXUpdateLog.Enabled = DataAccessor.SecurityItemIsAllowedForIdent(CloudAdminCommon.Security.SecurityIdents.LogbookEdit);
             }
             else
@@ -329,7 +329,7 @@ namespace CloudAdminUI.DockControls
                 foreach (DataGridViewRow row in dataGridViewX1.SelectedRows)
                 {
                     DataRow dataRow = ((DataRowView)row.DataBoundItem).Row;
-                    logIds.Add(Helper.GetGuidFromDataRow(dataRow, "LogId"));
+                    logIds.Add(CommonHelper.Helper.Helper.GetGuidFromDataRow(dataRow, "LogId"));
                 }
 
                 DataAccessor.LogsRemove(LogTypes.Computer, m_CurrentItemId, logIds);
@@ -361,7 +361,7 @@ namespace CloudAdminUI.DockControls
             // The Update button is enabled only when exactly one row is selected (see
             // dataGridViewX1_SelectionChanged), so SelectedRows[0] exists here.
             DataRow row = ((DataRowView)dataGridViewX1.SelectedRows[0].DataBoundItem).Row;
-            Guid id = Helper.GetGuidFromDataRow(row, "LogId");
+            Guid id = CommonHelper.Helper.Helper.GetGuidFromDataRow(row, "LogId");
 
             // An edit is done by removing the selected entry and adding the new text as a new
             // entry, rather than changing it in place.

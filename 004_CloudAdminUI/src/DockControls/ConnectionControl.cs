@@ -36,6 +36,7 @@ using CloudAdminAPIAccess = CloudAdminAPI.Access;
 using CloudAdminCommonAccess = CloudAdminCommon.Access;
 using CloudAdminAPIDataObjects = CloudAdminAPI.DataObjects;
 using CloudAdminAPIInterfaces = CloudAdminAPI.Interfaces;
+using Resources = CloudAdminUI.Properties.Resources;
 
 namespace CloudAdminUI.DockControls
 {

@@ -9,6 +9,7 @@ using CloudAdminCommon.DataObjects;
 using CloudAdminCommon.Helper;
 using DevComponents.AdvTree;
 using DevComponents.DotNetBar;
+using DevComponents.DotNetBar.Controls;
 
 namespace CloudAdminUI.DockControls
 {

@@ -8,7 +8,7 @@ using CloudAdminCommon.Helper;
 using DevComponents.AdvTree;
 using CloudAdminResources;
 using CloudAdminUI.Properties;
-using CloudAdminAPI.Access.DesktopAccessor;
+using static CloudAdminAPI.Access.DesktopAccessor;
 
 namespace CloudAdminUI.DockControls
 {

@@ -1,7 +1,6 @@
 using System.Windows.Forms;
 using CloudAdminCommon;
 using DevComponents.DotNetBar.Controls;
-using PlugInSync.Helper;
 
 namespace CloudAdminUI.DockControls
 {

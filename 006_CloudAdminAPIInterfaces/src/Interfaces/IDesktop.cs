@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using DevComponents.AdvTree;
+using DevComponents.DotNetBar;
 
 namespace CloudAdminAPI.Interfaces
 {
@@ -8,5 +10,18 @@ namespace CloudAdminAPI.Interfaces
     {
         /// <summary>Ids of the security groups the logged-on user belongs to.</summary>
         List<Guid> GetAssignedGroupsForCurrentUser();
+
+        /// <summary>The navigation tree; SelectedNodeId is the id of its selected node.</summary>
+        AdvTree NavigationTree { get; }
+        Guid SelectedNodeId { get; set; }
+        SuperTooltip SuperTooltip { get; }
+
+        /// <summary>Turns the Del key of the main menu on or off while another control owns it.</summary>
+        void SetDelShortcut(bool on);
+        void SwitchOfflineMode(bool offline);
+        void RefreshTree();
+        /// <summary>Rebuilds the child nodes of the item's node.</summary>
+        void RefreshNodeChilds(IBaseItem baseItem);
+        void OpenPropertiesDialog(IBaseItem baseItem);
     }
 }

@@ -5,7 +5,6 @@ using System.Reflection;
 using System.Windows.Forms;
 using CefSharp;
 using CefSharp.WinForms;
-using CloudAdminAPI.Connection;
 using CloudAdminAPI.Interfaces;
 using CloudAdminCommon.DataObjects;
 using CloudAdminCommon.Helper;

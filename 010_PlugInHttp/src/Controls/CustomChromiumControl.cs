@@ -112,7 +112,7 @@ namespace PlugInHttp.Controls
                 // left null and later members that use it will throw.
                 CloudAdminAPI.Access.MessagesAccessor.Messages.AddMessage(parent,
                     CloudAdminAPI.Access.MessageTypes.Error,
-                      PlugInHttp.Properties.Resources.ErrorInitializingChromium, ex);
+                      global::PlugInHttp.Properties.Resources.ErrorInitializingChromium, ex);
             }
         }
 
@@ -151,7 +151,7 @@ namespace PlugInHttp.Controls
             {
                 CloudAdminAPI.Access.MessagesAccessor.Messages.AddMessage(parent,
                     CloudAdminAPI.Access.MessageTypes.Error,
-                      PlugInHttp.Properties.Resources.ErrorInitializingChromium, ex);
+                      global::PlugInHttp.Properties.Resources.ErrorInitializingChromium, ex);
             }
         }
 
@@ -299,6 +299,7 @@ namespace PlugInHttp.Controls
 
         private void ChromiumBrowser_IsBrowserInitializedChanged(object sender, EventArgs e)
         {
+            m_Initialized = true;
         }
 
         #region Common browser functions
@@ -322,8 +323,8 @@ namespace PlugInHttp.Controls
 
         public void NavigateUrl(string url)
         {
-            // m_Initialized is never set to true in the code shown, so as written this returns
-            // without navigating.
+            // Until the browser reports that it is initialized, only the address given to its
+            // constructor loads.
             if (!m_Initialized) return;
 
             chromiumBrowser.GetMainFrame().LoadUrl(url);
@@ -364,7 +365,7 @@ namespace PlugInHttp.Controls
                 {
                     object myValue = response.Result;
                     field.FieldId = myValue.ToString();
-                    field.FieldType = PlugInHttp.DataObjects.HtmlRowType.Input;
+                    field.FieldType = global::PlugInHttp.DataObjects.HtmlRowType.Input;
                 }
 
                 finish = true;

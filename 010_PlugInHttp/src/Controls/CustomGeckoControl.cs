@@ -275,7 +275,7 @@ namespace PlugInHttp.Controls
 
             
             IConnectionDocument doc = null;
-            ConnectionManagerAccessor.ConnectionManager.Connect(args, ref doc);
+            ConnectionManagerAccessor.ConnectionManager.Connect(args, out doc);
 
             ((HttpClientControl)doc.ClientControl).Connect(args, null);
 
@@ -422,7 +422,7 @@ namespace PlugInHttp.Controls
         {
             foreach (GeckoHtmlElement element in coll)
             {
-                while (element.TagName.ToLower().Contains("frame"))
+                if (element.TagName.ToLower().Contains("frame"))
                 {
                     GeckoFrameElement frame = (GeckoFrameElement)element;
                     prefix = prefix + "Frame:" + frame.Name + ";";
@@ -500,7 +500,7 @@ namespace PlugInHttp.Controls
         {
             foreach (GeckoHtmlElement element in coll)
             {
-               while (element.TagName.ToLower().Contains("frame"))
+               if (element.TagName.ToLower().Contains("frame"))
                 {
                     GeckoFrameElement frame = (GeckoFrameElement)element;
                     prefix = prefix + "Frame:" + frame.Name + ";";

@@ -2,7 +2,7 @@ using CloudAdminAPI.DataObjects;
 using CloudAdminCommon.Access;
 using CloudAdminCommon.DataObjects;
 using CloudAdminCommon.Interfaces;
-using HttpClientControl;
+using static PlugInHttp.Controls.HttpClientControl;
 using Microsoft.Win32;
 using PlugInHttp.DataObjects;
 using PlugInHttp.Forms;
@@ -17,7 +17,7 @@ using System.Windows.Forms;
 
 namespace PlugInHttp.Controls
 {
-  public class CustomIEControl : PlugInHttp.Interfaces.ICustomBrowser, PlugInHttp.Interfaces.ICustomBrowserExtension
+  public class CustomIEControl : global::PlugInHttp.Interfaces.ICustomBrowser, global::PlugInHttp.Interfaces.ICustomBrowserExtension
   {
     /// <summary>
     /// Represents the control which will be shown to the user.
@@ -86,7 +86,7 @@ namespace PlugInHttp.Controls
     /// </param>
     public void Initialize(IWin32Window parent, string connectionURL)
     {
-      ieBrowser = new PlugInHttp.HttpClientControl.ExtendedWebBrowser();
+      ieBrowser = new ExtendedWebBrowser();
       ieBrowser.Dock = DockStyle.Fill;
 
       // ServicePointManager is process-wide, so this callback and the next setting affect every
@@ -100,6 +100,20 @@ namespace PlugInHttp.Controls
       ieBrowser.ScriptErrorsSuppressed = true;
 
       ieBrowser.Navigated += IEWebBrowser_Navigated;
+    }
+
+    /// <summary>
+    /// Initializes the control for a connection: keeps its parameters for the form-based login and
+    /// the pop-ups, and attaches the page-load and close handlers.
+    /// </summary>
+    public void Initialize(IWin32Window parent, ConnectionParameter connParams, CredentialsParameter credParams, HttpConnectionProperties httpConnProps)
+    {
+      m_ConnectionParams = connParams;
+      m_CredParams = credParams;
+      m_HttpConnectionProps = httpConnProps;
+      Initialize(parent, string.Empty);
+      ieBrowser.DocumentCompleted += browser_DocumentCompleted;
+      ieBrowser.WindowClosed += browser_WindowClosed;
     }
 
     public HtmlRowData GetActiveElement()
@@ -378,7 +392,7 @@ namespace PlugInHttp.Controls
       connProps.Destination = "NewIeWindow";
 
       HttpConnectionProperties httpConnProps = new HttpConnectionProperties();
-      httpConnProps.BrowserType = CloudAdminCommon.DataObjects.BrowserTypes.InternetExplorer;
+      httpConnProps.BrowserType = BrowserTypes.InternetExplorer;
       httpConnProps.UseStandardBrowser = false;
 
       if (currConnParams.SpecialParameters == null)
@@ -440,8 +454,8 @@ namespace PlugInHttp.Controls
 
       // The connection manager must return a document whose ClientControl is an HttpClientControl,
       // otherwise this cast throws.
-      HttpClientControl.HttpClientControl x = ((HttpClientControl.HttpClientControl)doc.ClientControl);
-      x.Connect(currConnParams);
+      HttpClientControl x = ((HttpClientControl)doc.ClientControl);
+      x.Connect(currConnParams, null);
 
       ((CustomIEControl)x.m_CustomBrowser).ie.RegisterAsBrowser = true;
 
@@ -499,7 +513,7 @@ namespace PlugInHttp.Controls
 
     public void AuthenticateUsernamePwd(string username, string password)
     {
-      browserAuth = new PlugInHttp.HttpClientControl.WebBrowserAuthenticator(this.ieBrowser, username, password);
+      browserAuth = new WebBrowserAuthenticator(this.ieBrowser, username, password);
     }
 
     /// <summary>

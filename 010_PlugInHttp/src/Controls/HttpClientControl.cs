@@ -231,15 +231,15 @@ namespace PlugInHttp.Controls
             switch (browserType)
             {
                 case BrowserTypes.IE:
-                    m_CustomBrowser = new PlugInHttp.Controls.CustomIEControl();
+                    m_CustomBrowser = new global::PlugInHttp.Controls.CustomIEControl();
                     break;
 
                 case BrowserTypes.Gecko:
-                    m_CustomBrowser = new PlugInHttp.Controls.CustomGeckoControl();
+                    m_CustomBrowser = new global::PlugInHttp.Controls.CustomGeckoControl();
                     break;
 
                 case BrowserTypes.Chromium:
-                    m_CustomBrowser = new PlugInHttp.Controls.CustomChromiumControl();
+                    m_CustomBrowser = new global::PlugInHttp.Controls.CustomChromiumControl();
                     break;
             }
 

@@ -7,7 +7,14 @@ namespace PlugInHttp.DataObjects
     {
         IE,
         Firefox,
-        Chromium
+        Chromium,
+
+        // The other names the callers use for the same three engines; stored under the first name.
+        Default = IE,
+        InternetExplorer = IE,
+        Gecko = Firefox,
+        GeckoFx = Firefox,
+        Cef = Chromium
     }
 
 

@@ -71,20 +71,20 @@ namespace PlugInRDP.Controls
 			// the enum and the combo entry.
 			comboBoxExClientProtocolSpec.Items.Clear();
 			comboBoxExClientProtocolSpec.Items.Add(new KeyValueIntString(
-				(int)RDPConnectionProperties.ClientSpec.FULL_MODE, Resources.Properties_Connection_ClientCacheMode_FullMode));
+				(int)RDPConnectionProperties.ClientSpec.FullMode, Resources.Properties_Connection_ClientCacheMode_FullMode));
 			comboBoxExClientProtocolSpec.Items.Add(new KeyValueIntString(
-				(int)RDPConnectionProperties.ClientSpec.SMALL_CACHE_MODE, Resources.Properties_Connection_ClientCacheMode_SmallCacheMode));
+				(int)RDPConnectionProperties.ClientSpec.SmallCacheMode, Resources.Properties_Connection_ClientCacheMode_SmallCacheMode));
 			comboBoxExClientProtocolSpec.Items.Add(new KeyValueIntString(
-				(int)RDPConnectionProperties.ClientSpec.THIN_CLIENT_MODE, Resources.Properties_Connection_ClientCacheMode_ThinClientMode));
+				(int)RDPConnectionProperties.ClientSpec.ThinClientMode, Resources.Properties_Connection_ClientCacheMode_ThinClientMode));
 
 			labelAuthenticationVerification.Text = Resources.Properties_Connection_Authentication;
 			comboBoxExAuthentication.Items.Clear();
 			comboBoxExAuthentication.Items.Add(new KeyValueIntString(
-				(int)RDPConnectionProperties.AuthenticationLevel.NO_AUTHENTICATION, Resources.Properties_Connection_Authentication_NoAuth));
+				(int)RDPConnectionProperties.AuthenticationLevel.NoAuth, Resources.Properties_Connection_Authentication_NoAuth));
             comboBoxExAuthentication.Items.Add(new KeyValueIntString(
-                (int)RDPConnectionProperties.AuthenticationLevel.REQUIRE_AUTHENTICATION, Resources.Properties_Connection_Authentication_RequireAuth));
+                (int)RDPConnectionProperties.AuthenticationLevel.RequireAuth, Resources.Properties_Connection_Authentication_RequireAuth));
 			comboBoxExAuthentication.Items.Add(new KeyValueIntString(
-				(int)RDPConnectionProperties.AuthenticationLevel.ATTEMPT_AUTHENTICATION, Resources.Properties_Connection_Authentication_AttemptAuth));
+				(int)RDPConnectionProperties.AuthenticationLevel.AttemptAuth, Resources.Properties_Connection_Authentication_AttemptAuth));
         }
 
 		/// <summary>

@@ -1169,7 +1169,7 @@ namespace PlugInRDP.Controls
                 }
                 switch (oGWProps.ProfileMethod)
                 {
-                    case RDPGatewayProperties.ProfileMethod.Default:
+                    case RDGatewayProfileMethodTypes.Default:
                         m_rdpControl.TSGatewayProfileUsageMethod = RdpControl.TSGProfileUsageMethod.Default;
                         break;
                     default:

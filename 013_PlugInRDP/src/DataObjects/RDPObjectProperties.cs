@@ -147,9 +147,8 @@ namespace PlugInRDP.DataObjects
                     DisableCredSSP = property.DisableCredSSP;
                 if (multiEditTags.Contains("RdpRestrictedAdmin"))
                     RestrictedAdmin = property.RestrictedAdmin;
-                // This tag has no "Rdp" prefix, unlike the others, and it must be matched exactly
-                // as written.
-                if (multiEditTags.Contains("ClientProtocolSpec"))
+                // The page tags this field "RdpClientProtocolSpec".
+                if (multiEditTags.Contains("RdpClientProtocolSpec"))
                     ClientProtocolSpec = property.ClientProtocolSpec;
             }
         }
@@ -327,6 +326,8 @@ namespace PlugInRDP.DataObjects
                     Serial = property.Serial;
                 if (multiEditTags.Contains("RdpSmartCard"))
                     SmartCard = property.SmartCard;
+                if (multiEditTags.Contains("RdpPlugAndPlay"))
+                    PlugAndPlayDevices = property.PlugAndPlayDevices;
             }
         }
     }

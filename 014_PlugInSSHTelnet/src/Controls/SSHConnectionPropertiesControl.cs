@@ -118,7 +118,7 @@ namespace PlugInSSHTelnet.Controls
         private void buttonXConfigure_Click(object sender, EventArgs e)
         {
             var psi = new ProcessStartInfo();
-            psi.FileName = System.IO.Path.Combine(Application.StartupPath, "putty.exe");
+            psi.FileName = PuttyClientControl.PuttyPath;
 
             // get selected putty session
             string session = ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value;

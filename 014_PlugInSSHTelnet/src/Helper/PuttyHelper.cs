@@ -29,6 +29,7 @@ namespace PlugInSSHTelnet.Helper
 
             #region Get subkeys from registry
 
+            PuttySessionStore.ReadSessionFilesIntoRegistry();
             RegistryKey puTTYRegistyKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(
                 PUTTYSESSIONSREGISTRYKEY);
             if (puTTYRegistyKey != null)

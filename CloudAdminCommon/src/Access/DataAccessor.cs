@@ -6,6 +6,7 @@ using System.Threading;
 using CloudAdminAPI.DataObjects;
 using CloudAdminAPI.Interfaces;
 using CloudAdminAPI.Security;
+using CloudAdminCommon.DataObjects;
 using CloudAdminDataAccess;
 using CommonHelper.Helper;
 
@@ -157,6 +158,12 @@ namespace CloudAdminCommon.Access
             return roots;
         }
 
+        /// <summary>The top-level items of the tree the context names.</summary>
+        public static List<IBaseItem> GetRootItems(NavigatorContext context)
+        {
+            return GetRootItems((int)context);
+        }
+
         public static IBaseItem GetRootItem(Guid nodeTypeId)
         {
             return GetRootItems().Find(cp => cp.NodeTypeId == nodeTypeId);
@@ -176,6 +183,7 @@ namespace CloudAdminCommon.Access
             if (m_Cache.ItemsLoaded)
                 m_Cache.BaseItemSet(baseItem);
             Record(exists ? ChangeActionTypes.Update : ChangeActionTypes.Add, ChangeDestinationTypes.BaseItem, baseItem);
+            AddChangeLogItem(baseItem.ItemId, baseItem.Text, exists ? "Changed" : "Created", null);
             return result;
         }
 
@@ -198,7 +206,10 @@ namespace CloudAdminCommon.Access
             m_Cache.PropertiesUsageRemove(itemId);
             m_Cache.BaseItemRolesRemove(itemId);
             if (item != null)
+            {
                 Record(ChangeActionTypes.Remove, ChangeDestinationTypes.BaseItem, item);
+                AddChangeLogItem(itemId, item.Text, "Removed", null);
+            }
             return result;
         }
 
@@ -256,6 +267,7 @@ namespace CloudAdminCommon.Access
             {
                 m_Cache.SetProperties(m_DataAccessor.PropertiesGet(UserId));
                 m_Cache.PropertiesLoaded = true;
+                CheckCredentialPasswords();
             }
             if (!m_Cache.PropertiesUsageLoaded)
             {
@@ -528,6 +540,164 @@ namespace CloudAdminCommon.Access
 
         #endregion
 
+        #region inherited and effective data
+
+        /// <summary>
+        /// The XML of the property set in force for the item and the item it comes from. Without a
+        /// usage record the item's personal value, else its shared value, else its parent's counts;
+        /// usage Inherited takes the parent's, Default the shared, Personal the personal value.
+        /// Null when no item up the chain has one.
+        /// </summary>
+        public static ActiveDataForItemProperties GetActiveDataForItemProperties(Guid itemId, Guid propertiesId)
+        {
+            Guid id = itemId;
+            for (int depth = 0; id != Guid.Empty && depth < 256; depth++)
+            {
+                IBaseItem item = BaseItemGet(id);
+                if (item == null)
+                    return null;
+                IPropertiesItemUsage usage = PropertiesUsageGet(id, propertiesId);
+                if (usage == null || usage.UsageType != PropertiesUsageTypes.Inherited)
+                {
+                    List<IPropertiesItemData> values = PropertiesGetAll(id).FindAll(cp => cp.PropertiesId == propertiesId);
+                    IPropertiesItemData personal = values.Find(cp => cp.UserId == UserId && cp.UserId != Guid.Empty);
+                    IPropertiesItemData shared = values.Find(cp => cp.UserId == Guid.Empty);
+                    IPropertiesItemData value = usage == null ? personal ?? shared
+                        : usage.UsageType == PropertiesUsageTypes.Personal ? personal : shared;
+                    if (value != null)
+                        return new ActiveDataForItemProperties { XmlData = value.XmlData, BaseItem = item };
+                    if (usage != null)
+                        return null;
+                }
+                id = item.ParentItemId == id ? Guid.Empty : item.ParentItemId;
+            }
+            return null;
+        }
+
+        /// <summary>
+        /// The roles the item passes on: those of the nearest item up from it (itself included)
+        /// that has roles, else none; BaseItem is that item, or the topmost one reached.
+        /// </summary>
+        public static ActiveDataForItemProperties BaseItemRolesGetInherited(Guid itemId)
+        {
+            IBaseItem last = null;
+            Guid id = itemId;
+            for (int depth = 0; id != Guid.Empty && depth < 256; depth++)
+            {
+                IBaseItem item = BaseItemGet(id);
+                if (item == null)
+                    break;
+                last = item;
+                List<Guid> roles = BaseItemRolesGet(id);
+                if (roles != null && roles.Count > 0)
+                    return new ActiveDataForItemProperties { XmlData = SerializerFunctions.GetXmlStringForObject(typeof(List<Guid>), roles), BaseItem = item };
+                id = item.ParentItemId == id ? Guid.Empty : item.ParentItemId;
+            }
+            return new ActiveDataForItemProperties { XmlData = SerializerFunctions.GetXmlStringForObject(typeof(List<Guid>), new List<Guid>()), BaseItem = last ?? new BaseItem { ItemId = itemId } };
+        }
+
+        /// <summary>The security assignments of the nearest item up from it (itself included) that has some; null when none has.</summary>
+        public static ActiveDataForItemProperties GetActiveSecurityAssignmentsForItem(Guid itemId)
+        {
+            Guid id = itemId;
+            for (int depth = 0; id != Guid.Empty && depth < 256; depth++)
+            {
+                IBaseItem item = BaseItemGet(id);
+                if (item == null)
+                    return null;
+                List<SecurityGroupAssignments> assignments = SecurityAssignmentsItemGet(id);
+                if (assignments != null && assignments.Count > 0)
+                    return new ActiveDataForItemProperties { XmlData = SerializerFunctions.GetXmlStringForObject(typeof(List<SecurityGroupAssignments>), assignments), BaseItem = item };
+                id = item.ParentItemId == id ? Guid.Empty : item.ParentItemId;
+            }
+            return null;
+        }
+
+        /// <summary>
+        /// The property objects of the item for the property pages of the node type: the value in
+        /// force (inherited where the page allows it), else the default connection's value.
+        /// </summary>
+        public static List<object> PropertiesItemGet(Guid itemId, Guid nodeTypeId)
+        {
+            List<object> result = new List<object>();
+            foreach (INodeRoleProperties role in NodeRolePropertiesAccessor.GetNodeTypeProperties(nodeTypeId))
+            {
+                if (role.PropertyDataType == null || NodeRolePropertiesAccessor.IsDialogManaged(role.RolePropertiesId))
+                    continue;
+                string xml;
+                if (role.AllowedUsageType == PropertiesAllowedUsageTypes.DefaultInherited || role.AllowedUsageType == PropertiesAllowedUsageTypes.All || role.AllowedUsageType == PropertiesAllowedUsageTypes.InheritedPersonal)
+                {
+                    ActiveDataForItemProperties active = GetActiveDataForItemProperties(itemId, role.RolePropertiesId);
+                    xml = active == null ? null : active.XmlData;
+                }
+                else
+                    xml = PropertiesGet(itemId, nodeTypeId, role.RolePropertiesId);
+                object value = SerializerFunctions.GetObjectFromXmlString(role.PropertyDataType, xml);
+                if (value == null && nodeTypeId == CloudAdminAPI.BaseIds.NodeTypeIds.Connection)
+                    value = GetDefaultConnectionPropertiesFromType(role.PropertyDataType);
+                if (value != null)
+                    result.Add(value);
+            }
+            return result;
+        }
+
+        private static Dictionary<Type, object> m_DefaultParameters;
+
+        /// <summary>Reads the default connection's property objects (used where an item has no value of its own).</summary>
+        public static void ReadAndCacheDefaultParameters()
+        {
+            Dictionary<Type, object> defaults = new Dictionary<Type, object>();
+            foreach (INodeRoleProperties role in NodeRolePropertiesAccessor.GetNodeTypeProperties(CloudAdminAPI.BaseIds.NodeTypeIds.Connection))
+            {
+                if (role.PropertyDataType == null || NodeRolePropertiesAccessor.IsDialogManaged(role.RolePropertiesId) || defaults.ContainsKey(role.PropertyDataType))
+                    continue;
+                object value = SerializerFunctions.GetObjectFromXmlString(role.PropertyDataType, PropertiesGet(ID_DEFAULT_CONNECTION, CloudAdminAPI.BaseIds.NodeTypeIds.Connection, role.RolePropertiesId));
+                if (value != null)
+                    defaults.Add(role.PropertyDataType, value);
+            }
+            m_DefaultParameters = defaults;
+        }
+
+        /// <summary>A copy of the default connection's object of the type; null when it has none.</summary>
+        public static object GetDefaultConnectionPropertiesFromType(Type type)
+        {
+            if (m_DefaultParameters == null)
+                ReadAndCacheDefaultParameters();
+            object value;
+            if (type == null || !m_DefaultParameters.TryGetValue(type, out value))
+                return null;
+            return SerializerFunctions.GetObjectFromXmlString(type, SerializerFunctions.GetXmlStringForObject(type, value));
+        }
+
+        /// <summary>
+        /// Credentials whose stored password cannot be opened with the current key (sealed under
+        /// another protection); filled when the properties are loaded.
+        /// </summary>
+        public static List<Guid> InvalidCredPasswords { get; private set; }
+
+        private static void CheckCredentialPasswords()
+        {
+            List<Guid> invalid = new List<Guid>();
+            foreach (IPropertiesItemData data in PropertiesGetAllByType(CloudAdminAPI.BaseIds.NodeRolePropertyIds.CredentialProperties))
+            {
+                CredentialsProperties props = null;
+                try
+                {
+                    props = (CredentialsProperties)SerializerFunctions.GetObjectFromXmlString(typeof(CredentialsProperties), data.XmlData);
+                }
+                catch (InvalidOperationException)
+                {
+                }
+                if (props != null && props.Password != null && props.Password.Length > 0 && !invalid.Contains(data.ItemId) &&
+                    prileno.vSIT2.vSecureIT2.GetClearTextPassword(props.Password).Length == 0 &&
+                    prileno.vSIT2.vSecureIT2.SetClearTextPassword(string.Empty).Length != props.Password.Length)
+                    invalid.Add(data.ItemId);
+            }
+            InvalidCredPasswords = invalid;
+        }
+
+        #endregion
+
         #region logs
 
         /// <summary>Stores the entry with a new LogId, stamped now unless SetTimestampByCode.</summary>
@@ -538,20 +708,52 @@ namespace CloudAdminCommon.Access
             return result;
         }
 
+        /// <summary>While set, changes are not written to the change log (bulk repairs).</summary>
+        public static bool TurnOffChangeLog { get; set; }
+
+        /// <summary>Writes a change log entry for the item (the action, with the data object's XML when given).</summary>
+        public static bool AddChangeLogItem(Guid itemId, string itemName, string action, object data)
+        {
+            if (TurnOffChangeLog || m_DataAccessor == null)
+                return false;
+            // Written to the store only: the offline journal replays the change itself.
+            return m_DataAccessor.LogsAdd(NewLogItem(LogTypes.Change, itemId, itemName,
+                data == null ? action : action + ": " + SerializerFunctions.GetXmlStringForObject(data.GetType(), data)));
+        }
+
+        /// <summary>Writes the opened connection to the connection history.</summary>
+        public static bool AddConnectionHistoryItem(ConnectionParameter connection)
+        {
+            string destination = connection.ConnectionProperties == null ? string.Empty : connection.ConnectionProperties.Destination;
+            return LogsAdd(NewLogItem(LogTypes.ConnectionHistory, connection.BaseItem.ItemId, connection.BaseItem.Text, connection.Protocol + " " + destination));
+        }
+
+        /// <summary>Writes the started application to the connection history.</summary>
+        public static bool AddConnectionHistoryItem(ExtAppParameter extApp)
+        {
+            string file = extApp.ExtAppProperties == null ? string.Empty : extApp.ExtAppProperties.Filename;
+            return LogsAdd(NewLogItem(LogTypes.ConnectionHistory, extApp.BaseItem == null ? Guid.Empty : extApp.BaseItem.ItemId, extApp.BaseItem == null ? file : extApp.BaseItem.Text, file));
+        }
+
+        private static LogItem NewLogItem(LogTypes type, Guid itemId, string itemName, string details)
+        {
+            string user = Thread.CurrentPrincipal == null ? null : Thread.CurrentPrincipal.Identity.Name;
+            return new LogItem
+            {
+                LogType = type,
+                ItemId = itemId,
+                ItemName = itemName ?? string.Empty,
+                Username = string.IsNullOrEmpty(user) ? System.Environment.UserName : user,
+                Computername = System.Environment.MachineName,
+                Details = details
+            };
+        }
+
         /// <summary>Adds an entry to the item's logbook, written by the current user on this computer.</summary>
         public static bool AddLogbookItem(Guid itemId, string text)
         {
             IBaseItem item = BaseItemGet(itemId);
-            string user = Thread.CurrentPrincipal == null ? null : Thread.CurrentPrincipal.Identity.Name;
-            return LogsAdd(new LogItem
-            {
-                LogType = LogTypes.Computer,
-                ItemId = itemId,
-                ItemName = item == null ? string.Empty : item.Text,
-                Username = string.IsNullOrEmpty(user) ? System.Environment.UserName : user,
-                Computername = System.Environment.MachineName,
-                Details = text
-            });
+            return LogsAdd(NewLogItem(LogTypes.Computer, itemId, item == null ? string.Empty : item.Text, text));
         }
 
         /// <summary>

@@ -16,7 +16,7 @@ namespace CloudAdminCommon.Access
         {
             get
             {
-                TeldedexSettings teldedexSettings = (TeldedexSettings) Helper.SerializerFunctions.GetObjectFromXmlString(typeof(TeldedexSettings), DataAccessor.PropertiesGet(ConfigDataAccessor.SettingsId, CloudAdminAPI.BaseIds.NodeTypeIds.Settings, BaseIds.NodeRolePropertyIds.EnvironmentSettings_Teldedex));
+                TeldedexSettings teldedexSettings = (TeldedexSettings) CommonHelper.Helper.SerializerFunctions.GetObjectFromXmlString(typeof(TeldedexSettings), DataAccessor.PropertiesGet(ConfigDataAccessor.SettingsId, CloudAdminAPI.BaseIds.NodeTypeIds.Settings, BaseIds.NodeRolePropertyIds.EnvironmentSettings_Teldedex));
                 if (teldedexSettings == null)
                     return new TeldedexSettings();
                 return teldedexSettings;
@@ -30,7 +30,7 @@ namespace CloudAdminCommon.Access
                     ItemId = ConfigDataAccessor.SettingsId,
                     PropertiesId = BaseIds.NodeRolePropertyIds.EnvironmentSettings_Teldedex,
                     UserId = Guid.Empty,
-                    XmlData = Helper.SerializerFunctions.GetXmlStringForObject(typeof(TeldedexSettings), (object) value)
+                    XmlData = CommonHelper.Helper.SerializerFunctions.GetXmlStringForObject(typeof(TeldedexSettings), (object) value)
                 });
             }
         }
