@@ -44,6 +44,7 @@ namespace CloudAdminDataAccess
         List<IPropertiesItemUsage> PropertiesUsageGet(Guid userId, Guid itemId);
 
         List<ConsoleUser> ConsoleUserGetAll();
+        Guid InitializeUser(string username, string domain, string sid, int type);
         List<SecurityGroup> SecurityGroupGetAll();
         bool SecurityGroupRemove(Guid groupId);
         bool SecurityGroupSet(SecurityGroup group);

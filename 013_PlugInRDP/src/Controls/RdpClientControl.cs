@@ -450,12 +450,12 @@ namespace PlugInRDP.Controls
                 if (!SupportsNLA)
                 {
                     //NLA not supported
-                    MessagesAccessor.Messages.AddMessage(this, CloudAdminAPI.Access.MessageTypes.Warning, string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_NLANotSupported, sSERVER));
+                    MessagesAccessor.Messages.AddMessage(this, CloudAdminAPI.Access.MessageTypes.Warning, string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_NLANotSupported, sSERVER, e.DisconnectReason, string.Empty));
                 }
                 else
                 {
                     //NLA not enabled
-                    MessagesAccessor.Messages.AddMessage(this, CloudAdminAPI.Access.MessageTypes.Warning, string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_NLANotEnabled, sSERVER));
+                    MessagesAccessor.Messages.AddMessage(this, CloudAdminAPI.Access.MessageTypes.Warning, string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_NLANotEnabled, sSERVER, e.DisconnectReason, string.Empty));
                 }
             }
             else if(e.DisconnectReason == 2308)
@@ -468,7 +468,7 @@ namespace PlugInRDP.Controls
                 {
                     MessagesAccessor.Messages.AddMessage(this, 
                         CloudAdminAPI.Access.MessageTypes.Warning, 
-                        string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_Error, sSERVER, e.DisconnectReason), 
+                        string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_Error, sSERVER, e.DisconnectReason, sDescription), 
                         sDescription + Environment.NewLine + PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_SocketClosedError);
                 }
             }
@@ -490,7 +490,7 @@ namespace PlugInRDP.Controls
                     //add reconnect button
                     if(ConfigDataAccessor.ConnectionSettings.RetryConnectFails == CloudAdminCommon.DataObjects.ConnectionSettings.RetryConnectFailedTypes.Button)
                     {
-                        AddReconnectButtonToControl(string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_Error, sSERVER, e.DisconnectReason), sDescription);
+                        AddReconnectButtonToControl(string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_Error, sSERVER, e.DisconnectReason, sDescription), sDescription);
                         // Returning here skips OnDisconnected, so the container stays open and
                         // shows the reconnect button instead of closing.
                         return;
@@ -500,7 +500,7 @@ namespace PlugInRDP.Controls
                     {
                         DevComponents.DotNetBar.eTaskDialogResult result = MessagesAccessor.Messages.AddMessage(this, 
                             CloudAdminAPI.Access.MessageTypes.Warning, 
-                            string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_Error, sSERVER, e.DisconnectReason), 
+                            string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_Error, sSERVER, e.DisconnectReason, sDescription), 
                             sDescription,
                             false,
                             DevComponents.DotNetBar.eTaskDialogButton.Yes | 
@@ -529,7 +529,7 @@ namespace PlugInRDP.Controls
                     {
                         MessagesAccessor.Messages.AddMessage(this, 
                             CloudAdminAPI.Access.MessageTypes.Warning, 
-                            string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_Error, sSERVER, e.DisconnectReason), 
+                            string.Format(PlugInRDP.Properties.Resources.MessageBox_Warning_RDPClient_Disconnect_Error, sSERVER, e.DisconnectReason, sDescription), 
                             sDescription);
                     }
                 }

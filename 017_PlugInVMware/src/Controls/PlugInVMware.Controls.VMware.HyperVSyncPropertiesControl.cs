@@ -72,7 +72,7 @@ namespace PlugInVMware.Controls
       comboBoxExDeleteObjects.Items.Add(new KeyValueIntString((int)CloudAdminCommon.Helper.SyncOptions.SyncDeleteOptions.Ignore, CloudAdminResources.Resources.Sync_DeleteOptionIgnore));
 
       // Only one sync type is offered, so the combo holds a single entry.
-      comboBoxExSyncType.Items.Add(new KeyValueIntString((int)SyncType.HostAndClusters, Resources.SyncType_HostAndClusters));
+      comboBoxExSyncType.Items.Add(new KeyValueIntString((int)SyncType.Host, Resources.SyncType_HostAndClusters));
     }
 
     private HyperVSyncProperties GetProperties()

@@ -42,11 +42,21 @@ namespace CloudAdminCommon.Access
             }
         }
 
-        /// <summary>The console user of that name becomes the current user (none: Guid.Empty).</summary>
+        /// <summary>
+        /// The console user of that name becomes the current user; one the environment does not
+        /// know yet is added where it keeps users (a database), else the user is Guid.Empty.
+        /// </summary>
         public static void SetUserIdByName(string name)
         {
             ConsoleUser user = (ConsoleUserGetAll() ?? new List<ConsoleUser>()).Find(cp => string.Equals(FullName(cp), name, StringComparison.OrdinalIgnoreCase));
-            UserId = user == null ? Guid.Empty : user.Id;
+            if (user != null)
+            {
+                UserId = user.Id;
+                return;
+            }
+            int slash = name.IndexOf('\\');
+            UserId = m_DataAccessor.InitializeUser(name.Substring(slash + 1), slash < 0 ? string.Empty : name.Substring(0, slash), string.Empty, 0);
+            m_Cache.ConsoleUsersLoaded = false;
         }
 
         /// <summary>While offline, the logged-on user's id is looked up in the offline copy.</summary>
@@ -158,13 +168,18 @@ namespace CloudAdminCommon.Access
             InitializeOfflineData();
         }
 
-        /// <summary>Opens the environment again; true when that worked, else offline work goes on.</summary>
+        /// <summary>
+        /// Opens the environment again; true when its data source answers, else the offline copy
+        /// is opened again and offline work goes on.
+        /// </summary>
         public static bool TryReconnectFromOffline()
         {
             Offline = false;
-            if (Initialize(string.Empty))
+            Exception ex = null;
+            if (Initialize(string.Empty) && m_DataAccessor.CheckDataSourceAvailable(ref ex))
                 return true;
             Offline = true;
+            Initialize(string.Empty);
             return false;
         }
 

@@ -52,6 +52,7 @@ namespace CloudAdminCommon.Access
         /// </summary>
         public static bool Initialize(string password = "")
         {
+            if (DatabaseEnvironment) return InitializeDatabase();
             FileDataAccessor.CreateBackup = true;
             FileDataAccessor store = new FileDataAccessor(CurrentFile, password) { OfflineMode = Offline };
 
@@ -79,7 +80,7 @@ namespace CloudAdminCommon.Access
             if (m_DataAccessor == null || !m_DataAccessor.CheckDataSourceAvailable(ref ex))
                 return VersionCheck.DBNotAvailable;
 
-            fileVersion = new FileDataAccessor(CurrentFile, true).EnvironmentVersion;
+            fileVersion = m_DataAccessor is FileDataAccessor ? new FileDataAccessor(CurrentFile, true).EnvironmentVersion : m_DataAccessor.EnvironmentVersion;
             return m_DataAccessor.CheckVersion(fileVersion, currentVersion);
         }
 
