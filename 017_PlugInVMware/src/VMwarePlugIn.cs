@@ -22,7 +22,7 @@ namespace PlugInVMware
     /// the command line (type "VM" or "HV": one folder or, with an empty id, all) and adds the
     /// power actions of a VMware machine and the Hyper-V console to a synced connection's menu.
     /// </summary>
-    public class VMwarePlugIn : IPlugIn, IPlugInNodeRoles, IPlugInNodeRoleProperties, IPlugInSyncSilent, IPlugInExtensionMenu
+    public class VMwarePlugIn : IPlugIn, IPlugInNodeRoles, IPlugInNodeRoleProperties, IPlugInSyncSilent, IPlugInExtensionMenu, IPlugInConnectionControl
     {
         public static readonly Guid NodeRoleId_VMware = new Guid("3C8E51A7-9D24-4B6F-A1E0-75F2C49D8B13");
         public static readonly Guid NodeRoleId_HyperV = new Guid("B6A2F09D-4E71-4C38-8D5B-1F93E07A2C64");
@@ -79,6 +79,12 @@ namespace PlugInVMware
                 AllowedUsageType = PropertiesAllowedUsageTypes.None,
                 DoNotShowOnRootNode = true
             };
+        }
+
+        /// <summary>The console of a machine synced from an ESX server.</summary>
+        public IClientControl GetClientControl(ConnectionProtocols protocol)
+        {
+            return protocol == ConnectionProtocols.VMware ? new Controls.EsxConsoleControl() : null;
         }
 
         public bool SupportSyncType(string type)

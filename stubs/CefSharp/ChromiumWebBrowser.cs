@@ -133,6 +133,13 @@ namespace CefSharp
                 m_Session.GoForward();
             }
 
+            /// <summary>Repaints and loads the page again.</summary>
+            public override void Refresh()
+            {
+                base.Refresh();
+                m_Session.Reload();
+            }
+
             public IFrame GetMainFrame()
             {
                 return new PageFrame(m_Session.Page);

@@ -96,6 +96,13 @@ namespace Gecko
             m_Session.GoForward();
         }
 
+        /// <summary>Repaints and loads the page again.</summary>
+        public override void Refresh()
+        {
+            base.Refresh();
+            m_Session.Reload();
+        }
+
         private void Session_LoadFinished(object sender, EventArgs e)
         {
             Uri uri = m_Session.Page.Url;

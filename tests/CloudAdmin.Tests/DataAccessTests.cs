@@ -241,7 +241,7 @@ namespace CloudAdmin.Tests
         }
 
         /// <summary>Runs the action while a timer presses the named button of the dialog it opens.</summary>
-        static T AnswerDialog<T>(string button, Func<T> action)
+        internal static T AnswerDialog<T>(string button, Func<T> action)
         {
             using (Timer timer = new Timer { Interval = 100 })
             {

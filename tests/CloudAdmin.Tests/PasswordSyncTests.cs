@@ -87,7 +87,7 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
-        public void PasswordSafeRecordsBecomeCredentialsAndAReferenceResolvesFromTheServer()
+        public void PasswordSafeRecordsBecomeCredentialsAndAConnectionResolvesAReferenceFromTheServer()
         {
             using (PasswordSafeServer.PsrServer server = new PasswordSafeServer.PsrServer())
             {
@@ -105,9 +105,10 @@ namespace CloudAdmin.Tests
                 Assert.Equal(record.ToString(), item.ExternalId);
                 Assert.Equal(string.Empty, Password(Credential(folder, "db server")));
 
-                CredentialsParameter reference = CloudAdminCommon.Helper.StandardItemHelper.GetCredentials(item.ItemId);
-                string error = null;
-                Assert.True(CloudAdminCommon.Helper.CredSyncHelper.ResolveCredExternal(reference, ref error), error);
+                // a connection with the reference as its credentials fetches it from the server
+                Guid connection = SyncTestEnvironment.AddItem("db", DataAccessor.GetRootItem(NodeTypeIds.FolderConnections).ItemId, NodeTypeIds.Connection);
+                SyncTestEnvironment.SetProperties(connection, NodeRolePropertyIds.CredAssignment, new AssignedCredentialsProperties { CredentialsId = item.ItemId });
+                CredentialsParameter reference = CloudAdminCommon.Helper.StandardItemHelper.GetConnection(connection).CredentialsParameter;
                 Assert.Equal("sa", reference.CredentialsProperties.Username);
                 Assert.Equal("pw1", Password(reference.CredentialsProperties));
             }

@@ -241,6 +241,8 @@ namespace CloudAdmin.Tests
             Assert.True(Pump(() => address.Text == m_Site.Address + "second"), "forward");
             Item(ctrl, "btnHttpHome").PerformClick();
             Assert.True(Pump(() => address.Text == m_Site.Address + "first" && m_Site.Served.Count(s => s == "/first 200") == 2), "home");
+            Item(ctrl, "btnHttpRefresh").PerformClick();
+            Assert.True(Pump(() => m_Site.Served.Count(s => s == "/first 200") == 3), "refresh");
         }
 
         [Fact]

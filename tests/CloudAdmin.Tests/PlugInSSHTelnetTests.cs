@@ -6,12 +6,16 @@ using System.Net;
 using System.Net.Sockets;
 using System.Threading;
 using System.Windows.Forms;
+using CloudAdminAPI.BaseIds;
 using CloudAdminAPI.DataObjects;
+using CloudAdminAPI.Interfaces;
+using CloudAdminCommon.Access;
 using CloudAdminCommon.DataObjects;
 using CloudAdminCommon.Interfaces;
 using DevComponents.DotNetBar.Controls;
 using PlugInSSHTelnet.Controls;
 using PlugInSSHTelnet.DataObjects;
+using PlugInSSHTelnet;
 using PlugInSSHTelnet.Helper;
 using prileno.SshLib;
 using prileno.vSIT2;
@@ -106,6 +110,27 @@ namespace CloudAdmin.Tests
             Assert.True(new SshExecutor(null).ExecuteSSHv2("127.0.0.1", login[0], login[1], command, int.Parse(login[2])));
             Assert.Contains(command, File.ReadAllLines(received));
             Assert.ThrowsAny<Exception>(() => new SshExecutor(null).ExecuteSSHv2("127.0.0.1", login[0], "wrong", "reboot", int.Parse(login[2])));
+        }
+
+        [Fact]
+        public void RestartLinux_SendsRebootWithTheAssignedCredentials_AndReportsAnItemWithout()
+        {
+            string[] login = File.ReadAllLines("/tmp/cloudadmin-sshtest/login");
+            string received = "/tmp/cloudadmin-sshtest/received";
+            using (SyncTestEnvironment env = new SyncTestEnvironment())
+            {
+                Guid root = DataAccessor.GetRootItem(NodeTypeIds.FolderConnections).ItemId;
+                Guid withCreds = SyncTestEnvironment.AddItem("linux1", root, NodeTypeIds.Connection), without = SyncTestEnvironment.AddItem("linux2", root, NodeTypeIds.Connection);
+                SyncTestEnvironment.SetProperties(withCreds, NodeRolePropertyIds.ConnectionProperties, new ConnectionProperties { Destination = "127.0.0.1", Protocol = ConnectionProtocols.SSH });
+                SyncTestEnvironment.SetProperties(withCreds, SshTelnetIds.Properties_SSH_Connection, new SSHConnectionProperties { Port = login[2] });
+                SyncTestEnvironment.SetProperties(withCreds, NodeRolePropertyIds.CredAssignment, new AssignedCredentialsProperties { CredentialsId = SyncTestEnvironment.AddCredential(login[0], login[1]) });
+                int reboots = File.ReadAllLines(received).Count(l => l == "reboot");
+
+                DataAccessTests.AnswerDialog("Yes", () => { LinuxShutdownRestartHelper.OnShutdownOrRestartServerLinux(new List<Guid> { withCreds, without }, false, true); return 0; });
+                Assert.Equal(reboots + 1, File.ReadAllLines(received).Count(l => l == "reboot"));
+                Assert.Contains("No credentials configured", env.Output);
+                Assert.Contains("No credentials configured", DataAccessor.LogsGet(LogTypes.Error, Guid.Empty, DateTime.MaxValue, DateTime.MaxValue).Single().Details);
+            }
         }
     }
 }

@@ -154,7 +154,7 @@ namespace CloudAdmin.Tests
             Assert.False(new EsxConsoleControl().Connect(StandardItemHelper.GetConnection(db01.ItemId), null));
 
             SyncTestEnvironment.SetProperties(folder, VMwarePlugIn.PropertiesId_EsxAccess, new EsxAccessProperties { UseSyncCreds = true });
-            EsxConsoleControl console = new EsxConsoleControl();
+            EsxConsoleControl console = (EsxConsoleControl)PlugInAccessor.GetConnectionControl(ConnectionProtocols.VMware);
             Assert.True(console.Connect(StandardItemHelper.GetConnection(db01.ItemId), null));
             ((ToolStripMenuItem)console.AdministrationToolbarMenuItems.Single()).DropDownItems["buttonItemEsxStart"].PerformClick();
             Assert.Equal(prileno.vVE.PowerState.PoweredOn, server.GetVirtualMachineOrTemplate(db01.ExternalId, false).PowerStatus);

@@ -5,7 +5,8 @@ namespace CloudAdminAPI.DataObjects
     /// <summary>
     /// The protocols; the quick connect list index is cast to this enum (RDP ... HTTP in that
     /// order). Html (local pages), WebBrowser (help links) and PlugIn (pop-ups of a browser tab)
-    /// are opened by the HTTP client, so they are names of HTTP.
+    /// are opened by the HTTP client, so they are names of HTTP. VMware is the console of a
+    /// machine synced from an ESX server.
     /// </summary>
     public enum ConnectionProtocols
     {
@@ -17,7 +18,8 @@ namespace CloudAdminAPI.DataObjects
         HTTP = 5,
         Html = HTTP,
         WebBrowser = HTTP,
-        PlugIn = HTTP
+        PlugIn = HTTP,
+        VMware = 6
     }
 
     /// <summary>

@@ -100,6 +100,20 @@ namespace PlugInHttp.Controls
       ieBrowser.ScriptErrorsSuppressed = true;
 
       ieBrowser.Navigated += IEWebBrowser_Navigated;
+
+      // The IE automation object exists once the control has a handle (not under Mono).
+      ieBrowser.HandleCreated += (sender, e) =>
+      {
+        try
+        {
+          ie = ieBrowser.ActiveXInstance as SHDocVw.InternetExplorer;
+        }
+        catch (NotSupportedException)
+        {
+        }
+        if (ie != null)
+          ie.NewWindow2 += ie_NewWindow2;
+      };
     }
 
     /// <summary>

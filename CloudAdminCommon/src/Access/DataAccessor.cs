@@ -722,6 +722,19 @@ namespace CloudAdminCommon.Access
                 data == null ? action : action + ": " + SerializerFunctions.GetXmlStringForObject(data.GetType(), data)));
         }
 
+        /// <summary>Writes a reported error to the Error log while an environment is open; a failing store is not reported again.</summary>
+        public static bool AddErrorLogItem(string type, string message)
+        {
+            try
+            {
+                return m_DataAccessor != null && LogsAdd(NewLogItem(LogTypes.Error, Guid.Empty, type, message));
+            }
+            catch (Exception)
+            {
+                return false;
+            }
+        }
+
         /// <summary>Writes the opened connection to the connection history.</summary>
         public static bool AddConnectionHistoryItem(ConnectionParameter connection)
         {

@@ -31,7 +31,8 @@ namespace CloudAdminCommon.Access
     /// <summary>
     /// The program's message handler. It keeps every message of the session for the Messages
     /// window and writes it to the trace file. In silent mode a message is a line of the silent
-    /// mode output file and no dialog opens; otherwise a message to show opens a dialog.
+    /// mode output file and no dialog opens; otherwise a message to show opens a dialog. Errors
+    /// also go to the Error log of the open environment.
     /// </summary>
     public class MessageHandler : IMessageHandler
     {
@@ -86,6 +87,8 @@ namespace CloudAdminCommon.Access
             lock (s_Messages)
                 s_Messages.Add(item);
             TraceWriter.WriteLine(item.ToString());
+            if (type == MessageTypes.Error || type == MessageTypes.Exception)
+                DataAccessor.AddErrorLogItem(ex == null ? type.ToString() : ex.GetType().FullName, string.IsNullOrEmpty(title) ? text : title + ": " + text);
 
             if (ConfigDataAccessor.RunInSilentMode)
             {

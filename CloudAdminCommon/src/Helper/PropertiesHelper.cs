@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using CloudAdminAPI.Access;
 using CloudAdminAPI.BaseIds;
 using CloudAdminAPI.DataObjects;
 using CloudAdminAPI.Interfaces;
@@ -69,7 +70,9 @@ namespace CloudAdminCommon.Helper
         /// <summary>The connection item with its properties in force.</summary>
         public static ConnectionParameter GetConnection(Guid itemId)
         {
-            return new ConnectionParameter(itemId);
+            ConnectionParameter connection = new ConnectionParameter(itemId);
+            new CredArgumentsParser().ParseConnectionCredentials(connection);
+            return connection;
         }
 
         /// <summary>The credentials item with its credentials; null when the id is no credentials item.</summary>
@@ -87,11 +90,17 @@ namespace CloudAdminCommon.Helper
     /// <summary>Fills in the credentials a connection uses before it connects.</summary>
     public class CredArgumentsParser
     {
-        /// <summary>Without credentials of its own the connection gets those of its assigned credentials item.</summary>
+        /// <summary>
+        /// Without credentials of its own the connection gets those of its assigned credentials item;
+        /// a credentials item a sync kept as a reference is read from its source (a failure is reported).
+        /// </summary>
         public void ParseConnectionCredentials(ConnectionParameter connParams)
         {
             if (connParams.CredentialsParameter == null && connParams.ConnectionCredentialsProperties != null && connParams.ConnectionCredentialsProperties.CredentialsId != Guid.Empty)
                 connParams.CredentialsParameter = StandardItemHelper.GetCredentials(connParams.ConnectionCredentialsProperties.CredentialsId);
+            string error = string.Empty;
+            if (connParams.CredentialsParameter != null && connParams.CredentialsParameter.BaseItem != null && !CredSyncHelper.ResolveCredExternal(connParams.CredentialsParameter, ref error))
+                MessagesAccessor.Messages.AddMessage(null, MessageTypes.Error, connParams.BaseItem.Text, error);
         }
     }
 
