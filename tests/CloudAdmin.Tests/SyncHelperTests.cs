@@ -152,7 +152,7 @@ namespace CloudAdmin.Tests
                     Entry("cn=WEB1,ou=Web,ou=Servers,dc=corp,dc=local", "objectClass: computer", "cn: WEB1", "objectCategory: computer", "objectSid:: AQUX", "dNSHostName: web1.corp.local", "operatingSystem: Windows Server 2022", "userAccountControl: 4096"),
                     Entry("ou=Old,ou=Servers,dc=corp,dc=local", "objectClass: organizationalUnit", "objectClass: adObject", "ou: Old", "objectGUID:: AQQ="),
                     Entry("cn=OLD1,ou=Old,ou=Servers,dc=corp,dc=local", "objectClass: computer", "cn: OLD1", "objectCategory: computer", "objectSid:: AQUY", "dNSHostName: old1.corp.local", "operatingSystem: Windows 10", "userAccountControl: 4096"));
-                CommonHelper.Directory.GetDirProvider.Server = "127.0.0.1:" + slapd.Port;
+                CloudAdminCommon.Config.GetDirProvider.Server = "127.0.0.1:" + slapd.Port;
                 ActiveDirectoryProperties props = new ActiveDirectoryProperties { OU = "OU=Servers,DC=corp,DC=local", ExcludeOU = "OU=Old,OU=Servers,DC=corp,DC=local", Protocol = ConnectionProtocols.RDP };
                 Guid folder = SyncTestEnvironment.AddFolder(NodeTypeIds.FolderConnections, "AD", NodeRolePropertyIds.Sync_Folder_ActiveDirectory, props);
 

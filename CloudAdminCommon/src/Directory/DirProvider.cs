@@ -13,46 +13,6 @@ namespace CommonHelper.Directory
     }
 
     /// <summary>
-    /// Opens a DirProvider for a domain. The directory server is the domain's DNS name on the
-    /// LDAP port unless Server ("host" or "host:port") names another one.
-    /// </summary>
-    public static class GetDirProvider
-    {
-        public static string Server { get; set; }
-
-        /// <summary>Anonymous bind (a domain that refuses it fails at the first search).</summary>
-        public static DirProvider GetProvider(string domain)
-        {
-            return GetProvider(domain, null, null);
-        }
-
-        /// <summary>
-        /// A username without "\", "@" or "=" binds as user@domain; a DN or DOMAIN\user binds as
-        /// given.
-        /// </summary>
-        public static DirProvider GetProvider(string domain, string username, string password)
-        {
-            string host = string.IsNullOrEmpty(Server) ? domain : Server;
-            int port = LdapConnection.DEFAULT_PORT;
-            int colon = host.LastIndexOf(':');
-            if (colon > 0)
-            {
-                port = int.Parse(host.Substring(colon + 1));
-                host = host.Substring(0, colon);
-            }
-
-            LdapConnection connection = new LdapConnection();
-            connection.Connect(host, port);
-            if (!string.IsNullOrEmpty(username))
-            {
-                string bindName = username.IndexOfAny(new[] { '\\', '@', '=' }) >= 0 ? username : username + "@" + domain;
-                connection.Bind(LdapConnection.Ldap_V3, bindName, password ?? string.Empty);
-            }
-            return new DirProvider(connection);
-        }
-    }
-
-    /// <summary>
     /// Reads a directory over LDAP. A search keeps its results, one of them current (the
     /// *ForSearchObject reads); SetDirObject reads one object by its DN (the *ForObject reads).
     /// Attribute names compare without regard to case; a missing attribute reads as null or 0.
@@ -63,10 +23,19 @@ namespace CommonHelper.Directory
         private readonly List<LdapEntry> m_SearchResults = new List<LdapEntry>();
         private int m_SearchIndex = -1;
         private LdapEntry m_DirObject;
+        private readonly string m_DomainRoot;
 
-        public DirProvider(LdapConnection connection)
+        /// <summary>domainRoot ("DC=a,DC=b") is where a search without a root starts.</summary>
+        public DirProvider(LdapConnection connection, string domainRoot = "")
         {
             m_Connection = connection;
+            m_DomainRoot = domainRoot;
+        }
+
+        /// <summary>Searches the whole domain with every attribute; the first result is current.</summary>
+        public int SearchDirObject(string filter)
+        {
+            return SearchDirObject(filter, m_DomainRoot, DirSearchType.Subtree, null, true);
         }
 
         /// <summary>
@@ -173,6 +142,51 @@ namespace CommonHelper.Directory
             if (attr != null)
                 values.AddRange(attr.StringValueArray);
             return values;
+        }
+    }
+}
+
+namespace CloudAdminCommon.Config
+{
+    using CommonHelper.Directory;
+
+    /// <summary>
+    /// Opens a DirProvider for a domain. The directory server is the domain's DNS name on the
+    /// LDAP port unless Server ("host" or "host:port") names another one.
+    /// </summary>
+    public static class GetDirProvider
+    {
+        public static string Server { get; set; }
+
+        /// <summary>Anonymous bind (a domain that refuses it fails at the first search).</summary>
+        public static DirProvider GetProvider(string domain)
+        {
+            return GetProvider(domain, null, null);
+        }
+
+        /// <summary>
+        /// A username without "\", "@" or "=" binds as user@domain; a DN or DOMAIN\user binds as
+        /// given.
+        /// </summary>
+        public static DirProvider GetProvider(string domain, string username, string password)
+        {
+            string host = string.IsNullOrEmpty(Server) ? domain : Server;
+            int port = LdapConnection.DEFAULT_PORT;
+            int colon = host.LastIndexOf(':');
+            if (colon > 0)
+            {
+                port = int.Parse(host.Substring(colon + 1));
+                host = host.Substring(0, colon);
+            }
+
+            LdapConnection connection = new LdapConnection();
+            connection.Connect(host, port);
+            if (!string.IsNullOrEmpty(username))
+            {
+                string bindName = username.IndexOfAny(new[] { '\\', '@', '=' }) >= 0 ? username : username + "@" + domain;
+                connection.Bind(LdapConnection.Ldap_V3, bindName, password ?? string.Empty);
+            }
+            return new DirProvider(connection, string.IsNullOrEmpty(domain) ? string.Empty : "DC=" + domain.Replace(".", ",DC="));
         }
     }
 }
