@@ -116,6 +116,7 @@ namespace CloudAdminConsole
         {
             // Key values are Windows key codes: 13 Enter, 67 C, 86 V, 88 X, 187 the plus/equals
             // key, 189 the minus key. Enter with Ctrl is left to the tree.
+            // With Ctrl the code is read from KeyCode: on Mono KeyValue also carries the modifier bits.
             if (e.KeyValue == 13 && !e.Control) 
             {
 
@@ -125,7 +126,7 @@ namespace CloudAdminConsole
                 e.SuppressKeyPress = true;
                 advTree1_DoubleClick(null, null);
             }
-            else if (e.KeyValue == 67 && e.Control) // Ctrl + C
+            else if ((int)e.KeyCode == 67 && e.Control) // Ctrl + C
             {
                 // Shortcuts only act when the matching command is enabled. Otherwise the key falls
                 // through to the tree.
@@ -136,7 +137,7 @@ namespace CloudAdminConsole
                     commandCopy_Executed(null, null);
                 }
             }
-            else if (e.KeyValue == 86 && e.Control) // Ctrl + V
+            else if ((int)e.KeyCode == 86 && e.Control) // Ctrl + V
             {
                 if (commandPaste.Enabled)
                 {
@@ -145,7 +146,7 @@ namespace CloudAdminConsole
                     commandPaste_Executed(null, null);
                 }
             }
-            else if (e.KeyValue == 88 && e.Control) // Ctrl + X
+            else if ((int)e.KeyCode == 88 && e.Control) // Ctrl + X
             {
                 if (commandCut.Enabled)
                 {
@@ -154,7 +155,7 @@ namespace CloudAdminConsole
                     commandCut_Executed(null, null);
                 }
             }
-            else if (e.KeyValue == 187 && e.Control) // Ctrl + Plus
+            else if ((int)e.KeyCode == 187 && e.Control) // Ctrl + Plus
             {
                 if (CanMoveNode())
                 {
@@ -163,7 +164,7 @@ namespace CloudAdminConsole
                     NodeMoveDown(null, null);
                 }
             }
-            else if (e.KeyValue == 189 && e.Control) // Ctrl + Minus
+            else if ((int)e.KeyCode == 189 && e.Control) // Ctrl + Minus
             {
                 if (CanMoveNode())
                 {

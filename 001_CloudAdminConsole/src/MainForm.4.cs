@@ -749,7 +749,7 @@ namespace CloudAdminConsole
 				IDataObject data = Clipboard.GetDataObject();
 
 				// kann der Inhalt des Clipboards abgeholt werden?
-				if (!data.GetDataPresent(typeof(NodesCopyData)))
+				if (data == null || !data.GetDataPresent(typeof(NodesCopyData)))
 				{
 					commandPaste.Enabled = false;
 					return;

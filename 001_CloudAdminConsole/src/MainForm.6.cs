@@ -704,7 +704,7 @@ namespace CloudAdminConsole
             // The clipboard is cleared before the cut data is set. Copy = false makes the later
             // paste move the items instead of duplicating them.
             Clipboard.Clear();
-            Clipboard.SetDataObject(copyData);
+            Clipboard.SetDataObject(new DataObject(copyData));
         }
 
         private void commandCopy_Executed(object sender, EventArgs e)
@@ -715,7 +715,7 @@ namespace CloudAdminConsole
                 return;
             }
 
-            Clipboard.SetDataObject(new NodesCopyData() { NodeIds = SelectedNodeIds, Copy = true, CopyNodeTypeId = selectedIBaseItem.NodeTypeId });
+            Clipboard.SetDataObject(new DataObject(new NodesCopyData() { NodeIds = SelectedNodeIds, Copy = true, CopyNodeTypeId = selectedIBaseItem.NodeTypeId }));
             advTree1_SelectionChanged(null, null);
         }
 

@@ -561,7 +561,7 @@ namespace CloudAdminConsole
         WebClient client = new WebClient();
         // The update page address is downloaded first and then opened. Any network error shows the
         // update-check-failed dialog.
-        string res = client.DownloadString(Properties.Resources.UpdateLinkUrl);
+        string res = client.DownloadString(Properties.Settings.Default.UpdateLinkUrl);
         OpenUrlInTab(res, Properties.Resources.UpdateAvailableTitle);
       }
       catch (Exception)

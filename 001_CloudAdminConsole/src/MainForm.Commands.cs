@@ -120,7 +120,7 @@ namespace CloudAdminConsole
 
       // Request the version file from the provided URL.
       WebClient client = new WebClient();
-      data = client.DownloadString(Properties.Resources.UpdateCheckUrl);
+      data = client.DownloadString(Properties.Settings.Default.UpdateCheckUrl);
 
       // The id response must be a bare integer. TryParse overwrites currentUpdateId (0 on failure)
       // before the throw below.
@@ -129,8 +129,8 @@ namespace CloudAdminConsole
         // Equal or lower ids mean nothing new has been published since the last stored id.
         if (currentUpdateId > lastUpdateId)
         {
-          string vKey = Properties.Resources.UpdateLatestVersionUrl;
-          string vpubDate = Properties.Resources.UpdateLatestVersionPublishDate;
+          string vKey = Properties.Settings.Default.UpdateLatestVersionUrl;
+          string vpubDate = Properties.Settings.Default.UpdateLatestVersionPublishDate;
 
           try
           {
@@ -195,8 +195,8 @@ namespace CloudAdminConsole
       try
       {
         WebClient client = new WebClient();
-        newVersion = client.DownloadString(Properties.Resources.UpdateLatestVersionUrl); //URL OF THE VERSION FILE
-        newPubDate = client.DownloadString(Properties.Resources.UpdateLatestVersionPublishDate);
+        newVersion = client.DownloadString(Properties.Settings.Default.UpdateLatestVersionUrl); //URL OF THE VERSION FILE
+        newPubDate = client.DownloadString(Properties.Settings.Default.UpdateLatestVersionPublishDate);
       }
       catch (Exception)
       {

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -11,22 +10,163 @@ using System.Threading;
 using System.Windows.Forms;
 using CloudAdminAPI.BaseIds;
 using CloudAdminAPI.DataObjects;
+using CloudAdminAPI.Interfaces;
 using CloudAdminCommon.Access;
+using CloudAdminCommon.Config;
 using CloudAdminCommon.DataObjects;
+using CloudAdminCommon.Interfaces;
+using CloudAdminConsole;
+using CloudAdminUI.Dialogs;
+using CloudAdminUI.DockControls;
 using CommonHelper.Helper;
+using DevComponents.AdvTree;
 using PlugInHttp.Controls;
 using PlugInHttp.DataObjects;
 using PlugInHttp.Dialogs;
 using PlugInHttp.Helper;
-using PlugInHttp.Settings;
 using Xunit;
 using BrowserTypes = PlugInHttp.DataObjects.BrowserTypes;
 
 namespace CloudAdmin.Tests
 {
     /// <summary>
-    /// The HTTP plug-in's jobs through HttpClientControl and its dialogs, with the Gecko and Chromium
-    /// stand-in engines, against a small web site on 127.0.0.1. (IE, the default engine, is the
+    /// The steps of a user in the running main window (MainFormHarness) that the connection plug-in
+    /// tests take: items opened from the navigation tree, the properties dialog, menu entries, and
+    /// the data file read again.
+    /// </summary>
+    internal static class UserSteps
+    {
+        /// <summary>Runs the steps in a main window opened on the data that <paramref name="fill"/> puts in;
+        /// the tabs and dialogs left open are closed before the window closes.</summary>
+        public static void Run(Action fill, Action<MainFormHarness> steps)
+        {
+            using (MainFormHarness h = new MainFormHarness(fill))
+            {
+                try
+                {
+                    steps(h);
+                }
+                finally
+                {
+                    h.Form.Invoke((Action)(() =>
+                    {
+                        foreach (Form dialog in Application.OpenForms.Cast<Form>().Where(cp => cp != h.Form).ToList())
+                            dialog.Close();
+                        foreach (IConnectionDocument document in ConnectionManagerAccessor.ConnectionManager.ConnectionDocuments)
+                            document.CloseDocument();
+                    }));
+                }
+            }
+        }
+
+        /// <summary>A connection item with its connection properties and role, in the folder (default: the connections root).</summary>
+        public static Guid AddConnection(string text, ConnectionProperties connection, Guid roleId, Guid folder = default(Guid))
+        {
+            Guid id = SyncTestEnvironment.AddItem(text, folder == Guid.Empty ? DataAccessor.GetRootItem(NodeTypeIds.FolderConnections).ItemId : folder, NodeTypeIds.Connection);
+            SyncTestEnvironment.SetProperties(id, NodeRolePropertyIds.ConnectionProperties, connection);
+            SyncTestEnvironment.SetProperties(id, NodeRolePropertyIds.BaseRoles, new List<Guid> { roleId });
+            return id;
+        }
+
+        /// <summary>Assigns a new stored credential to the item.</summary>
+        public static Guid AssignCredential(Guid itemId, string user, string password)
+        {
+            Guid credential = SyncTestEnvironment.AddCredential(user, password);
+            SyncTestEnvironment.SetProperties(itemId, NodeRolePropertyIds.CredAssignment, new AssignedCredentialsProperties { CredentialsId = credential });
+            return credential;
+        }
+
+        /// <summary>Clicks the item in the navigation tree.</summary>
+        public static void Select(MainFormHarness h, string text)
+        {
+            h.Click(h.Form.NavigationTree, () => Find(h.Form.NavigationTree.Nodes, text));
+        }
+
+        static Node Find(NodeCollection nodes, string text)
+        {
+            foreach (Node node in nodes)
+            {
+                Node found = node.Text == text ? node : Find(node.Nodes, text);
+                if (found != null)
+                    return found;
+            }
+            return null;
+        }
+
+        /// <summary>Opens the item as the user does, by Enter on it in the navigation tree; the tab it opened.</summary>
+        public static IConnectionDocument Open(MainFormHarness h, string text)
+        {
+            int before = ConnectionManagerAccessor.ConnectionManager.ConnectionDocuments.Count;
+            Select(h, text);
+            h.Press(Keys.Enter, h.Form.NavigationTree);
+            List<IConnectionDocument> documents = ConnectionManagerAccessor.ConnectionManager.ConnectionDocuments;
+            Assert.Equal(before + 1, documents.Count);
+            return documents.Last();
+        }
+
+        /// <summary>An entry of the tab's toolbar.</summary>
+        public static ToolStripItem TabItem(IConnectionDocument tab, string name)
+        {
+            return MainFormHarness.Controls((Control)tab).OfType<ToolStrip>().SelectMany(cp => cp.Items.Cast<ToolStripItem>()).Single(cp => cp.Name == name);
+        }
+
+        /// <summary>Clicks an entry of the main window's menus or toolbars (on the UI thread).</summary>
+        public static void Click(MainForm form, string buttonItem)
+        {
+            object item = typeof(MainForm).GetField(buttonItem, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
+            typeof(DevComponents.DotNetBar.BaseItem).GetMethod("OnItemClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(item, null);
+        }
+
+        /// <summary>Starts the click on the UI thread and returns the dialog it opens, without waiting for it to close.</summary>
+        public static T Dialog<T>(MainFormHarness h, Action click) where T : Form
+        {
+            int before = h.Run(() => Application.OpenForms.OfType<T>().Count());
+            h.Form.BeginInvoke(click);
+            T dialog = null;
+            Assert.True(h.WaitUntil(() => (dialog = Application.OpenForms.OfType<T>().Skip(before).FirstOrDefault(cp => cp.Visible)) != null), typeof(T).Name + " did not show");
+            return dialog;
+        }
+
+        /// <summary>The properties dialog of the item, opened by Properties in the main window's menu.</summary>
+        public static CustomPropertiesDialog Properties(MainFormHarness h, string text)
+        {
+            Select(h, text);
+            return Dialog<CustomPropertiesDialog>(h, () => Click(h.Form, "buttonItemProperties"));
+        }
+
+        /// <summary>Shows the page in the properties dialog (its node in the dialog's tree); its control (on the UI thread).</summary>
+        public static Control Page(Form dialog, Guid propertiesId)
+        {
+            AdvTree tree = (AdvTree)dialog.Controls.Find("advTree1", true).Single();
+            Node node = tree.Nodes.Cast<Node>().SelectMany(cp => cp.Nodes.Cast<Node>()).Single(cp => ((INodeRoleProperties)cp.Tag).RolePropertiesId == propertiesId);
+            tree.SelectedNode = node;
+            return (Control)((INodeRoleProperties)node.Tag).PropertyControl;
+        }
+
+        public static T Find<T>(Control parent, string name) where T : Control
+        {
+            return (T)parent.Controls.Find(name, true).Single();
+        }
+
+        /// <summary>OK in the properties dialog; waits until it closed.</summary>
+        public static void Ok(MainFormHarness h, Form dialog)
+        {
+            h.Run(() => Find<Button>(dialog, "buttonXOK").PerformClick());
+            Assert.True(h.WaitUntil(() => !dialog.Visible), "dialog still open");
+        }
+
+        /// <summary>The object stored with the item, read again from the data file.</summary>
+        public static T FromFile<T>(MainFormHarness h, Guid itemId, Guid propertiesId)
+        {
+            IPropertiesItemData data = new CloudAdminDataAccess.FileDataAccessor(h.DataFile).PropertiesGet(Guid.Empty, itemId, propertiesId);
+            Assert.NotNull(data);
+            return (T)SerializerFunctions.GetObjectFromXmlString(typeof(T), data.XmlData);
+        }
+    }
+
+    /// <summary>
+    /// Issue 10: the HTTP plug-in's jobs from the running main window against a small web site on
+    /// 127.0.0.1, with the Gecko and Chromium stand-in engines. (IE, the default engine, is the
     /// WinForms WebBrowser, which does not navigate under Mono.)
     /// </summary>
     [Collection("DataAccessor")]
@@ -82,274 +222,247 @@ namespace CloudAdmin.Tests
                 }
             }
 
+            public int Count(string served)
+            {
+                lock (Served) return Served.Count(cp => cp == served);
+            }
+
             public void Dispose()
             {
                 m_Listener.Close();
             }
         }
 
-        readonly string m_Dir = Path.Combine(Path.GetTempPath(), "PlugInHttpTests-" + Guid.NewGuid());
         readonly WebSite m_Site = new WebSite();
-
-        public PlugInHttpTests()
-        {
-            SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
-            Directory.CreateDirectory(m_Dir);
-            DataAccessor.OfflineFile = Path.Combine(m_Dir, "offline.xml");
-            DataAccessor.Offline = false;
-            DataAccessor.EnvironmentFile = Path.Combine(m_Dir, "env", "data.xml");
-            Assert.True(DataAccessor.Initialize());
-            prileno.vSIT2.vSecureIT2.InitializeWithStandardPwd();
-        }
 
         public void Dispose()
         {
             m_Site.Dispose();
-            Directory.Delete(m_Dir, true);
         }
 
-        /// <summary>Runs the UI thread's queue until the condition holds (or 10 s pass).</summary>
-        static bool Pump(Func<bool> until)
+        /// <summary>An HTTP item showing the page with these HTTP properties.</summary>
+        Guid AddWeb(string text, string page, HttpConnectionProperties http)
         {
-            var watch = Stopwatch.StartNew();
-            while (!until() && watch.ElapsedMilliseconds < 10000)
+            Guid id = UserSteps.AddConnection(text, new ConnectionProperties { Protocol = ConnectionProtocols.HTTP, Url = m_Site.Address + page }, NodeRoleIds.RemoteAccessHTTP);
+            SyncTestEnvironment.SetProperties(id, NodeRolePropertyIds.HTTP_General, http);
+            return id;
+        }
+
+        static HttpConnectionProperties Engine(BrowserTypes engine)
+        {
+            return new HttpConnectionProperties { UseStandardBrowser = false, BrowserType = engine };
+        }
+
+        static HttpClientControl Client(IConnectionDocument tab)
+        {
+            return (HttpClientControl)tab.ClientControl;
+        }
+
+        static string Address(IConnectionDocument tab)
+        {
+            return UserSteps.TabItem(tab, "txtHttpUrl").Text;
+        }
+
+        [Fact]
+        public void OpenItem_TheTabShowsThePageWithTheEngineItsPropertiesChoose()
+        {
+            UserSteps.Run(() =>
             {
-                Application.DoEvents();
-                Thread.Sleep(10);
-            }
-            return until();
-        }
-
-        HttpConnectionProperties Props(string page, BrowserTypes engine)
-        {
-            return new HttpConnectionProperties { Url = m_Site.Address + page, UseStandardBrowser = false, BrowserType = engine };
-        }
-
-        static HttpClientControl Connect(HttpConnectionProperties props, string user = null, string password = null)
-        {
-            var connParams = new ConnectionParameter
+                AddWeb("standard", "first", new HttpConnectionProperties());
+                AddWeb("gecko", "first", Engine(BrowserTypes.Gecko));
+                AddWeb("chromium", "second", Engine(BrowserTypes.Chromium));
+            }, h =>
             {
-                BaseItem = new BaseItem { ItemId = Guid.NewGuid(), Text = "web" },
-                ConnectionProperties = new ConnectionProperties { Url = props.Url },
-                DisplayProperties = new DisplayProperties { ShowInTab = true },
-                Properties = new List<object> { props }
+                IConnectionDocument standard = UserSteps.Open(h, "standard"), gecko = UserSteps.Open(h, "gecko"), chromium = UserSteps.Open(h, "chromium");
+
+                // the standard browser of the global HTTP settings: IE by default
+                Assert.IsType<CustomIEControl>(Client(standard).m_CustomBrowser);
+                Assert.IsType<CustomGeckoControl>(Client(gecko).m_CustomBrowser);
+                Assert.IsType<CustomChromiumControl>(Client(chromium).m_CustomBrowser);
+                Assert.True(h.WaitUntil(() => Address(gecko) == m_Site.Address + "first" && Address(chromium) == m_Site.Address + "second"),
+                    h.Run(() => Address(gecko) + " " + Address(chromium)));
+                Assert.Equal(new[] { "standard", "gecko", "chromium" }, h.Run(() => ConnectionManagerAccessor.ConnectionManager.ConnectionDocuments.Select(cp => cp.Title)));
+            });
+        }
+
+        [Fact]
+        public void FormLogin_PostsTheStoredCredentialInTheAssignedFields_AWrongFieldLeavesThePage()
+        {
+            List<HtmlRowData> fields = new List<HtmlRowData>
+            {
+                new HtmlRowData { FieldId = "username", FieldContent = "%Username%" },
+                new HtmlRowData { FieldId = "password", FieldContent = "%Password%" },
+                new HtmlRowData { FieldId = "submit", FieldType = HtmlRowType.Button }
             };
-            CredentialsParameter credParams = user == null ? null : new CredentialsParameter
+            UserSteps.Run(() =>
             {
-                CredentialsProperties = new CredentialsProperties { Username = user, Domain = string.Empty, Password = prileno.vSIT2.vSecureIT2.SetClearTextPassword(password) }
-            };
-            var ctrl = new HttpClientControl();
-            Assert.True(ctrl.Connect(connParams, credParams));
-            return ctrl;
-        }
-
-        static string Url(HttpClientControl ctrl)
-        {
-            return ctrl.m_CustomBrowser.GetCurrentUrl();
-        }
-
-        static ToolStripItem Item(HttpClientControl ctrl, string name)
-        {
-            return ctrl.AdministrationToolbarMenuItems.Single(i => i.Name == name);
-        }
-
-        [Fact]
-        public void HttpItemOpensThePageWithTheEngineItsPropertiesChoose()
-        {
-            var plugIn = new PlugInHttp.PlugInHttp();
-            Assert.IsType<HttpClientControl>(plugIn.GetClientControl(ConnectionProtocols.WebBrowser));
-            Assert.IsType<HttpClientControl>(plugIn.GetClientControl(ConnectionProtocols.Html));
-
-            HttpClientControl gecko = Connect(Props("first", BrowserTypes.GeckoFx));
-            HttpClientControl chromium = Connect(Props("first", BrowserTypes.Chromium));
-            Assert.IsType<CustomGeckoControl>(gecko.m_CustomBrowser);
-            Assert.IsType<CustomChromiumControl>(chromium.m_CustomBrowser);
-            Assert.True(Pump(() => Url(gecko) == m_Site.Address + "first" && Url(chromium) == m_Site.Address + "first"));
-            Assert.Equal(m_Site.Address + "first", Item(gecko, "txtHttpUrl").Text);
-            Assert.Equal(m_Site.Address + "first", Item(chromium, "txtHttpUrl").Text);
-
-            // The standard browser comes from the global HTTP settings.
-            HttpConfigDataAccessor.HttpSettings = new HttpSettings { StandardBrowser = BrowserTypes.Gecko };
-            Assert.IsType<CustomGeckoControl>(Connect(new HttpConnectionProperties { Url = m_Site.Address + "first" }).m_CustomBrowser);
-            Assert.IsType<CustomIEControl>(Connect(new HttpConnectionProperties { Url = m_Site.Address + "first", UseStandardBrowser = false }).m_CustomBrowser);
-        }
-
-        [Theory]
-        [InlineData(BrowserTypes.Gecko)]
-        [InlineData(BrowserTypes.Chromium)]
-        public void FormLoginFillsTheAssignedFieldsAndPostsTheStoredCredential(BrowserTypes engine)
-        {
-            HttpConnectionProperties props = Props("login", engine);
-            props.AuthType = HttpAuthTypes.FormBased;
-            props.AutoSubmit = true;
-            props.Arguments.Add(new HtmlRowData { FieldId = "username", FieldContent = "%Username%" });
-            props.Arguments.Add(new HtmlRowData { FieldId = "password", FieldContent = "%Password%" });
-            props.Arguments.Add(new HtmlRowData { FieldId = "submit", FieldType = HtmlRowType.Button });
-            HttpClientControl ctrl = Connect(props, "alice", "s3cret");
-
-            Assert.True(Pump(() => Url(ctrl) == m_Site.Address + "welcome"));
-            Assert.Equal(new[] { "username=alice&password=s3cret&submit=Go" }, m_Site.Posts);
-        }
-
-        [Fact]
-        public void FormLoginWithAWrongSubmitFieldLeavesThePageUnchanged()
-        {
-            HttpConnectionProperties props = Props("login", BrowserTypes.Gecko);
-            props.AuthType = HttpAuthTypes.FormBased;
-            props.AutoSubmit = true;
-            props.Arguments.Add(new HtmlRowData { FieldId = "username", FieldContent = "%Username%" });
-            props.Arguments.Add(new HtmlRowData { FieldId = "nosuchbutton", FieldType = HtmlRowType.Button });
-            HttpClientControl ctrl = Connect(props, "alice", "s3cret");
-
-            Assert.True(Pump(() => Url(ctrl) == m_Site.Address + "login"));
-            // The login step ran with the page's load: the user field is filled, no button was found.
-            var user = (Gecko.DOM.GeckoInputElement)((Gecko.GeckoWebBrowser)ctrl.m_CustomBrowser.BrowserControl).Document.GetElementById("username");
-            Assert.Equal("alice", user.Value);
-            Application.DoEvents();
-            Assert.Empty(m_Site.Posts);
-            Assert.Equal(m_Site.Address + "login", ctrl.CurrentUrl);
-        }
-
-        [Fact]
-        public void BasicAuthenticationWithTheStoredCredentialReachesTheProtectedPage()
-        {
-            HttpClientControl ctrl = Connect(Props("basic", BrowserTypes.Gecko), "alice", "s3cret");
-
-            Assert.True(Pump(() => m_Site.Served.Contains("/basic 200")));
-            Assert.Equal(new[] { "/basic 401", "/basic 200" }, m_Site.Served);
-        }
-
-        [Theory]
-        [InlineData(BrowserTypes.Gecko)]
-        [InlineData(BrowserTypes.Chromium)]
-        public void BackForwardHomeAndTheAddressBoxNavigate(BrowserTypes engine)
-        {
-            HttpClientControl ctrl = Connect(Props("first", engine));
-            var address = (ToolStripTextBox)Item(ctrl, "txtHttpUrl");
-            Assert.True(Pump(() => Url(ctrl) == m_Site.Address + "first"));
-
-            // Return in the address box goes to the address typed.
-            address.Text = m_Site.Address + "second";
-            typeof(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(address.TextBox, new object[] { new KeyEventArgs(Keys.Return) });
-            Assert.True(Pump(() => Url(ctrl) == m_Site.Address + "second"), "address box");
-            Assert.True(Item(ctrl, "btnHttpBack").Enabled);
-            Assert.False(Item(ctrl, "btnHttpForward").Enabled);
-
-            Item(ctrl, "btnHttpBack").PerformClick();
-            Assert.True(Pump(() => address.Text == m_Site.Address + "first" && Item(ctrl, "btnHttpForward").Enabled), "back");
-            Item(ctrl, "btnHttpForward").PerformClick();
-            Assert.True(Pump(() => address.Text == m_Site.Address + "second"), "forward");
-            Item(ctrl, "btnHttpHome").PerformClick();
-            Assert.True(Pump(() => address.Text == m_Site.Address + "first" && m_Site.Served.Count(s => s == "/first 200") == 2), "home");
-            Item(ctrl, "btnHttpRefresh").PerformClick();
-            Assert.True(Pump(() => m_Site.Served.Count(s => s == "/first 200") == 3), "refresh");
-        }
-
-        [Fact]
-        public void ParseDocumentFillsTheFieldGridAndCaptureAssignsTheFocusedField()
-        {
-            HttpConnectionProperties props = Props("login", BrowserTypes.Gecko);
-            HttpClientControl ctrl = Connect(props);
-            Assert.True(Pump(() => Url(ctrl) == m_Site.Address + "login"));
-
-            Guid itemId = ctrl.m_ConnectionParams.BaseItem.ItemId;
-            Item(ctrl, "btnAquireFields").PerformClick();
-            AquireHtmlFields dialog = Application.OpenForms.OfType<AquireHtmlFields>().Single();
-            DataGridView grid = dialog.Controls.OfType<AssignedHtmlFields>().Single().DataGrid;
-            ((Button)dialog.Controls.Find("buttonParse", true).Single()).PerformClick();
-            Assert.Equal(new[] { "username|%Username%|Input", "password|%Password%|Input", "submit||Button" },
-                grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells["FieldId"].Value + "|" + r.Cells["FieldContent"].Value + "|" + r.Cells["FieldType"].Value));
-
-            // The capture button of a new row takes the page's focused field.
-            dialog.Controls.OfType<AssignedHtmlFields>().Single().AddRow();
-            typeof(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { new DataGridViewCellEventArgs(1, 3) });
-            Assert.Equal("username", grid.Rows[3].Cells["FieldId"].Value);
-            Assert.Equal("%Username%", grid.Rows[3].Cells["FieldContent"].Value);
-
-            // OK keeps the fields with the connection.
-            ((Button)dialog.Controls.Find("buttonOk", true).Single()).PerformClick();
-            var stored = (HttpConnectionProperties)SerializerFunctions.GetObjectFromXmlString(typeof(HttpConnectionProperties),
-                DataAccessor.PropertiesGet(itemId, NodeTypeIds.Connection, NodeRolePropertyIds.HTTP_General));
-            Assert.Equal("username password submit username", string.Join(" ", stored.Arguments.Select(r => r.FieldId)));
-        }
-
-        /// <summary>What the properties dialog does on Save: stores the page's object with the item.</summary>
-        sealed class PageSave : CloudAdminAPI.Interfaces.ICustomPropertiesDialogSave
-        {
-            public ConnectionPropertiesControl Page;
-            public Guid ItemId;
-
-            public bool Save(bool closePropertiesDialog, bool saveAllWithoutChanges)
+                foreach (BrowserTypes engine in new[] { BrowserTypes.Gecko, BrowserTypes.Chromium })
+                {
+                    HttpConnectionProperties http = Engine(engine);
+                    http.AuthType = HttpAuthTypes.FormBased;
+                    http.AutoSubmit = true;
+                    http.Arguments = fields;
+                    UserSteps.AssignCredential(AddWeb("login " + engine, "login", http), "alice", "s3cret");
+                }
+                HttpConnectionProperties wrong = Engine(BrowserTypes.Gecko);
+                wrong.AuthType = HttpAuthTypes.FormBased;
+                wrong.AutoSubmit = true;
+                wrong.Arguments = new List<HtmlRowData> { fields[0], new HtmlRowData { FieldId = "nosuchbutton", FieldType = HtmlRowType.Button } };
+                UserSteps.AssignCredential(AddWeb("wrong", "login", wrong), "alice", "s3cret");
+            }, h =>
             {
-                return DataAccessor.PropertiesSet(new PropertiesItemData { ItemId = ItemId, PropertiesId = NodeRolePropertyIds.HTTP_General,
-                    XmlData = SerializerFunctions.GetXmlStringForObject(typeof(HttpConnectionProperties), Page.Properties) });
-            }
+                IConnectionDocument gecko = UserSteps.Open(h, "login " + BrowserTypes.Gecko);
+                Assert.True(h.WaitUntil(() => Address(gecko) == m_Site.Address + "welcome"));
+                IConnectionDocument chromium = UserSteps.Open(h, "login " + BrowserTypes.Chromium);
+                Assert.True(h.WaitUntil(() => Address(chromium) == m_Site.Address + "welcome"));
+                Assert.Equal(new[] { "username=alice&password=s3cret&submit=Go", "username=alice&password=s3cret&submit=Go" }, m_Site.Posts);
+
+                // The user field is filled on the page's load, no button is found: the page stays.
+                IConnectionDocument wrongTab = UserSteps.Open(h, "wrong");
+                var page = (Gecko.GeckoWebBrowser)Client(wrongTab).m_CustomBrowser.BrowserControl;
+                Assert.True(h.WaitUntil(() => Address(wrongTab) == m_Site.Address + "login" && ((Gecko.DOM.GeckoInputElement)page.Document.GetElementById("username")).Value == "alice"));
+                h.Run(() => Application.DoEvents());
+                Assert.Equal(2, m_Site.Posts.Count);
+                Assert.Equal(m_Site.Address + "login", h.Run(() => Client(wrongTab).CurrentUrl));
+            });
         }
 
         [Fact]
-        public void ParseCurrentWebsiteOnThePropertiesPageListsThePageFields()
+        public void BasicAuthentication_WithTheStoredCredential_ReachesTheProtectedPage()
         {
-            PlugInAccessor.Initialize();
-            var item = new BaseItem { ItemId = Guid.NewGuid(), ParentItemId = DataAccessor.GetRootItem(NodeTypeIds.FolderConnections).ItemId, NodeTypeId = NodeTypeIds.Connection, Text = "web" };
-            DataAccessor.BaseItemSet(item);
-            DataAccessor.PropertiesSet(new PropertiesItemData { ItemId = item.ItemId, PropertiesId = NodeRolePropertyIds.ConnectionProperties,
-                XmlData = SerializerFunctions.GetXmlStringForObject(typeof(ConnectionProperties), new ConnectionProperties { Url = m_Site.Address + "login" }) });
-
-            var page = new ConnectionPropertiesControl { Properties = Props("login", BrowserTypes.GeckoFx), BaseItem = item };
-            page.SaveOperator = new PageSave { Page = page, ItemId = item.ItemId };
-            var form = new Form();
-            form.Controls.Add(page);
-            form.Show();
-            ((Button)page.Controls.Find("buttonParseDoc", true).Single()).PerformClick();
-
-            DataGridView grid = ((AssignedHtmlFields)page.Controls.Find("AssignedHtmlFields", true).Single()).DataGrid;
-            Assert.True(Pump(() => grid.Rows.Count == 3));
-            Assert.Equal(new[] { "username", "password", "submit" }, grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells["FieldId"].Value));
-            form.Close();
+            UserSteps.Run(() => UserSteps.AssignCredential(AddWeb("basic", "basic", Engine(BrowserTypes.Gecko)), "alice", "s3cret"), h =>
+            {
+                IConnectionDocument tab = UserSteps.Open(h, "basic");
+                Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "basic" && m_Site.Count("/basic 200") == 1));
+                Assert.Equal(new[] { "/basic 401", "/basic 200" }, m_Site.Served);
+            });
         }
 
         [Fact]
-        public void HttpPropertiesAreEditedSavedAndReadBack()
+        public void BackForwardRefreshHomeAndTheAddressBox_Navigate()
         {
-            HttpConnectionProperties props = Props("login", BrowserTypes.IE);
-            props.Arguments.Add(new HtmlRowData { FieldId = "user", FieldContent = "%Username%" });
-            var page = new ConnectionPropertiesControl { Properties = props };
-            ((ComboBox)page.Controls.Find("comboBoxExBrowser", true).Single()).SelectedIndex = 2;
-            ((ComboBox)page.Controls.Find("comboBoxExAuthentication", true).Single()).SelectedIndex = 1;
-            ((CheckBox)page.Controls.Find("checkBoxSubmit", true).Single()).Checked = true;
+            UserSteps.Run(() =>
+            {
+                AddWeb("gecko", "first", Engine(BrowserTypes.Gecko));
+                AddWeb("chromium", "first", Engine(BrowserTypes.Chromium));
+            }, h =>
+            {
+                foreach (string item in new[] { "gecko", "chromium" })
+                {
+                    int homes = m_Site.Count("/first 200") + 1;
+                    IConnectionDocument tab = UserSteps.Open(h, item);
+                    Func<string, ToolStripItem> button = name => UserSteps.TabItem(tab, name);
+                    Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "first" && m_Site.Count("/first 200") == homes), item);
 
-            var read = (HttpConnectionProperties)SerializerFunctions.GetObjectFromXmlString(typeof(HttpConnectionProperties),
-                SerializerFunctions.GetXmlStringForObject(typeof(HttpConnectionProperties), page.Properties));
-            Assert.Equal(BrowserTypes.Chromium, read.BrowserType);
-            Assert.Equal(HttpAuthTypes.FormBased, read.AuthType);
-            Assert.True(read.AutoSubmit);
-            Assert.Equal("user|%Username%", string.Join(";", read.Arguments.Select(r => r.FieldId + "|" + r.FieldContent)));
+                    // Return in the address box goes to the address typed.
+                    h.Run(() =>
+                    {
+                        var address = (ToolStripTextBox)button("txtHttpUrl");
+                        address.Text = m_Site.Address + "second";
+                        typeof(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(address.TextBox, new object[] { new KeyEventArgs(Keys.Return) });
+                    });
+                    Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "second" && button("btnHttpBack").Enabled && !button("btnHttpForward").Enabled), item + " address box");
+                    h.Run(() => button("btnHttpBack").PerformClick());
+                    Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "first" && button("btnHttpForward").Enabled), item + " back");
+                    h.Run(() => button("btnHttpForward").PerformClick());
+                    Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "second"), item + " forward");
+                    h.Run(() => button("btnHttpHome").PerformClick());
+                    Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "first" && m_Site.Count("/first 200") == homes + 1), item + " home");
+                    h.Run(() => button("btnHttpRefresh").PerformClick());
+                    Assert.True(h.WaitUntil(() => m_Site.Count("/first 200") == homes + 2), item + " refresh");
+                }
+            });
         }
 
         [Fact]
-        public void ComponentCheckReportsEachEngine()
+        public void AcquireFields_ParseFillsTheGridWithThePagesFields_CaptureAssignsTheFocusedOne()
         {
-            GeckoFxHelper.Start();
-            List<ComponentCheckData> check = new PlugInHttp.PlugInHttp().ExecuteCheck();
-            // Mono has no Internet Explorer and no Visual C++ runtime (Chromium offers its download);
-            // the Gecko runtime has been started.
-            Assert.Equal("Error Error OK", string.Join(" ", check.Select(c => c.Result)));
-            Assert.True(check[1].ShowFixButton);
+            Guid itemId = Guid.Empty;
+            UserSteps.Run(() => itemId = AddWeb("web", "login", Engine(BrowserTypes.Gecko)), h =>
+            {
+                IConnectionDocument tab = UserSteps.Open(h, "web");
+                Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "login"));
+
+                AquireHtmlFields dialog = UserSteps.Dialog<AquireHtmlFields>(h, () => UserSteps.TabItem(tab, "btnAquireFields").PerformClick());
+                h.Run(() =>
+                {
+                    AssignedHtmlFields fields = dialog.Controls.OfType<AssignedHtmlFields>().Single();
+                    DataGridView grid = fields.DataGrid;
+                    UserSteps.Find<Button>(dialog, "buttonParse").PerformClick();
+                    Assert.Equal(new[] { "username|%Username%|Input", "password|%Password%|Input", "submit||Button" },
+                        grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells["FieldId"].Value + "|" + r.Cells["FieldContent"].Value + "|" + r.Cells["FieldType"].Value));
+
+                    // The capture button of a new row takes the page's focused field.
+                    fields.AddRow();
+                    typeof(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { new DataGridViewCellEventArgs(1, 3) });
+                    Assert.Equal("username|%Username%", grid.Rows[3].Cells["FieldId"].Value + "|" + grid.Rows[3].Cells["FieldContent"].Value);
+                    UserSteps.Find<Button>(dialog, "buttonOk").PerformClick();
+                });
+                Assert.Equal("username password submit username", string.Join(" ",
+                    UserSteps.FromFile<HttpConnectionProperties>(h, itemId, NodeRolePropertyIds.HTTP_General).Arguments.Select(r => r.FieldId)));
+            });
         }
 
         [Fact]
-        public void GlobalHttpSettingsAreEditedSavedAndReadBack()
+        public void PropertiesDialog_EditsTheHttpPage_ParsesTheCurrentPage_AndSavesToTheDataFile()
         {
-            var control = new HttpSettingsControl { Properties = new HttpSettings() };
-            var combo = (ComboBox)control.Controls.Find("comboBoxExBrowser", true).Single();
-            combo.SelectedIndex = 2;
-            ((CheckBox)control.Controls.Find("checkBoxEnableHighDPI", true).Single()).Checked = false;
-            HttpConfigDataAccessor.HttpSettings = (HttpSettings)control.Properties;
+            Guid itemId = Guid.Empty;
+            UserSteps.Run(() => itemId = AddWeb("web", "login", new HttpConnectionProperties()), h =>
+            {
+                CustomPropertiesDialog dialog = UserSteps.Properties(h, "web");
+                DataGridView grid = null;
+                h.Run(() =>
+                {
+                    Control page = UserSteps.Page(dialog, NodeRolePropertyIds.HTTP_General);
+                    UserSteps.Find<CheckBox>(page, "checkBoxStandardBrowser").Checked = false;
+                    UserSteps.Find<ComboBox>(page, "comboBoxExBrowser").SelectedIndex = 1;
+                    UserSteps.Find<ComboBox>(page, "comboBoxExAuthentication").SelectedIndex = 1;
+                    UserSteps.Find<CheckBox>(page, "checkBoxSubmit").Checked = true;
+                    grid = ((AssignedHtmlFields)page.Controls.Find("AssignedHtmlFields", true).Single()).DataGrid;
+                    // "Parse document" saves the page and loads the item's page with the engine chosen.
+                    UserSteps.Find<Button>(page, "buttonParseDoc").PerformClick();
+                });
+                Assert.True(h.WaitUntil(() => grid.Rows.Count == 3), "parse");
+                Assert.Equal(new[] { "username", "password", "submit" }, h.Run(() => grid.Rows.Cast<DataGridViewRow>().Select(r => (string)r.Cells["FieldId"].Value).ToList()));
+                UserSteps.Ok(h, dialog);
 
-            HttpSettings read = HttpConfigDataAccessor.HttpSettings;
-            Assert.Equal(BrowserTypes.Chromium, read.StandardBrowser);
-            Assert.False(read.EnableHighDPIChromium);
-            Assert.True(read.SupressJavaScriptMessages);
+                HttpConnectionProperties stored = UserSteps.FromFile<HttpConnectionProperties>(h, itemId, NodeRolePropertyIds.HTTP_General);
+                Assert.False(stored.UseStandardBrowser);
+                Assert.Equal(BrowserTypes.Gecko, stored.BrowserType);
+                Assert.Equal(HttpAuthTypes.FormBased, stored.AuthType);
+                Assert.True(stored.AutoSubmit);
+                Assert.Equal("username|%Username% password|%Password% submit|", string.Join(" ", stored.Arguments.Select(r => r.FieldId + "|" + r.FieldContent)));
+            });
+        }
+
+        [Fact]
+        public void GlobalHttpSettings_AreSavedFromTheSettingsDialog_AndTheComponentsCheckReportsEachEngine()
+        {
+            UserSteps.Run(() => AddWeb("gecko", "first", Engine(BrowserTypes.Gecko)), h =>
+            {
+                CustomPropertiesDialog dialog = UserSteps.Dialog<CustomPropertiesDialog>(h, () => UserSteps.Click(h.Form, "buttonItemSettings"));
+                h.Run(() =>
+                {
+                    Control page = UserSteps.Page(dialog, NodeRolePropertyIds.UserSettings_Http);
+                    UserSteps.Find<ComboBox>(page, "comboBoxExBrowser").SelectedIndex = 2;
+                    UserSteps.Find<CheckBox>(page, "checkBoxEnableHighDPI").Checked = false;
+                });
+                UserSteps.Ok(h, dialog);
+                HttpSettings stored = UserSteps.FromFile<HttpSettings>(h, ConfigDataAccessor.SettingsId, NodeRolePropertyIds.UserSettings_Http);
+                Assert.Equal(BrowserTypes.Chromium, stored.StandardBrowser);
+                Assert.False(stored.EnableHighDPIChromium);
+                Assert.Equal(BrowserTypes.Chromium, HttpConfigDataAccessor.HttpSettings.StandardBrowser);
+
+                // Mono has no Internet Explorer and no Visual C++ runtime (Chromium offers its
+                // download); the Gecko runtime runs once a Gecko page was opened.
+                IConnectionDocument tab = UserSteps.Open(h, "gecko");
+                Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "first"));
+                h.Run(() => UserSteps.Click(h.Form, "buttonItemComponentsCheck"));
+                List<ComponentCheckData> check = h.Run(() => MainFormHarness.Controls(h.Form).OfType<ComponentsCheckControl>().Single().Results
+                    .Where(cp => cp.Category.Contains("Internet Explorer") || cp.Category.Contains("Chromium") || cp.Category.Contains("Gecko")).ToList());
+                Assert.Equal("Error Error OK", string.Join(" ", check.Select(cp => cp.Result)));
+                Assert.True(check[1].ShowFixButton);
+            });
         }
     }
 }

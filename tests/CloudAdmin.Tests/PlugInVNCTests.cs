@@ -5,17 +5,23 @@ using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
+using System.Windows.Forms;
+using CloudAdminAPI.BaseIds;
 using CloudAdminAPI.DataObjects;
+using CloudAdminCommon.Access;
+using CloudAdminCommon.DataObjects;
 using CloudAdminCommon.DataObjects;
 using CloudAdminCommon.Interfaces;
+using CloudAdminUI.Dialogs;
+using DevComponents.AdvTree;
+using DevComponents.DotNetBar.Controls;
 using PlugInVNC.Controls;
 using PlugInVNC.DataObjects;
-using prileno.vSIT2;
 using Xunit;
 
 namespace CloudAdmin.Tests
 {
-    /// <summary>The VNC plug-in's viewer against Debian's TigerVNC server on 127.0.0.1.</summary>
+    /// <summary>Issue 11: the VNC plug-in from the running main window, against Debian's TigerVNC server on 127.0.0.1.</summary>
     [Collection("DataAccessor")]
     public class PlugInVNCTests
     {
@@ -25,7 +31,7 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
-        public void OpenItem_ViewerLogsOnWithTheStoredPassword_AndDisconnectEndsIt()
+        public void PropertiesWithProxyCredentialsAreSaved_AndOpeningTheItemStartsTheViewerForItsHostAndPort()
         {
             TcpListener free = new TcpListener(IPAddress.Loopback, 0);
             free.Start();
@@ -39,32 +45,64 @@ namespace CloudAdmin.Tests
             string log = string.Empty;
             server.ErrorDataReceived += (s, e) => { lock (dir) log += e.Data + "\n"; };
             server.BeginErrorReadLine();
+            Guid itemId = Guid.Empty, proxyCredential = Guid.Empty;
             try
             {
-                Thread.Sleep(1000);
-                var connection = new ConnectionParameter { ConnectionProperties = new ConnectionProperties { Destination = "127.0.0.1" }, Protocol = ConnectionProtocols.VNC };
-                connection.Properties.Add(new VNCConnectionProperties { Port = port.ToString(), Encoding = VNCEncodingTypes.ZRLE });
-                var credentials = new CredentialsParameter { CredentialsProperties = new CredentialsProperties { Password = vSecureIT2.SetClearTextPassword("secret12") } };
+                UserSteps.Run(() =>
+                {
+                    itemId = UserSteps.AddConnection("vnc", new ConnectionProperties { Protocol = ConnectionProtocols.VNC, Destination = "127.0.0.1" }, PlugInVNC.PlugInVNC.NodeRole_VNC);
+                    UserSteps.AssignCredential(itemId, "vncuser", "secret12");
+                    proxyCredential = SyncTestEnvironment.AddCredential("proxyuser", "proxypw");
+                }, h =>
+                {
+                    CustomPropertiesDialog dialog = UserSteps.Properties(h, "vnc");
+                    h.Run(() =>
+                    {
+                        Control page = UserSteps.Page(dialog, PlugInVNC.PlugInVNC.Properties_VNC_Connection);
+                        UserSteps.Find<MaskedTextBox>(page, "textBoxPort").Text = port.ToString();
+                        UserSteps.Find<ComboBoxEx>(page, "comboBoxExEncoding").SelectedIndex = (int)VNCEncodingTypes.ZRLE;
+                        UserSteps.Find<ComboBoxEx>(page, "comboBoxExProxyType").SelectedIndex = (int)VNCProxyTypes.Socks5;
+                        UserSteps.Find<TextBox>(page, "textBoxProxyIp").Text = "127.0.0.2";
+                        UserSteps.Find<MaskedTextBox>(page, "textBoxProxyPort").Text = "1080";
+                        // the proxy credential chosen from the credentials tree
+                        ComboTree credentials = UserSteps.Find<ComboTree>(page, "comboTreeCredentials");
+                        credentials.SelectedNode = All(credentials.Nodes).Single(cp => cp.Text == "proxyuser");
+                    });
+                    UserSteps.Ok(h, dialog);
+                    VNCConnectionProperties stored = UserSteps.FromFile<VNCConnectionProperties>(h, itemId, PlugInVNC.PlugInVNC.Properties_VNC_Connection);
+                    Assert.Equal(port + " ZRLE Socks5 127.0.0.2 1080 " + proxyCredential,
+                        string.Join(" ", stored.Port, stored.Encoding, stored.ProxyType, stored.ProxyIP, stored.ProxyPort, stored.ProxyCredentialsId));
 
-                IClientControl viewer = new PlugInVNC.PlugInVNC().GetClientControl(ConnectionProtocols.VNC);
-                Assert.True(viewer.Connect(connection, credentials));
-                Process process = ((VncClientControl)viewer).ExternalProcess;
-                for (int i = 0; i < 100 && !log.Contains("Server default pixel format"); i++)
-                    Thread.Sleep(100);
-                string[] args = File.ReadAllText("/proc/" + process.Id + "/cmdline").TrimEnd('\0').Split('\0');
-                Assert.Equal(new[] { "-Shared=1", "-ReconnectOnError=0", "-AutoSelect=0", "-PreferredEncoding", "ZRLE", "-PasswordFile" }, args.Skip(1).Take(6));
-                Assert.Equal("127.0.0.1::" + port, args.Last());
-                Assert.Contains("Server default pixel format", log);
-                Assert.DoesNotContain("Authentication failure", log);
+                    IConnectionDocument tab = UserSteps.Open(h, "vnc");
+                    Process viewer = ((VncClientControl)tab.ClientControl).ExternalProcess;
+                    for (int i = 0; i < 100 && !log.Contains("Server default pixel format"); i++)
+                        Thread.Sleep(100);
+                    string[] args = File.ReadAllText("/proc/" + viewer.Id + "/cmdline").TrimEnd('\0').Split('\0');
+                    Assert.Equal(new[] { "-Shared=1", "-ReconnectOnError=0", "-AutoSelect=0", "-PreferredEncoding", "ZRLE", "-PasswordFile" }, args.Skip(1).Take(6));
+                    Assert.Equal("127.0.0.1::" + port, args.Last());
+                    // the viewer logged on with the stored password
+                    Assert.Contains("Server default pixel format", log);
+                    Assert.DoesNotContain("Authentication failure", log);
 
-                viewer.Disconnect();
-                Assert.True(process.WaitForExit(5000));
-                Assert.False(File.Exists(args[7]));
+                    h.Run(() => tab.CloseDocument());
+                    Assert.True(viewer.WaitForExit(5000));
+                    Assert.False(File.Exists(args[7]));
+                });
             }
             finally
             {
                 server.Kill();
                 Directory.Delete(dir, true);
+            }
+        }
+
+        static System.Collections.Generic.IEnumerable<Node> All(NodeCollection nodes)
+        {
+            foreach (Node node in nodes)
+            {
+                yield return node;
+                foreach (Node child in All(node.Nodes))
+                    yield return child;
             }
         }
     }

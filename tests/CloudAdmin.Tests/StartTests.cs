@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Resources;
 using System.Text;
 using System.Windows.Forms;
 using CloudAdminAPI.Access;
@@ -13,24 +14,39 @@ using CloudAdminCommon.Config;
 using CloudAdminCommon.DataObjects;
 using CloudAdminCommon.Helper;
 using CloudAdminCommon.User;
+using CloudAdminConsole;
+using CloudAdminUI.Dialogs;
 using CommonHelper.Helper;
 using CommonHelper.License;
+using DevComponents.DotNetBar.Controls;
 using Xunit;
 
 namespace CloudAdmin.Tests
 {
-    /// <summary>The start's jobs without a window: command line, environment choice, silent login, licence, exports.</summary>
+    /// <summary>
+    /// The start (issue 5): Program.Main run in this process as a new start, its dialogs answered
+    /// as a user does; then the command line, environment, licence and export rules it rests on.
+    /// </summary>
     [Collection("DataAccessor")]
     public class StartTests : IDisposable
     {
         readonly string m_Dir = Path.Combine(Path.GetTempPath(), "StartTests-" + Guid.NewGuid());
+        readonly string m_Profile;
 
         public StartTests()
         {
             Directory.CreateDirectory(m_Dir);
-            ProfileAccessor.ProfileFilePath = Path.Combine(m_Dir, "Profile.xml");
-            DataAccessor.OfflineFile = Path.Combine(m_Dir, "offline.xml");
+            m_Profile = PathOf("Profile.xml");
+            // what a new process starts with: no environment chosen for this start, no silent login
+            ProfileAccessor.ProfileFilePath = PathOf("reset.xml");
+            ProfileAccessor.Profile.CurrentEnvironment = string.Empty;
+            ProfileAccessor.SaveProfile();
+            File.Delete(PathOf("reset.xml"));
+            ProfileAccessor.ProfileFilePath = m_Profile;
+            DataAccessor.StartEnvironment = string.Empty;
+            DataAccessor.OfflineFile = PathOf("offline.xml");
             DataAccessor.Offline = false;
+            CloudAdminConsole.Helper.EnvironmentLogin._LoginSilent = false;
             MessagesAccessor.Messages = new MessageHandler();
         }
 
@@ -38,6 +54,8 @@ namespace CloudAdmin.Tests
         {
             ConfigDataAccessor.RunInSilentMode = false;
             ConfigDataAccessor.SilentModeOutputFile = null;
+            DataAccessor.Offline = false;
+            CloudAdminConsole.Helper.EnvironmentLogin._LoginSilent = false;
             Directory.Delete(m_Dir, true);
         }
 
@@ -60,46 +78,151 @@ namespace CloudAdmin.Tests
             return item.ItemId;
         }
 
+        /// <summary>A text of the console's resources.</summary>
+        static string ConsoleText(string name)
+        {
+            return new ResourceManager("CloudAdminConsole.Properties.Resources", typeof(MainForm).Assembly).GetString(name);
+        }
+
+        /// <summary>Answers the dialog showing <paramref name="text"/> (as title or in a control) by pressing the button.</summary>
+        static Func<Form, Action> Press(string button, string text)
+        {
+            return form =>
+            {
+                List<Control> controls = MainFormHarness.Controls(form).ToList();
+                Button answer = controls.OfType<Button>().FirstOrDefault(cp => cp.Text == button && cp.Visible);
+                if (answer == null || (form.Text != text && !controls.Any(cp => cp.Text == text)))
+                    return null;
+                return answer.PerformClick;
+            };
+        }
+
+        static Func<Form, Action> Answer<TForm>(Action<TForm> answer) where TForm : Form
+        {
+            return form => form is TForm ? () => answer((TForm)form) : (Action)null;
+        }
+
+        /// <summary>The login dialog: the environment it names is noted, then Cancel ends the start.</summary>
+        static Func<Form, Action> CancelLogin(List<string> environments)
+        {
+            return Answer<LoginDialog>(form =>
+            {
+                environments.Add(MainFormHarness.Controls(form).OfType<Label>().SkipWhile(cp => cp.Text != CloudAdminUI.Properties.Resources.Login_Environment).ElementAt(1).Text);
+                form.CancelButton.PerformClick();
+            });
+        }
+
         [Fact]
-        public void CommandLineTakesKnownSwitchesAndRefusesUnknownOnesAndBadValues()
+        public void ANewUserCreatesAFileEnvironmentLogsOnAndIsOfferedTheLicenceImportWhoseCancelEndsTheProgram()
+        {
+            int exitCode = MainFormHarness.StartProgram(new[] { "/profilefile:" + m_Profile },
+                Press("OK", CloudAdminUI.Properties.Resources.Information),
+                // Add > File in the list's context menu
+                Answer<EnvironmentManager>(form => MainFormHarness.Controls(form).Select(cp => cp.ContextMenuStrip).First(cp => cp != null).Items
+                    .OfType<ToolStripMenuItem>().SelectMany(cp => cp.DropDownItems.OfType<ToolStripItem>()).Single(cp => cp.Name == "fileToolStripMenuItem").PerformClick()),
+                Answer<FileEnvironmentWizard>(form =>
+                {
+                    TextBoxX[] fields = MainFormHarness.Controls(form).OfType<TextBoxX>().ToArray();
+                    fields[0].Text = "Mine";
+                    fields[1].Text = PathOf("mine.xml");
+                    form.AcceptButton.PerformClick();
+                }),
+                Answer<LoginDialog>(form => form.AcceptButton.PerformClick()),
+                Press("OK", ConsoleText("ErrorValidatingLicense")),
+                Press("OK", ConsoleText("LicenseNotValidTitle")),
+                Press("Cancel", "Open"));
+
+            Assert.Equal(0, exitCode);
+            Assert.True(File.Exists(PathOf("mine.xml")));
+            ProfileAccessor.ResetProfile();
+            Assert.Equal("Mine", ProfileAccessor.Profile.CurrentEnvironment);
+            Assert.Equal(Environment.UserName, CloudAdminAPI.User.vCCUser.GetUserIdentity().Name);
+        }
+
+        [Fact]
+        public void InstanceAndSettingsFileSwitchesPickTheEnvironmentAndAnUnknownSwitchEndsTheStartBeforeAnything()
+        {
+            Assert.Equal(0, MainFormHarness.StartProgram(new[] { "/profilefile:" + m_Profile, "/settingsfile:" + PathOf("c.xml"), "/nosuchswitch" }));
+            Assert.False(File.Exists(PathOf("c.xml")));
+            Assert.False(File.Exists(m_Profile));
+
+            EnvironmentAccessor.AddEnvironment(new EnvironmentData { EnvironmentName = "A", EnvironmentType = EnvironmentTypes.File, ConnectionString = PathOf("a.xml") });
+            EnvironmentAccessor.AddEnvironment(new EnvironmentData { EnvironmentName = "B", EnvironmentType = EnvironmentTypes.File, ConnectionString = PathOf("b.xml") });
+            ProfileAccessor.Profile.CurrentEnvironment = "A";
+            ProfileAccessor.SaveProfile();
+            List<string> shown = new List<string>();
+            Assert.Equal(0, MainFormHarness.StartProgram(new[] { "/profilefile:" + m_Profile, "/instance:B" }, CancelLogin(shown)));
+            Assert.Equal(0, MainFormHarness.StartProgram(new[] { "/profilefile:" + m_Profile, "/settingsfile:" + PathOf("c.xml") }, CancelLogin(shown)));
+
+            Assert.Equal(new[] { "B", "c" }, shown);
+            Assert.True(File.Exists(PathOf("b.xml")) && File.Exists(PathOf("c.xml")));
+            Assert.False(File.Exists(PathOf("a.xml")));
+        }
+
+        [Fact]
+        public void SilentLoginEndsWithMinus10ForAnEnvironmentThatCannotBeOpenedAndMinus31AtTheLicenceWithoutADialog()
+        {
+            string[] login = { "/profilefile:" + m_Profile, "/loginsubmit", "/loginmethod:1", "/loginusername:anna", "/loginpassword:pw1" };
+            // a file stands where the data file's folder should be made
+            File.WriteAllText(PathOf("blocker"), string.Empty);
+            Assert.Equal(-10, MainFormHarness.StartProgram(login.Concat(new[] { "/settingsfile:" + Path.Combine(PathOf("blocker"), "env.xml") }).ToArray()));
+
+            // an environment with the program's own user anna
+            OpenFileEnvironment(PathOf("env.xml"));
+            prileno.vSIT2.vSecureIT2.InitializeWithUserPwd("anna", "pw1");
+            InternalSettings settings = ConfigDataAccessor.InternalSettings;
+            settings.UPConfig = Convert.ToBase64String(prileno.vSIT2.vSecureIT2.SetClearTextPassword("anna"));
+            ConfigDataAccessor.InternalSettings = settings;
+            Assert.Equal(-31, MainFormHarness.StartProgram(login.Concat(new[] { "/settingsfile:" + PathOf("env.xml") }).ToArray()));
+            Assert.Equal("anna", CloudAdminAPI.User.vCCUser.GetUserIdentity().FullName);
+        }
+
+        [Fact]
+        public void WithTheDatabaseServerStoppedTheStartOffersToWorkOfflineOnTheOfflineCopy()
+        {
+            // the offline copy of the last session
+            OpenFileEnvironment(DataAccessor.OfflineFile);
+            Guid srv1 = Add("srv1", DataAccessor.GetRootItem(NodeTypeIds.FolderConnections).ItemId, NodeTypeIds.Connection);
+            // a database environment whose server does not answer (nothing listens on port 1), logged on to with the Windows account
+            EnvironmentAccessor.AddEnvironment(new EnvironmentData { EnvironmentName = "Central", EnvironmentType = EnvironmentTypes.Database, ConnectionString = "Server=127.0.0.1;Port=1;Database=cloudadmin_none;User ID=cloudadmin;Password=cloudadmin" });
+            ProfileAccessor.Profile.CurrentEnvironment = "Central";
+            ProfileAccessor.Profile.PassThroughLogin = true;
+            ProfileAccessor.SaveProfile();
+
+            Assert.Equal(0, MainFormHarness.StartProgram(new[] { "/profilefile:" + m_Profile },
+                Press("Yes", ConsoleText("OfflineStart_ContinueOfflineExitTitle")),
+                Press("OK", ConsoleText("ErrorValidatingLicense")),
+                Press("OK", ConsoleText("LicenseNotValidTitle")),
+                Press("Cancel", "Open")));
+
+            Assert.True(DataAccessor.Offline);
+            Assert.Equal("Central", EnvironmentAccessor.CurrentEnvironment.EnvironmentName);
+            Assert.Equal("srv1", DataAccessor.BaseItemGet(srv1).Text);
+        }
+
+        [Fact]
+        public void CommandLineRefusesASwitchWithoutItsSlashOrValueOrWithAValueThatDoesNotFit()
         {
             Guid id = Guid.NewGuid();
             CmdLineArguments args = new CmdLineArguments();
-            Assert.True(args.ReadArguments(new[] { "/instance:Test Env", @"/settingsfile:C:\data\env.xml", "/LoginSubmit", "/exportid:" + id, "/exportstartdate:2024-05-31" }));
-            Assert.Equal("Test Env", args.StartInstance);
-            Assert.Equal(@"C:\data\env.xml", args.SettingsFile);
+            Assert.True(args.ReadArguments(new[] { "/LoginSubmit", "/exportid:" + id, "/exportstartdate:2024-05-31" }));
             Assert.True(args.LoginSubmit);
             Assert.Equal(id, args.ExportId);
             Assert.Equal(new DateTime(2024, 5, 31), args.ExportStartDate);
             Assert.Equal(DateTime.MaxValue, args.ExportEndDate);
 
-            Assert.False(new CmdLineArguments().ReadArguments(new[] { "/resetlayout", "/nosuchswitch" }));
             Assert.False(new CmdLineArguments().ReadArguments(new[] { "instance:Test" }));
             Assert.False(new CmdLineArguments().ReadArguments(new[] { "/exportid:not-a-guid" }));
             Assert.False(new CmdLineArguments().ReadArguments(new[] { "/instance" }));
         }
 
         [Fact]
-        public void InstanceAndSettingsFileSwitchesPickTheEnvironmentUntilOneIsChosenInTheProfile()
+        public void AnEnvironmentNamedForThisStartHoldsUntilOneIsChosenInTheProfile()
         {
             Assert.True(EnvironmentAccessor.AddEnvironment(new EnvironmentData { EnvironmentName = "A", EnvironmentType = EnvironmentTypes.File, ConnectionString = PathOf("a.xml") }));
-            Assert.True(EnvironmentAccessor.AddEnvironment(new EnvironmentData { EnvironmentName = "B", EnvironmentType = EnvironmentTypes.File, ConnectionString = PathOf("b.xml") }));
-            Assert.False(EnvironmentAccessor.AddEnvironment(new EnvironmentData { EnvironmentName = "B" }));
-            ProfileAccessor.Profile.CurrentEnvironment = "A";
-            ProfileAccessor.SaveProfile();
-            Assert.Equal(PathOf("a.xml"), DataAccessor.EnvironmentFile);
-
-            // a new start reads the profile again
-            ProfileAccessor.ResetProfile();
-            Assert.Equal("A", EnvironmentAccessor.CurrentEnvironment.EnvironmentName);
-
-            DataAccessor.StartEnvironment = "B";
-            Assert.Equal("B", EnvironmentAccessor.CurrentEnvironment.EnvironmentName);
-            Assert.Equal(PathOf("b.xml"), DataAccessor.EnvironmentFile);
-
+            Assert.False(EnvironmentAccessor.AddEnvironment(new EnvironmentData { EnvironmentName = "A" }));
             EnvironmentAccessor.StartCustomEnvironment(PathOf("c.xml"), EnvironmentTypes.File, "CustomPwd");
             Assert.Equal(EnvironmentProtectionTypes.CustomPwd, EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection);
-            Assert.Equal(PathOf("c.xml"), DataAccessor.EnvironmentFile);
 
             // saving the profile for another reason keeps this start's environment
             ProfileAccessor.Profile.OfflineExit = false;
@@ -113,22 +236,6 @@ namespace CloudAdmin.Tests
 
             EnvironmentAccessor.StartCustomEnvironment("Server=db;Database=x", "Central", EnvironmentTypes.Custom);
             Assert.Null(DataAccessor.EnvironmentFile);
-        }
-
-        [Fact]
-        public void SilentLoginFailsToOpenAnEnvironmentThatCannotBeOpenedAndStopsAtTheLicenceOfOneThatCan()
-        {
-            // -10: the data file's folder cannot be made (a file stands in its way)
-            File.WriteAllText(PathOf("blocker"), string.Empty);
-            EnvironmentAccessor.StartCustomEnvironment(Path.Combine(PathOf("blocker"), "env.xml"), EnvironmentTypes.File, string.Empty);
-            Assert.False(DataAccessor.Initialize(string.Empty));
-
-            // -31: the login succeeds, the licence check fails without a dialog
-            OpenFileEnvironment(PathOf("env.xml"));
-            UserLogin.SilentLogin = true;
-            Assert.Equal(DialogResult.OK, UserLogin.Login(null, EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection, null, null, false, 0, null, null, UserLogin.GetDomainList(), false));
-            Assert.Equal(Environment.UserName, CloudAdminAPI.User.vCCUser.GetUserIdentity().Name);
-            Assert.Throws<LicenseException>(() => ConfigDataAccessor.License);
         }
 
         [Fact]

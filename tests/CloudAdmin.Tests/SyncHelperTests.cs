@@ -5,6 +5,8 @@ using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
+using System.Reflection;
+using System.Windows.Forms;
 using CloudAdminAPI.Access;
 using CloudAdminAPI.BaseIds;
 using CloudAdminAPI.DataObjects;
@@ -12,7 +14,11 @@ using CloudAdminAPI.Interfaces;
 using CloudAdminCommon.Access;
 using CloudAdminCommon.DataObjects;
 using CloudAdminCommon.Helper;
+using CloudAdminUI.Dialogs;
 using CommonHelper.Helper;
+using CommonHelper.License;
+using DevComponents.AdvTree;
+using PlugInSync.Controls;
 using PlugInSync.DataObjects;
 using Xunit;
 
@@ -83,15 +89,158 @@ namespace CloudAdmin.Tests
         }
     }
 
-    /// <summary>Issue 12: folders synced from a CSV file and from Active Directory, through the plug-in's silent sync.</summary>
+    /// <summary>
+    /// The user's steps in the running program (MainFormHarness) that the sync tests share: a folder's
+    /// properties dialog opened from the navigation tree, one of its pages, the page's sync button,
+    /// and the command line's sync as Program.Main runs it once the licence is checked.
+    /// </summary>
+    internal static class ProgramUi
+    {
+        /// <summary>A folder under the root of that type with the role whose pages it shows (credential folders show all).</summary>
+        public static Guid AddFolder(Guid rootTypeId, string name, Guid roleId)
+        {
+            Guid folder = SyncTestEnvironment.AddItem(name, DataAccessor.GetRootItem(rootTypeId).ItemId, rootTypeId);
+            if (roleId != Guid.Empty)
+                DataAccessor.BaseItemRolesAdd(folder, roleId);
+            return folder;
+        }
+
+        public static Node Find(NodeCollection nodes, Guid itemId)
+        {
+            foreach (Node node in nodes)
+            {
+                if (node.Tag is Guid && (Guid)node.Tag == itemId)
+                    return node;
+                Node found = Find(node.Nodes, itemId);
+                if (found != null)
+                    return found;
+            }
+            return null;
+        }
+
+        /// <summary>Runs a menu item as a click on it does.</summary>
+        public static void Click(DevComponents.DotNetBar.BaseItem item)
+        {
+            typeof(DevComponents.DotNetBar.BaseItem).GetMethod("OnItemClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(item, null);
+        }
+
+        public static T Field<T>(object owner, string name)
+        {
+            for (Type type = owner.GetType(); type != null; type = type.BaseType)
+            {
+                FieldInfo field = type.GetField(name, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public);
+                if (field != null)
+                    return (T)field.GetValue(owner);
+            }
+            throw new MissingFieldException(owner.GetType().Name, name);
+        }
+
+        /// <summary>Selects the item in the navigation tree and chooses Properties in its context menu; the dialog stays open for the test.</summary>
+        public static CustomPropertiesDialog OpenProperties(MainFormHarness h, Guid itemId)
+        {
+            h.Run(() =>
+            {
+                h.Form.NavigationTree.SelectedNode = Find(h.Form.NavigationTree.Nodes, itemId);
+                h.Form.BeginInvoke((Action)(() => Click(Field<DevComponents.DotNetBar.BaseItem>(h.Form, "buttonItemContextProperties"))));
+            });
+            CustomPropertiesDialog dialog = null;
+            Assert.True(h.WaitUntil(() => (dialog = Application.OpenForms.OfType<CustomPropertiesDialog>().FirstOrDefault(cp => cp.Visible)) != null), "no properties dialog");
+            return dialog;
+        }
+
+        /// <summary>Shows the dialog's page of that properties id, as a click on it in the dialog's tree does.</summary>
+        public static T ShowPage<T>(MainFormHarness h, CustomPropertiesDialog dialog, Guid propertiesId) where T : Control
+        {
+            return h.Run(() =>
+            {
+                AdvTree tree = Field<AdvTree>(dialog, "advTree1");
+                tree.SelectedNode = tree.Nodes.Cast<Node>().SelectMany(cp => cp.Nodes.Cast<Node>()).Single(cp => cp.IsVisible && ((CloudAdminAPI.Interfaces.INodeRoleProperties)cp.Tag).RolePropertiesId == propertiesId);
+                return Field<Control>(dialog, "panelDetailControl").Controls.OfType<T>().Single();
+            });
+        }
+
+        /// <summary>Presses the page's sync button: behind the licence check no licence is valid, so the
+        /// check refuses with a LicenseException (what the code does; a program without a valid licence
+        /// never gets this far). An async handler's exception reaches the UI thread's context.</summary>
+        public static void PressSync(MainFormHarness h, Control page, string button = "buttonXSync")
+        {
+            Exception refused = null;
+            h.Run(() =>
+            {
+                Button sync = MainFormHarness.Controls(page).OfType<Button>().Single(cp => button == null ? cp.Text == CloudAdminResources.Resources.Sync_SynchNow : cp.Name == button);
+                try { sync.PerformClick(); }
+                catch (LicenseException ex) { refused = ex; }
+            });
+            Assert.IsType<LicenseException>(refused ?? Assert.Throws<AggregateException>(() => h.Run(() => { })).InnerExceptions.Single());
+        }
+
+        /// <summary>OK (saves) or Cancel, and waits until the dialog is closed.</summary>
+        public static void Close(MainFormHarness h, CustomPropertiesDialog dialog, bool ok)
+        {
+            h.Run(() => ((Button)dialog.Controls.Find(ok ? "buttonXOK" : "buttonXCancel", true).Single()).PerformClick());
+            Assert.True(h.WaitUntil(() => !dialog.Visible));
+        }
+
+        /// <summary>The command line's sync as Program.Main runs it after the login and licence check:
+        /// silent mode with its output file, then PlugInAccessor.SyncSilent. The exit code and the output.</summary>
+        public static int SyncSilent(MainFormHarness h, Guid folder, string type, Dictionary<string, string> commands, out string output)
+        {
+            string file = Path.Combine(h.Dir, "sync-" + Guid.NewGuid() + ".log");
+            ConfigDataAccessor.RunInSilentMode = true;
+            ConfigDataAccessor.SilentModeOutputFile = file;
+            try
+            {
+                return PlugInAccessor.SyncSilent(folder, type, commands ?? new Dictionary<string, string>());
+            }
+            finally
+            {
+                ConfigDataAccessor.RunInSilentMode = false;
+                ConfigDataAccessor.SilentModeOutputFile = null;
+                output = File.Exists(file) ? File.ReadAllText(file) : string.Empty;
+            }
+        }
+    }
+
+    /// <summary>Issue 12: folders synced from a CSV file and from Active Directory, from their page in the
+    /// running program and from the command line (the plug-in's silent sync).</summary>
     [Collection("DataAccessor")]
     public class SyncHelperTests : IDisposable
     {
-        readonly SyncTestEnvironment m_Env = new SyncTestEnvironment();
+        SyncTestEnvironment m_SilentEnv;
+
+        /// <summary>The command line's environment, for the tests without the main window.</summary>
+        SyncTestEnvironment m_Env => m_SilentEnv ?? (m_SilentEnv = new SyncTestEnvironment());
 
         public void Dispose()
         {
-            m_Env.Dispose();
+            m_SilentEnv?.Dispose();
+        }
+
+        /// <summary>What the page's sync button runs behind the licence check.</summary>
+        static bool PageSync(FolderSyncPage page)
+        {
+            return (bool)typeof(FolderSyncPage).GetMethod("Sync", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(page, null);
+        }
+
+        [Fact]
+        public void CsvSyncFromTheFoldersPageInTheRunningProgramAddsTheRowsAsItems()
+        {
+            Guid folder = Guid.Empty;
+            using (MainFormHarness h = new MainFormHarness(() => folder = ProgramUi.AddFolder(NodeTypeIds.FolderConnections, "CSV", PlugInSync.PlugInSyncHelper.NodeRoleId_FolderSync)))
+            {
+                string csv = Path.Combine(h.Dir, "servers.csv");
+                File.WriteAllLines(csv, new[] { "ConnectionName;ConnectionDestination;FolderName", "srv1;srv1.corp;Site" });
+                CustomPropertiesDialog dialog = ProgramUi.OpenProperties(h, folder);
+                FolderSyncCsv page = ProgramUi.ShowPage<FolderSyncCsv>(h, dialog, NodeRolePropertyIds.Sync_Folder_Csv);
+                h.Run(() => ProgramUi.Field<TextBox>(page, "m_File").Text = csv);
+                ProgramUi.PressSync(h, page, null);
+                Assert.True(h.Run(() => PageSync(page)));
+                ProgramUi.Close(h, dialog, false);
+
+                IBaseItem srv1 = SyncTestEnvironment.Child(SyncTestEnvironment.Child(folder, "Site").ItemId, "srv1");
+                Assert.Equal("srv1.corp", SyncTestEnvironment.GetProperties<ConnectionProperties>(srv1.ItemId, NodeRolePropertyIds.ConnectionProperties).Destination);
+                Assert.Equal(csv, SyncTestEnvironment.GetProperties<CsvProperties>(folder, NodeRolePropertyIds.Sync_Folder_Csv).SourceFile);
+            }
         }
 
         [Theory]
@@ -140,9 +289,11 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
-        public void ActiveDirectorySyncMakesConnectionsOfTheComputersUnderTheOuAndChangesNothingTheSecondTime()
+        public void ActiveDirectorySyncFromTheFoldersPageMakesConnectionsOfTheComputersUnderTheOuAndChangesNothingTheSecondTime()
         {
-            using (Slapd slapd = new Slapd(m_Env.Dir))
+            Guid folder = Guid.Empty;
+            using (MainFormHarness h = new MainFormHarness(() => folder = ProgramUi.AddFolder(NodeTypeIds.FolderConnections, "AD", PlugInSync.PlugInSyncHelper.NodeRoleId_FolderSync)))
+            using (Slapd slapd = new Slapd(h.Dir))
             {
                 slapd.Add(
                     Entry("ou=Servers,dc=corp,dc=local", "objectClass: organizationalUnit", "objectClass: adObject", "ou: Servers", "objectGUID:: AQI="),
@@ -153,16 +304,19 @@ namespace CloudAdmin.Tests
                     Entry("ou=Old,ou=Servers,dc=corp,dc=local", "objectClass: organizationalUnit", "objectClass: adObject", "ou: Old", "objectGUID:: AQQ="),
                     Entry("cn=OLD1,ou=Old,ou=Servers,dc=corp,dc=local", "objectClass: computer", "cn: OLD1", "objectCategory: computer", "objectSid:: AQUY", "dNSHostName: old1.corp.local", "operatingSystem: Windows 10", "userAccountControl: 4096"));
                 CloudAdminCommon.Config.GetDirProvider.Server = "127.0.0.1:" + slapd.Port;
-                ActiveDirectoryProperties props = new ActiveDirectoryProperties { OU = "OU=Servers,DC=corp,DC=local", ExcludeOU = "OU=Old,OU=Servers,DC=corp,DC=local", Protocol = ConnectionProtocols.RDP };
-                Guid folder = SyncTestEnvironment.AddFolder(NodeTypeIds.FolderConnections, "AD", NodeRolePropertyIds.Sync_Folder_ActiveDirectory, props);
-
-                Assert.Equal(1, PlugInAccessor.SyncSilent(folder, "ActiveDirectory", null));
-                Assert.Equal(1, PlugInAccessor.SyncSilent(folder, "ActiveDirectory", null));
+                SyncTestEnvironment.SetProperties(folder, NodeRolePropertyIds.Sync_Folder_ActiveDirectory,
+                    new ActiveDirectoryProperties { OU = "OU=Servers,DC=corp,DC=local", ExcludeOU = "OU=Old,OU=Servers,DC=corp,DC=local", Protocol = ConnectionProtocols.RDP });
+                CustomPropertiesDialog dialog = ProgramUi.OpenProperties(h, folder);
+                FolderSyncActiveDirectory page = ProgramUi.ShowPage<FolderSyncActiveDirectory>(h, dialog, NodeRolePropertyIds.Sync_Folder_ActiveDirectory);
+                ProgramUi.PressSync(h, page, null);
+                Assert.True(h.Run(() => PageSync(page) && PageSync(page)));
+                ProgramUi.Close(h, dialog, false);
 
                 Assert.Equal(new[] { "SRV1", "Web" }, DataAccessor.BaseItemGetChilds(folder).Select(cp => cp.Text).OrderBy(cp => cp));
                 IBaseItem web1 = SyncTestEnvironment.Child(SyncTestEnvironment.Child(folder, "Web").ItemId, "WEB1");
                 Assert.Equal("web1.corp.local", SyncTestEnvironment.GetProperties<ConnectionProperties>(web1.ItemId, NodeRolePropertyIds.ConnectionProperties).Destination);
-                Assert.Contains("Sync of 'AD': 0 new, 0 changed, 0 deleted", m_Env.Output);
+                Assert.True(h.Run(() => ProgramUi.Find(h.Form.NavigationTree.Nodes, web1.ItemId) != null));
+                Assert.Contains(h.Messages, cp => cp.Text == "Sync of 'AD': 0 new, 0 changed, 0 deleted.");
             }
         }
 

@@ -62,7 +62,7 @@ namespace CloudAdminConsole.Helper
                 // The environment manager repeats until Initialize succeeds and no reselect is
                 // pending, and Cancel aborts the whole login. Failures below set reselect to force
                 // a new choice.
-                while (reselect || !DataAccessor.Initialize(""))
+                while (reselect || (!DataAccessor.Initialize("") && !DataAccessor.WrongPwd))
                 {
                     if (new EnvironmentManager(true) { ShowInTaskbar = true, IgnoreActiveEnvironment = true }.ShowDialog() == DialogResult.Cancel)
                     {
@@ -82,7 +82,7 @@ namespace CloudAdminConsole.Helper
                 // Pass-through is used for Local environments only when the profile enables it and
                 // it has not already failed with an enforced password. Central environments with
                 // Windows or SQL Windows protection always try it, even after such a failure.
-                if ((!PassThroughPwdFailed && EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Local && ProfileAccessor.Profile.PassThroughLogin) ||
+                if ((!PassThroughPwdFailed && EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Database && ProfileAccessor.Profile.PassThroughLogin) ||
                     (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Central &&
                     (EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.SQL_WinAuth ||
                     EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.Windows)))
@@ -101,7 +101,7 @@ namespace CloudAdminConsole.Helper
                         // An offline start is offered only for Local environments that have an
                         // offline file. Yes makes the next pass load offline data before
                         // Initialize runs again.
-                        if (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Local &&
+                        if (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Database &&
                             DataAccessor.ExistOfflineFile() &&
                             TaskDialog.Show(new TaskDialogInfo("JALVOTRO-RemoteDesktop 2020", eTaskDialogIcon.Shield, Properties.Resources.OfflineStart_ContinueOfflineExitTitle, Properties.Resources.OfflineStart_ContinueOfflineExitDetails, eTaskDialogButton.YesNo)) == eTaskDialogResult.Yes)
                         {
@@ -236,7 +236,7 @@ namespace CloudAdminConsole.Helper
                             // Local environments need the upgrade dialog to finish with OK.
                             // Central environments run the file upgrade without a dialog, and any
                             // other type skips the upgrade.
-                            if (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Local)
+                            if (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Database)
                             {
                                 DatabaseUpgrade du = new DatabaseUpgrade(EnvironmentAccessor.CurrentEnvironment, fileVersion, currentVersion);
                                 if (du.ShowDialog() == DialogResult.OK) { }
@@ -247,7 +247,7 @@ namespace CloudAdminConsole.Helper
                                     continue;
                                 }
                             }
-                            else if (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Central)
+                            else if (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.File)
                             {
                                 DataAccessor.RunUpgradeForFile(fileVersion);
                             }
@@ -325,7 +325,7 @@ namespace CloudAdminConsole.Helper
             {
                 ptLogin = DataAccessor.StartPassThrough;
             }
-            if ((EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Local && ptLogin) ||
+            if ((EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Database && ptLogin) ||
                 (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Central &&
                     (EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.SQL_WinAuth ||
                     EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.Windows)))

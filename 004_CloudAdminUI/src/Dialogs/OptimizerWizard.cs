@@ -260,6 +260,15 @@ namespace CloudAdminUI.Dialogs
                 }
             }
             #endregion
+
+            if (m_Options.InvalidFavorites)
+            {
+                m_InvalidFavoritesIds = new List<Guid>();
+                backgroundWorkerInvalidFavAnalyse.WorkerReportsProgress = false;
+                backgroundWorkerInvalidFavFix.WorkerReportsProgress = false;
+                BackgroundWorkerInvalidFavAnalyse_DoWork(null, new DoWorkEventArgs(System.Threading.Thread.CurrentThread.CurrentUICulture));
+                BackgroundWorkerInvalidFavFix_DoWork(null, new DoWorkEventArgs(System.Threading.Thread.CurrentThread.CurrentUICulture));
+            }
         }
 
         private void OptimizerWizard_HelpRequested(object sender, HelpEventArgs hlpevent)

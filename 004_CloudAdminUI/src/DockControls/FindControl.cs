@@ -703,11 +703,11 @@ namespace CloudAdminUI.DockControls {
         return;
       }
       //set the data for copy only
-      Clipboard.SetDataObject(
+      Clipboard.SetDataObject(new DataObject(
           new NodesCopyData() {
             NodeIds = new List<Guid>() { myBaseItem.ItemId },
             Copy = true, CopyNodeTypeId = (myBaseItem.NodeTypeId)
-          });
+          }));
     }
     #endregion
 

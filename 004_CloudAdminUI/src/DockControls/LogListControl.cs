@@ -179,11 +179,11 @@ namespace CloudAdminUI.DockControls
         }
     }
 
-    /// <summary>The security log: logons and logoffs with their result.</summary>
+    /// <summary>The security log: logons and logoffs (the entry's details) by user and client.</summary>
     public class SecurityLogControl : LogListControl
     {
         public SecurityLogControl()
-            : base(LogTypes.Security, Properties.Resources.SecurityLog_ColumnAction, Properties.Resources.SecurityLog_ColumnStatus)
+            : base(LogTypes.Security, Properties.Resources.Logs_ColumnItemName, Properties.Resources.SecurityLog_ColumnAction)
         {
         }
     }

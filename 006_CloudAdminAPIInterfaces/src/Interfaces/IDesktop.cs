@@ -23,5 +23,8 @@ namespace CloudAdminAPI.Interfaces
         /// <summary>Rebuilds the child nodes of the item's node.</summary>
         void RefreshNodeChilds(IBaseItem baseItem);
         void OpenPropertiesDialog(IBaseItem baseItem);
+        /// <summary>The layouts of the tool windows and tabs, and of the bars, as the window saves them when it closes.</summary>
+        string GetDockingLayout();
+        string GetDotNetBarLayout();
     }
 }

@@ -478,9 +478,10 @@ namespace CloudAdminCommon.Access
             return m_DataAccessor.SecurityAssignmentsGroupItemRemoveAll(itemId);
         }
 
+        /// <summary>True for members of the administrators group, and for everyone while no security groups are defined.</summary>
         public static bool SecurityIsAdministrator()
         {
-            return AssignedGroups != null && AssignedGroups.Contains(SecurityGroup.AdminGroupId);
+            return SecurityGroupGetAll().Count == 0 || AssignedGroups != null && AssignedGroups.Contains(SecurityGroup.AdminGroupId);
         }
 
         public static bool SecurityItemIsAllowedForIdent(string ident)

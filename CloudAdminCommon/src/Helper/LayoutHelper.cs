@@ -1,3 +1,4 @@
+using CloudAdminAPI.Access;
 using CloudAdminCommon.Access;
 using CloudAdminCommon.DataObjects;
 
@@ -7,15 +8,19 @@ namespace CloudAdminCommon.Helper
     public static class LayoutHelper
     {
         /// <summary>
-        /// Stores the open connections as the ones to restore at the next start, as closing the
-        /// main window does when RestoreSessionsOnStart is set.
+        /// Stores the main window's layouts, and the open connections as the ones to restore at the
+        /// next start when RestoreSessionsOnStart is set, as closing the main window does.
         /// </summary>
         public static void SaveLayoutAndConnectionSettings()
         {
-            if (!ConfigDataAccessor.ConnectionSettings.RestoreSessionsOnStart)
-                return;
             InternalSettings settings = ConfigDataAccessor.InternalSettings;
-            settings.RestoreConnections = ConnectionManagerAccessor.ConnectionManager.GetRestoreConnectionOptions();
+            if (DesktopAccessor.DesktopInterface != null)
+            {
+                settings.DockingLayout = DesktopAccessor.DesktopInterface.GetDockingLayout();
+                settings.DotNetBarLayout = DesktopAccessor.DesktopInterface.GetDotNetBarLayout();
+            }
+            if (ConfigDataAccessor.ConnectionSettings.RestoreSessionsOnStart)
+                settings.RestoreConnections = ConnectionManagerAccessor.ConnectionManager.GetRestoreConnectionOptions();
             ConfigDataAccessor.InternalSettings = settings;
         }
     }

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Text;
+using CloudAdminAPI.Access;
 using CloudAdminAPI.BaseIds;
 using CloudAdminAPI.DataObjects;
 using CloudAdminAPI.Interfaces;
@@ -23,6 +24,8 @@ namespace CloudAdminCommon.Helper
     {
         public static Dictionary<Guid, Guid> m_LinkedItems = new Dictionary<Guid, Guid>();
         private static readonly Dictionary<Guid, Node> m_LinkedNodes = new Dictionary<Guid, Node>();
+        // An item knows its node in the navigation tree; other trees showing it (layouts/views) leave that alone.
+        private static bool m_AssignNodes = true;
 
         /// <summary>Ids of the nodes to open while building (null: only the top level opens).</summary>
         public static List<Guid> ExpandedNodes { get; set; }
@@ -51,6 +54,7 @@ namespace CloudAdminCommon.Helper
         public static void CreateRootNodes(List<IBaseItem> items, AdvTree tree, Node parentNode, int imageSize, bool linked)
         {
             NodeCollection nodes = parentNode == null ? tree.Nodes : parentNode.Nodes;
+            m_AssignNodes = tree == null || DesktopAccessor.DesktopInterface == null || tree == DesktopAccessor.DesktopInterface.NavigationTree;
             foreach (IBaseItem item in items)
             {
                 Node node = CreateNode(item, imageSize, linked, 0);
@@ -58,6 +62,7 @@ namespace CloudAdminCommon.Helper
                     node.Expanded = true;
                 nodes.Add(node);
             }
+            m_AssignNodes = true;
             if (parentNode == null && SelectedNodeId != Guid.Empty)
             {
                 Node selected = TreeHelper.GetNodeById(tree.Nodes, SelectedNodeId);
@@ -181,7 +186,8 @@ namespace CloudAdminCommon.Helper
             else
             {
                 node.Tag = item.ItemId;
-                item.SetAssignedNode(node);
+                if (m_AssignNodes)
+                    item.SetAssignedNode(node);
             }
             SetNodeView(node, item, imageSize);
             if (ExpandedNodes != null && ExpandedNodes.Contains((Guid)node.Tag))

@@ -20,7 +20,18 @@ namespace CloudAdminCommon.Helper
             };
         }
 
+        /// <summary>Also when the form loads, so a size its InitializeComponent sets after this call does not stay.</summary>
         public static void LoadWindowProperties(Form form, WindowProperties properties)
+        {
+            Apply(form, properties);
+            form.Load += (s, e) =>
+            {
+                if (IsOnScreen(properties))
+                    Apply(form, properties);
+            };
+        }
+
+        private static void Apply(Form form, WindowProperties properties)
         {
             form.StartPosition = FormStartPosition.Manual;
             form.Bounds = new Rectangle(properties.Left, properties.Top, properties.Width, properties.Height);

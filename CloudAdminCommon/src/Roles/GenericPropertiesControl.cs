@@ -170,7 +170,7 @@ namespace CloudAdminCommon.Roles
             else if (type == typeof(int))
                 ((NumericUpDown)editor).Value = (int)value;
             else if (type.IsEnum)
-                ((ComboBox)editor).SelectedItem = Enum.GetName(type, value);
+                ((ComboBox)editor).SelectedItem = Array.Find(Enum.GetNames(type), cp => ((ComboBox)editor).Items.Contains(cp) && Enum.Parse(type, cp).Equals(value)); // the listed one of the value's names
             else if (type == typeof(byte[]))
                 editor.Text = prileno.vSIT2.vSecureIT2.GetClearTextPassword((byte[])value);
             else if (type == typeof(Guid))

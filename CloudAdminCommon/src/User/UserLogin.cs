@@ -32,19 +32,27 @@ namespace CloudAdminCommon.User
 
         /// <summary>
         /// Logs on with the account the program runs as; false (with EnforcePwd) when the
-        /// environment needs a password or an internal user.
+        /// environment needs a password or an internal user; false (without EnforcePwd) when the
+        /// environment's data cannot be read, e.g. its database server does not answer.
         /// </summary>
         public static bool InitPassThrough()
         {
             EnvironmentProtectionTypes protection = EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection;
-            EnforcePwd = protection == EnvironmentProtectionTypes.CustomPwd || protection == EnvironmentProtectionTypes.UserPassword
-                || !string.IsNullOrEmpty(ConfigDataAccessor.InternalSettings.UPConfig);
-            if (EnforcePwd)
-                return false;
+            EnforcePwd = protection == EnvironmentProtectionTypes.CustomPwd || protection == EnvironmentProtectionTypes.UserPassword;
+            try
+            {
+                EnforcePwd = EnforcePwd || !string.IsNullOrEmpty(ConfigDataAccessor.InternalSettings.UPConfig);
+                if (EnforcePwd)
+                    return false;
 
-            SetProtectionKey(protection, string.Empty);
-            Establish(new vCCIdentity(true));
-            return true;
+                SetProtectionKey(protection, string.Empty);
+                Establish(new vCCIdentity(true));
+                return true;
+            }
+            catch (Exception)
+            {
+                return false;
+            }
         }
 
         /// <summary>The domains to log on to; without a Windows domain, this computer.</summary>

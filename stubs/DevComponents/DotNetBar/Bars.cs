@@ -50,7 +50,34 @@ namespace DevComponents.DotNetBar
             SuspendLayout();
             BaseItem.ReleaseViews(base.Items);
             BaseItem.FillItems(base.Items, Items, false);
+            // Toolbar buttons show no shortcut; hidden entries let the form's key handling find them.
+            if (!m_MenuBar)
+                foreach (ButtonItem item in Items.OfType<ButtonItem>().Where(i => i.Shortcuts.Count > 0))
+                    base.Items.Add(new ShortcutEntry(item));
             ResumeLayout();
+        }
+
+        /// <summary>Runs its toolbar button when one of the button's shortcuts is pressed in the bar's form.</summary>
+        sealed class ShortcutEntry : ToolStripMenuItem
+        {
+            readonly ButtonItem m_Item;
+
+            public ShortcutEntry(ButtonItem item)
+            {
+                m_Item = item;
+                Visible = false;
+                ShortcutKeys = ShortcutsCollection.ToKeys(item.Shortcuts[0]);
+            }
+
+            protected override bool ProcessCmdKey(ref Message m, Keys keyData)
+            {
+                Bar bar = Owner as Bar;
+                if (bar == null || !bar.Enabled || !m_Item.Visible || !m_Item.Enabled || Control.FromHandle(m.HWnd)?.FindForm() != bar.FindForm()
+                    || !m_Item.Shortcuts.ToList().Exists(s => ShortcutsCollection.ToKeys(s) == keyData))
+                    return false;
+                m_Item.OnItemClick();
+                return true;
+            }
         }
     }
 
@@ -98,10 +125,42 @@ namespace DevComponents.DotNetBar
 
     public class DocumentDockContainer { }
 
-    /// <summary>A docked strip along a side of the form that holds bars.</summary>
+    /// <summary>A docked strip along a side of the form that holds bars: one row for each DockLine, the bars
+    /// of a row side by side from their DockOffset.</summary>
     public class DockSite : Control
     {
         public DocumentDockContainer DocumentDockContainer { get; set; }
+
+        protected override void OnControlAdded(ControlEventArgs e)
+        {
+            if (e.Control is Bar)
+                e.Control.Dock = DockStyle.None;
+            base.OnControlAdded(e);
+        }
+
+        protected override void OnLayout(LayoutEventArgs levent)
+        {
+            if (!Controls.OfType<Bar>().Any())
+            {
+                base.OnLayout(levent);
+                return;
+            }
+            int y = 0;
+            foreach (IGrouping<int, Bar> line in Controls.OfType<Bar>().Where(b => b.Shown).GroupBy(b => b.DockLine).OrderBy(g => g.Key))
+            {
+                int x = 0, height = 0;
+                foreach (Bar bar in line.OrderBy(b => b.DockOffset))
+                {
+                    x = Math.Max(x, bar.DockOffset);
+                    bar.Bounds = new Rectangle(new Point(x, y), bar.GetPreferredSize(Size.Empty));
+                    x += bar.Width;
+                    height = Math.Max(height, bar.Height);
+                }
+                y += height;
+            }
+            if (Dock == DockStyle.Top || Dock == DockStyle.Bottom)
+                Height = y;
+        }
     }
 
     /// <summary>Knows the dock sites of a form; keeps the bar layout (which bars show, where) and the item
@@ -131,7 +190,7 @@ namespace DevComponents.DotNetBar
         {
             get => new XElement("layout", Bars.Select(b => new XElement("bar",
                 new XAttribute("name", b.Name ?? string.Empty), new XAttribute("site", b.Parent?.Name ?? string.Empty),
-                new XAttribute("visible", b.Shown), new XAttribute("x", b.Left), new XAttribute("y", b.Top)))).ToString(SaveOptions.DisableFormatting);
+                new XAttribute("visible", b.Shown), new XAttribute("line", b.DockLine), new XAttribute("offset", b.DockOffset)))).ToString(SaveOptions.DisableFormatting);
             set
             {
                 XElement root = Parse(value);
@@ -144,7 +203,9 @@ namespace DevComponents.DotNetBar
                     DockSite site = Sites.FirstOrDefault(s => s.Name == (string)e.Attribute("site"));
                     if (site != null && bar.Parent != site) site.Controls.Add(bar);
                     bar.Visible = (bool?)e.Attribute("visible") ?? true;
-                    bar.Location = new Point((int?)e.Attribute("x") ?? bar.Left, (int?)e.Attribute("y") ?? bar.Top);
+                    bar.DockLine = (int?)e.Attribute("line") ?? bar.DockLine;
+                    bar.DockOffset = (int?)e.Attribute("offset") ?? bar.DockOffset;
+                    bar.Parent?.PerformLayout();
                 }
             }
         }
