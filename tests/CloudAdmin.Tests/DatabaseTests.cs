@@ -1,5 +1,7 @@
 using System;
 using System.IO;
+using System.Linq;
+using System.Windows.Forms;
 using CloudAdminAPI.Access;
 using CloudAdminAPI.BaseIds;
 using CloudAdminAPI.DataObjects;
@@ -8,6 +10,8 @@ using CloudAdminCommon.Config;
 using CloudAdminCommon.User;
 using CloudAdminDataAccess;
 using CloudAdminUI.Dialogs;
+using DevComponents.AdvTree;
+using DevComponents.DotNetBar.Controls;
 using MySqlConnector;
 using Xunit;
 
@@ -66,34 +70,66 @@ namespace CloudAdmin.Tests
             return DataAccessor.CheckDataSourceAndVersion(ref ex, ref fileVersion, ref currentVersion);
         }
 
-        [Fact]
-        public void DatabaseEnvironmentAddedInTheManagerGetsTheSchemaAndKeepsItsDataOverARestart()
+        /// <summary>Answers the dialog of type TForm (or, for Form, the one showing that text as title or in a control) as <paramref name="answer"/> says.</summary>
+        static Func<Form, Action> Answer<TForm>(Action<TForm> answer, string text = null) where TForm : Form
         {
-            // as the environment manager adds a database environment and connects to it
-            EnvironmentData environment = new EnvironmentData { EnvironmentName = "Central", EnvironmentType = EnvironmentTypes.Database, ConnectionString = m_ConnectionString };
-            Assert.True(EnvironmentAccessor.AddEnvironment(environment));
-            ProfileAccessor.Profile.CurrentEnvironment = environment.EnvironmentName;
+            return form => form is TForm && (text == null || form.Text == text || MainFormHarness.Controls(form).Any(cp => cp.Text == text)) ? () => answer((TForm)form) : (Action)null;
+        }
+
+        static Func<Form, Action> Press(string button, string title)
+        {
+            return Answer<Form>(form => MainFormHarness.Controls(form).OfType<Button>().First(cp => cp.Text == button && cp.Visible).PerformClick(), title);
+        }
+
+        [Fact]
+        public void DatabaseEnvironmentAddedInTheManagerGetsTheSchemaAndKeepsItsItemsOverARestart()
+        {
+            // a new start: no profile, no environment chosen
+            ProfileAccessor.Profile.CurrentEnvironment = string.Empty;
             ProfileAccessor.SaveProfile();
+            File.Delete(ProfileAccessor.ProfileFilePath);
+            DataAccessor.StartEnvironment = string.Empty;
+            Func<string, string> console = name => new System.Resources.ResourceManager("CloudAdminConsole.Properties.Resources", typeof(CloudAdminConsole.MainForm).Assembly).GetString(name);
 
-            Assert.True(DataAccessor.Initialize(string.Empty));
+            Assert.Equal(0, MainFormHarness.StartProgram(new[] { "/profilefile:" + ProfileAccessor.ProfileFilePath },
+                Press("OK", CloudAdminUI.Properties.Resources.Information),
+                // Add > Database in the list's context menu
+                Answer<EnvironmentManager>(form => MainFormHarness.Controls(form).Select(cp => cp.ContextMenuStrip).First(cp => cp != null).Items
+                    .OfType<ToolStripMenuItem>().SelectMany(cp => cp.DropDownItems.OfType<ToolStripItem>()).Single(cp => cp.Name == "databaseToolStripMenuItem").PerformClick()),
+                Answer<DatabaseWizard>(form =>
+                {
+                    TextBoxX[] fields = MainFormHarness.Controls(form).OfType<TextBoxX>().ToArray();
+                    new[] { "Central", "127.0.0.1:3306", m_Database, "cloudadmin", "cloudadmin" }.Select((text, i) => fields[i].Text = text).ToList();
+                    MainFormHarness.Controls(form).OfType<Button>().Single(cp => cp.Text == CloudAdminUI.Properties.Resources.DatabaseWizard_TestConnection).PerformClick();
+                    form.AcceptButton.PerformClick();
+                }),
+                Press("OK", CloudAdminUI.Properties.Resources.DatabaseWizard_Title),
+                Answer<LoginDialog>(form => form.AcceptButton.PerformClick()),
+                Press("OK", console("ErrorValidatingLicense")),
+                Press("OK", console("LicenseNotValidTitle")),
+                Press("Cancel", "Open")));
             Assert.Equal(10L, Convert.ToInt64(Sql(Server, "SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = '" + m_Database + "'")));
-            Assert.Equal(VersionCheck.Valid, Check());
-            Assert.True(UserLogin.InitPassThrough());
-            Guid userId = DataAccessor.UserId;
-            Assert.NotEqual(Guid.Empty, userId);
-            Guid connection = Add("srv1");
-            DataAccessor.PropertiesSet(new PropertiesItemData { ItemId = connection, PropertiesId = NodeRolePropertyIds.ConnectionProperties, XmlData = "<ConnectionProperties />" });
-            DataAccessor.BaseItemRolesAdd(connection, NodeRoleIds.RemoteAccessHTTP);
 
-            // a restart: the profile and the store are read anew
+            // behind the licence check: a folder made in the main window is read back by the next start
             ProfileAccessor.ResetProfile();
-            DataAccessor.UserId = Guid.Empty;
-            Assert.True(DataAccessor.Initialize(string.Empty));
-            Assert.True(UserLogin.InitPassThrough());
-            Assert.Equal(userId, DataAccessor.UserId);
-            Assert.Equal("srv1", DataAccessor.BaseItemGet(connection).Text);
-            Assert.Equal("<ConnectionProperties />", DataAccessor.PropertiesGet(connection, NodeTypeIds.Connection, NodeRolePropertyIds.ConnectionProperties));
-            Assert.Equal(new[] { NodeRoleIds.RemoteAccessHTTP }, DataAccessor.BaseItemRolesGet(connection));
+            string connectionString = EnvironmentAccessor.ReadAllEnvironments().Single().ConnectionString;
+            Func<AdvTree, Node> connections = tree => tree.Nodes.Cast<Node>().Single(cp => cp.Text == "Connections");
+            using (MainFormHarness h = new MainFormHarness(connectionString, null, null, EnvironmentTypes.Database))
+            {
+                h.Click(h.Form.NavigationTree, () => connections(h.Form.NavigationTree));
+                h.Answer<CustomPropertiesDialog>(form =>
+                {
+                    MainFormHarness.Controls(form).OfType<TextBoxX>().First(cp => cp.Visible).Text = "Prod";
+                    form.AcceptButton.PerformClick();
+                });
+                h.Run(() => new[] { "Edit", "New", "Folder" }.Aggregate((ToolStripItem)null, (item, text) =>
+                    ((item as ToolStripDropDownItem)?.DropDownItems ?? MainFormHarness.Controls(h.Form).OfType<ToolStrip>().Single(cp => cp.Name == "barMenu").Items)
+                    .Cast<ToolStripItem>().Single(cp => cp.Available && cp.Text.Replace("&", "") == text)).PerformClick());
+                Assert.True(h.Answered);
+                h.Close();
+                using (MainFormHarness again = new MainFormHarness(connectionString, null, h, EnvironmentTypes.Database))
+                    Assert.Equal(new[] { "Prod" }, again.Run(() => connections(again.Form.NavigationTree).Nodes.Cast<Node>().Select(cp => cp.Text).ToArray()));
+            }
         }
 
         [Fact]

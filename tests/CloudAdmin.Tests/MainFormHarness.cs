@@ -18,21 +18,24 @@ namespace CloudAdmin.Tests
     /// The main window behind the licence check, for tests (collection "DataAccessor", one at a time):
     /// a temp profile and file environment, the start steps Program.Main takes up to the login, the login
     /// with the account the program runs as (the licence check is not passed: tests begin behind it), then
-    /// <c>new MainForm()</c> shown on a UI thread of its own with its message loop.
+    /// <c>new MainForm()</c> shown on the UI thread all harnesses share (one thread for the process: Mono's
+    /// X11 driver and its WindowsFormsSynchronizationContext keep to the first UI thread), with its message loop.
     /// </summary>
     internal sealed class MainFormHarness : IDisposable
     {
         public readonly string Dir = Path.Combine(Path.GetTempPath(), "MainFormTests-" + Guid.NewGuid());
         public string DataFile { get; private set; }
-        Thread m_Thread;
-        readonly ManualResetEventSlim m_Ready = new ManualResetEventSlim();
         readonly List<Func<Form, bool>> m_Answers = new List<Func<Form, bool>>();
         readonly List<Exception> m_Errors = new List<Exception>();
         readonly string m_OldOfflineFile = DataAccessor.OfflineFile, m_OldEnvironmentFile = DataAccessor.EnvironmentFile, m_OldProfileFile = ProfileAccessor.ProfileFilePath;
         readonly int m_MessageCount = MessageHandler.GetMessages().Count;
-        readonly ThreadExceptionEventHandler m_OnThreadException;
-        Exception m_StartError;
-        SynchronizationContext m_Context;
+        System.Windows.Forms.Timer m_AnswerTimer;
+        readonly ManualResetEventSlim m_Closed = new ManualResetEventSlim();
+
+        static readonly object s_Lock = new object();
+        static ReportingContext s_Context;
+        /// <summary>The harness whose window is open; errors on the UI thread go to it.</summary>
+        static MainFormHarness s_Current;
 
         public MainForm Form { get; private set; }
 
@@ -40,14 +43,14 @@ namespace CloudAdmin.Tests
         /// before the window opens (DataAccessor open on it).</summary>
         public MainFormHarness(Action fill = null) : this(null, fill) { }
 
-        /// <summary>Opens an existing data file (null: a new one in the temp folder), and the profile of
-        /// <paramref name="profileOf"/> when given (a next start).</summary>
-        public MainFormHarness(string dataFile, Action fill, MainFormHarness profileOf = null)
+        /// <summary>Opens an existing data file (null: a new one in the temp folder), or the database of that
+        /// connection string for <paramref name="type"/> Database, and the profile of <paramref name="profileOf"/>
+        /// when given (a next start).</summary>
+        public MainFormHarness(string dataFile, Action fill, MainFormHarness profileOf = null, EnvironmentTypes type = EnvironmentTypes.File)
         {
-            m_OnThreadException = (s, e) => { lock (m_Errors) m_Errors.Add(e.Exception); };
             try
             {
-                Start(dataFile, fill, profileOf);
+                Start(dataFile, fill, profileOf, type);
             }
             catch
             {
@@ -56,7 +59,7 @@ namespace CloudAdmin.Tests
             }
         }
 
-        void Start(string dataFile, Action fill, MainFormHarness profileOf)
+        void Start(string dataFile, Action fill, MainFormHarness profileOf, EnvironmentTypes type)
         {
             Directory.CreateDirectory(Dir);
             DataFile = dataFile ?? Path.Combine(Dir, "data.xml");
@@ -67,7 +70,10 @@ namespace CloudAdmin.Tests
             // Program.Main up to the login, for /settingsfile:
             ImagesAccessor.Initialize();
             PlugInAccessor.Initialize();
-            EnvironmentAccessor.StartCustomEnvironment(DataFile, EnvironmentTypes.File, string.Empty);
+            if (type == EnvironmentTypes.File)
+                EnvironmentAccessor.StartCustomEnvironment(DataFile, EnvironmentTypes.File, string.Empty);
+            else
+                EnvironmentAccessor.StartCustomEnvironment(DataFile, "Database", type);
             MessagesAccessor.Messages = new MessageHandler();
             Assert.True(DataAccessor.Initialize(string.Empty));
             // the login dialog's choice for the account the program runs as
@@ -78,12 +84,21 @@ namespace CloudAdmin.Tests
             Assert.Equal(CloudAdminDataAccess.VersionCheck.Valid, DataAccessor.CheckDataSourceAndVersion(ref ex, ref fileVersion, ref currentVersion));
             fill?.Invoke();
 
-            m_Thread = new Thread(UiThread) { IsBackground = true, Name = "MainForm UI" };
-            m_Thread.SetApartmentState(ApartmentState.STA);
-            m_Thread.Start();
-            m_Ready.Wait();
-            if (m_StartError != null)
-                throw new InvalidOperationException("MainForm did not open", m_StartError);
+            StartUiThread();
+            s_Current = this;
+            // Controls would put a plain WindowsFormsSynchronizationContext in place of the reporting one.
+            WindowsFormsSynchronizationContext.AutoInstall = false;
+            s_Context.Send(state =>
+            {
+                SynchronizationContext.SetSynchronizationContext(s_Context);
+                Form = new MainForm();
+                Form.FormClosed += (s, e) => m_Closed.Set();
+                Form.Disposed += (s, e) => m_Closed.Set();
+                m_AnswerTimer = new System.Windows.Forms.Timer { Interval = 50 };
+                m_AnswerTimer.Tick += (s, e) => AnswerOpenDialogs();
+                m_AnswerTimer.Start();
+                Form.Show();
+            }, null);
             // The environment loads on a worker; the window is ready when its navigation tree is built
             // and the workers (the tree's tooltips last) are done.
             List<System.ComponentModel.BackgroundWorker> workers = typeof(MainForm).GetFields(System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
@@ -93,31 +108,32 @@ namespace CloudAdmin.Tests
             Assert.True(built, "navigation tree not built: " + string.Join("; ", Messages.Select(cp => cp.ToString())));
         }
 
-        void UiThread()
+        static void StartUiThread()
         {
-            try
+            lock (s_Lock)
             {
-                // Controls would put a plain WindowsFormsSynchronizationContext in its place.
-                WindowsFormsSynchronizationContext.AutoInstall = false;
-                m_Context = new ReportingContext(m_OnThreadException);
-                SynchronizationContext.SetSynchronizationContext(m_Context);
-                Application.ThreadException += m_OnThreadException;
-                Form = new MainForm();
-                System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 50 };
-                timer.Tick += (s, e) => AnswerOpenDialogs();
-                timer.Start();
-                Form.Shown += (s, e) => m_Ready.Set();
+                if (s_Context != null)
+                    return;
+                ManualResetEventSlim ready = new ManualResetEventSlim();
+                Thread thread = new Thread(() =>
+                {
+                    // Mono's WindowsFormsSynchronizationContext posts to the thread that first made one: this one.
+                    new WindowsFormsSynchronizationContext().Dispose();
+                    s_Context = new ReportingContext();
+                    Application.ThreadException += (s, e) => s_Current?.AddError(e.Exception);
+                    ready.Set();
+                    Application.Run();
+                }) { IsBackground = true, Name = "MainForm UI" };
+                thread.SetApartmentState(ApartmentState.STA);
+                thread.Start();
+                ready.Wait();
             }
-            catch (Exception ex)
-            {
-                WindowsFormsSynchronizationContext.AutoInstall = true;
-                m_StartError = ex;
-                m_Ready.Set();
-                return;
-            }
-            Application.Run(Form);
-            Application.ThreadException -= m_OnThreadException;
-            WindowsFormsSynchronizationContext.AutoInstall = true;
+        }
+
+        void AddError(Exception error)
+        {
+            lock (m_Errors)
+                m_Errors.Add(error);
         }
 
         /// <summary>Runs posted callbacks (a BackgroundWorker's ProgressChanged and RunWorkerCompleted) on this
@@ -126,11 +142,9 @@ namespace CloudAdmin.Tests
         sealed class ReportingContext : SynchronizationContext
         {
             readonly Control m_Invoker = new Control();
-            readonly ThreadExceptionEventHandler m_OnError;
 
-            public ReportingContext(ThreadExceptionEventHandler onError)
+            public ReportingContext()
             {
-                m_OnError = onError;
                 m_Invoker.CreateControl();
             }
 
@@ -139,13 +153,24 @@ namespace CloudAdmin.Tests
                 m_Invoker.BeginInvoke((Action)(() =>
                 {
                     try { d(state); }
-                    catch (Exception ex) { m_OnError(this, new ThreadExceptionEventArgs(ex)); }
+                    catch (Exception ex) { s_Current?.AddError(ex); }
                 }));
             }
 
             public override void Send(SendOrPostCallback d, object state)
             {
                 m_Invoker.Invoke(d, state);
+            }
+
+            /// <summary>Runs the call on the UI thread; false when it is still busy after the timeout.</summary>
+            internal bool Call(Delegate call, int timeoutMs, out object result)
+            {
+                IAsyncResult async = m_Invoker.BeginInvoke(call);
+                result = null;
+                if (!async.AsyncWaitHandle.WaitOne(timeoutMs))
+                    return false;
+                result = m_Invoker.EndInvoke(async);
+                return true;
             }
 
             public override SynchronizationContext CreateCopy()
@@ -167,7 +192,7 @@ namespace CloudAdmin.Tests
                 {
                     bool done;
                     try { done = answer(form); }
-                    catch (Exception ex) { lock (m_Errors) m_Errors.Add(ex); done = true; }
+                    catch (Exception ex) { AddError(ex); done = true; }
                     if (done)
                     {
                         lock (m_Answers)
@@ -257,12 +282,11 @@ namespace CloudAdmin.Tests
 
         public T Run<T>(Func<T> func)
         {
-            IAsyncResult call = Form.BeginInvoke(func);
-            if (!call.AsyncWaitHandle.WaitOne(30000))
+            object result;
+            if (!s_Context.Call(func, 30000, out result))
                 throw new TimeoutException("UI thread still busy; open dialogs: " + Dialogs());
-            T result = (T)Form.EndInvoke(call);
             ThrowErrors();
-            return result;
+            return (T)result;
         }
 
         /// <summary>True when the condition (checked on the UI thread) holds before the timeout.</summary>
@@ -430,25 +454,29 @@ namespace CloudAdmin.Tests
 
         void Close(bool check)
         {
-            if (Form == null || m_Thread == null || !m_Thread.IsAlive)
+            if (Form == null || s_Current != this)
                 return;
-            m_Context.Post(cp => Form.Close(), null);
-            if (m_Thread.Join(5000))
+            s_Context.Post(state => Form.Close(), null);
+            string open = null;
+            if (!m_Closed.Wait(5000))
             {
-                if (check)
-                    ThrowErrors();
-                return;
+                // a dialog no answer was queued for, or the closing was refused: the window goes anyway
+                open = Dialogs();
+                s_Context.Post(state =>
+                {
+                    foreach (Form dialog in Application.OpenForms.Cast<Form>().Where(cp => cp != Form && !cp.InvokeRequired).ToList())
+                        dialog.Close();
+                    Form.Dispose();
+                }, null);
+                m_Closed.Wait(5000);
             }
-            string open = Dialogs();
-            m_Context.Post(state =>
-            {
-                foreach (Form dialog in Application.OpenForms.Cast<Form>().Where(cp => cp != Form && !cp.InvokeRequired).ToList())
-                    dialog.Close();
-                Application.ExitThread();
-            }, null);
-            m_Thread.Join(5000);
-            if (check)
+            s_Context.Send(state => m_AnswerTimer.Dispose(), null);
+            s_Current = null;
+            WindowsFormsSynchronizationContext.AutoInstall = true;
+            if (check && open != null)
                 throw new InvalidOperationException("the main window did not close; open dialogs: " + open);
+            if (check)
+                ThrowErrors();
         }
 
         /// <summary>Closes the window (a dialog left open is closed without failing) and restores the static state.</summary>
@@ -460,6 +488,9 @@ namespace CloudAdmin.Tests
             }
             finally
             {
+                if (s_Current == this)
+                    s_Current = null;
+                WindowsFormsSynchronizationContext.AutoInstall = true;
                 DesktopAccessor.DesktopInterface = null;
                 // the window's tabs stay in the program-wide connection list (one window a process); the next window starts without them
                 ((System.Collections.IList)typeof(ConnectionManager).GetField("m_Documents", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(ConnectionManagerAccessor.ConnectionManager)).Clear();

@@ -302,7 +302,8 @@ namespace CloudAdmin.Tests
                     Assert.True(next.Run(() => history.DockSituation == DockSituation.Floating && history.FloatingLocation == floating.Location));
                     Assert.True(next.Run(() => messages.IsOpen && messages.DockSituation == DockSituation.Docked));
 
-                    // Reset layout (Ctrl+F9) restarts the program: refusing to end the open connection keeps this one running
+                    // Reset layout (Ctrl+F9) restarts the program (Application.Restart would start the test host again):
+                    // refusing to end the open connection keeps this one running
                     Open(next, web);
                     next.Answer(null, "Yes");
                     next.Answer(null, "No");
