@@ -266,6 +266,8 @@ namespace TD.SandDock
                 Bounds = bounds;
                 Text = dockControl.Text;
                 Owner = dockControl.Manager?.OwnerForm;
+                // as a window ends with its owner window, the floating window goes with the main window
+                if (Owner != null) Owner.FormClosed += Owner_FormClosed;
                 dockControl.Dock = DockStyle.Fill;
                 Controls.Add(dockControl);
             }
@@ -273,8 +275,14 @@ namespace TD.SandDock
             /// <summary>Gives the window back; the form goes away unless it is already closing.</summary>
             internal void Release()
             {
+                if (Owner != null) Owner.FormClosed -= Owner_FormClosed;
                 Controls.Remove(m_DockControl);
                 if (!m_UserClosing) Dispose();
+            }
+
+            private void Owner_FormClosed(object sender, FormClosedEventArgs e)
+            {
+                m_DockControl.Dispose();
             }
 
             protected override void OnFormClosing(FormClosingEventArgs e)

@@ -267,42 +267,49 @@ namespace CloudAdmin.Tests
             }
         }
 
-        /// <summary>Answers GETs on 127.0.0.1 with the text the file name maps to, until disposed.</summary>
+        /// <summary>A plain HTTP server on 127.0.0.1: a GET gets the text the file name maps to, until disposed.</summary>
         sealed class UpdateServer : IDisposable
         {
-            readonly HttpListener m_Listener = new HttpListener();
+            readonly TcpListener m_Listener = new TcpListener(IPAddress.Loopback, 0);
+            readonly Thread m_Thread;
             public readonly Dictionary<string, string> Files = new Dictionary<string, string>();
             public readonly string Url;
 
             public UpdateServer()
             {
-                TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
-                probe.Start();
-                Url = "http://127.0.0.1:" + ((IPEndPoint)probe.LocalEndpoint).Port + "/";
-                probe.Stop();
-                m_Listener.Prefixes.Add(Url);
                 m_Listener.Start();
-                new Thread(() =>
+                Url = "http://127.0.0.1:" + ((IPEndPoint)m_Listener.LocalEndpoint).Port + "/";
+                m_Thread = new Thread(() =>
                 {
-                    while (m_Listener.IsListening)
+                    try
                     {
-                        try
+                        while (true)
                         {
-                            HttpListenerContext context = m_Listener.GetContext();
-                            string text;
-                            context.Response.StatusCode = Files.TryGetValue(context.Request.Url.AbsolutePath.TrimStart('/'), out text) ? 200 : 404;
-                            byte[] body = Encoding.UTF8.GetBytes(text ?? string.Empty);
-                            context.Response.OutputStream.Write(body, 0, body.Length);
-                            context.Response.Close();
+                            using (TcpClient client = m_Listener.AcceptTcpClient())
+                            using (NetworkStream stream = client.GetStream())
+                            {
+                                string request = new StreamReader(stream).ReadLine() ?? string.Empty;
+                                string[] parts = request.Split(' ');
+                                string text = string.Empty;
+                                bool found = parts.Length > 1 && Files.TryGetValue(parts[1].TrimStart('/'), out text);
+                                byte[] body = Encoding.UTF8.GetBytes(text ?? string.Empty);
+                                byte[] head = Encoding.ASCII.GetBytes((found ? "HTTP/1.0 200 OK" : "HTTP/1.0 404 Not Found") + "\r\nContent-Length: " + body.Length + "\r\nConnection: close\r\n\r\n");
+                                stream.Write(head, 0, head.Length);
+                                stream.Write(body, 0, body.Length);
+                            }
                         }
-                        catch (Exception) { }
                     }
-                }) { IsBackground = true }.Start();
+                    catch (SocketException) { }
+                    catch (ObjectDisposedException) { }
+                    catch (InvalidOperationException) { }
+                }) { IsBackground = true };
+                m_Thread.Start();
             }
 
             public void Dispose()
             {
-                m_Listener.Close();
+                m_Listener.Stop();
+                m_Thread.Join(5000);
             }
         }
 

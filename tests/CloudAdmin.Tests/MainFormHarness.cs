@@ -90,7 +90,6 @@ namespace CloudAdmin.Tests
             WindowsFormsSynchronizationContext.AutoInstall = false;
             s_Context.Send(state =>
             {
-                SynchronizationContext.SetSynchronizationContext(s_Context);
                 Form = new MainForm();
                 Form.FormClosed += (s, e) => m_Closed.Set();
                 Form.Disposed += (s, e) => m_Closed.Set();
@@ -117,9 +116,12 @@ namespace CloudAdmin.Tests
                 ManualResetEventSlim ready = new ManualResetEventSlim();
                 Thread thread = new Thread(() =>
                 {
-                    // Mono's WindowsFormsSynchronizationContext posts to the thread that first made one: this one.
+                    // Mono's WindowsFormsSynchronizationContext posts to the thread that first made one (this one, unless a
+                    // test made a control before).
                     new WindowsFormsSynchronizationContext().Dispose();
                     s_Context = new ReportingContext();
+                    // the context of every call run here (Mono's Invoke puts back the one of the thread)
+                    SynchronizationContext.SetSynchronizationContext(s_Context);
                     Application.ThreadException += (s, e) => s_Current?.AddError(e.Exception);
                     ready.Set();
                     Application.Run();
@@ -127,6 +129,14 @@ namespace CloudAdmin.Tests
                 thread.SetApartmentState(ApartmentState.STA);
                 thread.Start();
                 ready.Wait();
+                // ended before the test run unloads, which could not stop it inside the X11 wait
+                EventHandler stop = (s, e) =>
+                {
+                    s_Context.Post(state => Application.ExitThread(), null);
+                    thread.Join(5000);
+                };
+                AppDomain.CurrentDomain.DomainUnload += stop;
+                AppDomain.CurrentDomain.ProcessExit += stop;
             }
         }
 
