@@ -171,7 +171,13 @@ namespace CloudAdmin.Tests
                 try { sync.PerformClick(); }
                 catch (LicenseException ex) { refused = ex; }
             });
-            Assert.IsType<LicenseException>(refused ?? Assert.Throws<AggregateException>(() => h.Run(() => { })).InnerExceptions.Single());
+            // An async handler's refusal reaches the UI thread a little later: the next runs report it.
+            for (int i = 0; refused == null && i < 100; i++)
+            {
+                try { h.Run(() => { }); System.Threading.Thread.Sleep(50); }
+                catch (AggregateException ex) { refused = ex.InnerExceptions.Single(); }
+            }
+            Assert.IsType<LicenseException>(refused);
         }
 
         /// <summary>OK (saves) or Cancel, and waits until the dialog is closed.</summary>

@@ -4,16 +4,13 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Sockets;
-using System.Runtime.Serialization;
-using System.Runtime.Serialization.Json;
 using System.Text;
-using System.Threading;
 using System.Xml.Serialization;
+using LocalHttpServer;
 
 namespace KeyHubServer
 {
-    public class KeyHubVaultServer : IDisposable
+    public class KeyHubVaultServer : HttpServerBase
     {
         private const string Kh = "http://keyhub.teldedex.nl/v0.1";
         private const string Co = "http://cobra.teldedex.nl/v0.1";
@@ -138,29 +135,6 @@ namespace KeyHubServer
             public string Password { get; set; }
         }
 
-        [DataContract]
-        private class TokenResponse
-        {
-            [DataMember(Name = "access_token", Order = 1)]
-            public string AccessToken { get; set; }
-
-            [DataMember(Name = "token_type", Order = 2)]
-            public string TokenType { get; set; }
-
-            [DataMember(Name = "expires_in", Order = 3)]
-            public int ExpiresIn { get; set; }
-        }
-
-        [DataContract]
-        private class ErrorResponse
-        {
-            [DataMember(Name = "error", Order = 1)]
-            public string Error { get; set; }
-
-            [DataMember(Name = "error_description", Order = 2)]
-            public string Description { get; set; }
-        }
-
         private class Account
         {
             public string Id;
@@ -196,55 +170,20 @@ namespace KeyHubServer
             public string RedirectUri;
         }
 
-        private class Reply
-        {
-            public HttpStatusCode Status = HttpStatusCode.OK;
-            public string ContentType = "application/xml; charset=utf-8";
-            public string Body = string.Empty;
-            public string Location;
-        }
-
-        private class HttpError : Exception
-        {
-            public readonly HttpStatusCode Status;
-            public readonly string Code;
-
-            public HttpError(HttpStatusCode status, string code, string message) : base(message)
-            {
-                Status = status;
-                Code = code;
-            }
-        }
-
         private const string RestPath = "/keyhub/rest/v1/";
 
-        private readonly object sync = new object();
         private readonly Dictionary<string, string> clients = new Dictionary<string, string>();
         private readonly List<Account> accounts = new List<Account>();
         private readonly List<Group> groups = new List<Group>();
         private readonly Dictionary<string, Grant> codes = new Dictionary<string, Grant>();
         private readonly Dictionary<string, string> tokens = new Dictionary<string, string>();
-        private readonly HttpListener listener = new HttpListener();
         private string signedInAccountId;
         private int lastId;
 
         /// <param name="port">Port on 127.0.0.1; 0 takes a free one.</param>
-        public KeyHubVaultServer(int port = 0)
+        public KeyHubVaultServer(int port = 0) : base(port)
         {
-            if (port == 0)
-            {
-                TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
-                probe.Start();
-                port = ((IPEndPoint)probe.LocalEndpoint).Port;
-                probe.Stop();
-            }
-            Port = port;
-            listener.Prefixes.Add("http://127.0.0.1:" + port + "/");
-            listener.Start();
-            new Thread(Listen) { IsBackground = true }.Start();
         }
-
-        public int Port { get; }
 
         /// <summary>The host URL the client is given (no trailing slash).</summary>
         public string BaseUrl => "http://127.0.0.1:" + Port;
@@ -252,7 +191,7 @@ namespace KeyHubServer
         /// <summary>Registers an OAuth2 client, or sets the secret of an existing one.</summary>
         public void SetClient(string clientId, string clientSecret)
         {
-            lock (sync)
+            lock (Sync)
             {
                 clients[clientId] = clientSecret;
             }
@@ -261,7 +200,7 @@ namespace KeyHubServer
         /// <summary>Adds an account and returns its id. The first account added is the one signed in.</summary>
         public string AddAccount(string username, string displayName = null)
         {
-            lock (sync)
+            lock (Sync)
             {
                 Account account = new Account { Id = NextId(), Username = username, DisplayName = displayName ?? username };
                 accounts.Add(account);
@@ -276,7 +215,7 @@ namespace KeyHubServer
         /// <summary>Sets the account whose sign-in the authorize request grants (the user at the browser).</summary>
         public void SignIn(string accountId)
         {
-            lock (sync)
+            lock (Sync)
             {
                 signedInAccountId = FindAccount(accountId).Id;
             }
@@ -285,7 +224,7 @@ namespace KeyHubServer
         /// <summary>Sets the account's rotating (token) password.</summary>
         public void SetTokenPassword(string accountId, string password)
         {
-            lock (sync)
+            lock (Sync)
             {
                 FindAccount(accountId).TokenPassword = password;
             }
@@ -294,7 +233,7 @@ namespace KeyHubServer
         /// <summary>Adds a group with the given member accounts and returns its id.</summary>
         public string AddGroup(string name, params string[] memberAccountIds)
         {
-            lock (sync)
+            lock (Sync)
             {
                 Group group = new Group { Id = NextId(), Name = name, Members = new HashSet<string>(memberAccountIds) };
                 groups.Add(group);
@@ -305,7 +244,7 @@ namespace KeyHubServer
         /// <summary>Adds a record to the account's personal vault and returns its id.</summary>
         public string AddRecord(string accountId, string name, string username, string password)
         {
-            lock (sync)
+            lock (Sync)
             {
                 return AddRecord(FindAccount(accountId).Vault, name, username, password);
             }
@@ -314,15 +253,10 @@ namespace KeyHubServer
         /// <summary>Adds a record to the group's vault and returns its id.</summary>
         public string AddGroupRecord(string groupId, string name, string username, string password)
         {
-            lock (sync)
+            lock (Sync)
             {
                 return AddRecord(groups.First(g => g.Id == groupId).Vault, name, username, password);
             }
-        }
-
-        public void Dispose()
-        {
-            listener.Close();
         }
 
         private string NextId()
@@ -342,56 +276,12 @@ namespace KeyHubServer
             return accounts.First(a => a.Id == accountId);
         }
 
-        private void Listen()
+        protected override object ErrorBody(string code, string message)
         {
-            while (true)
-            {
-                HttpListenerContext context;
-                try
-                {
-                    context = listener.GetContext();
-                }
-                catch (Exception)
-                {
-                    return; // closed
-                }
-                Handle(context);
-            }
+            return new OAuthError { Error = code, Description = message };
         }
 
-        private void Handle(HttpListenerContext context)
-        {
-            Reply reply;
-            try
-            {
-                lock (sync)
-                {
-                    reply = Answer(context.Request);
-                }
-            }
-            catch (Exception ex)
-            {
-                HttpError error = ex as HttpError;
-                reply = new Reply
-                {
-                    Status = error != null ? error.Status : HttpStatusCode.InternalServerError,
-                    ContentType = "application/json; charset=utf-8",
-                    Body = ToJson(new ErrorResponse { Error = error != null ? error.Code : "server_error", Description = ex.Message })
-                };
-            }
-            if (reply.Location != null)
-            {
-                context.Response.RedirectLocation = reply.Location;
-            }
-            byte[] bytes = Encoding.UTF8.GetBytes(reply.Body);
-            context.Response.StatusCode = (int)reply.Status;
-            context.Response.ContentType = reply.ContentType;
-            context.Response.ContentLength64 = bytes.Length;
-            context.Response.OutputStream.Write(bytes, 0, bytes.Length);
-            context.Response.Close();
-        }
-
-        private Reply Answer(HttpListenerRequest request)
+        protected override Reply Answer(HttpListenerRequest request)
         {
             string path = request.Url.AbsolutePath.TrimEnd('/');
             if (path == "/login/oauth2/authorize" && request.HttpMethod == "GET")
@@ -400,7 +290,7 @@ namespace KeyHubServer
             }
             if (path == "/login/oauth2/token" && request.HttpMethod == "POST")
             {
-                return new Reply { ContentType = "application/json; charset=utf-8", Body = ToJson(Token(request)) };
+                return Json(Token(request));
             }
 
             string header = request.Headers["Authorization"] ?? string.Empty;
@@ -554,7 +444,7 @@ namespace KeyHubServer
             return new Reply { Status = HttpStatusCode.Redirect, ContentType = "text/plain", Location = redirectUri + (redirectUri.Contains("?") ? "&" : "?") + query };
         }
 
-        private TokenResponse Token(HttpListenerRequest request)
+        private OAuthToken Token(HttpListenerRequest request)
         {
             Dictionary<string, string> form = ReadForm(request);
             form.TryGetValue("client_id", out string clientId);
@@ -585,7 +475,7 @@ namespace KeyHubServer
             codes.Remove(code);
             string token = Guid.NewGuid().ToString("N");
             tokens[token] = grant.AccountId;
-            return new TokenResponse { AccessToken = token, TokenType = "bearer", ExpiresIn = 3600 };
+            return new OAuthToken { AccessToken = token, TokenType = "bearer", ExpiresIn = 3600 };
         }
 
         private static HttpError NotFound(HttpListenerRequest request)
@@ -601,29 +491,7 @@ namespace KeyHubServer
             using (StringWriter writer = new Utf8StringWriter())
             {
                 new XmlSerializer(value.GetType()).Serialize(writer, value, namespaces);
-                return new Reply { Body = writer.ToString() };
-            }
-        }
-
-        private static Dictionary<string, string> ReadForm(HttpListenerRequest request)
-        {
-            string body;
-            using (StreamReader reader = new StreamReader(request.InputStream, Encoding.UTF8))
-            {
-                body = reader.ReadToEnd();
-            }
-            return body.Split(new[] { '&' }, StringSplitOptions.RemoveEmptyEntries)
-                .Select(pair => pair.Split(new[] { '=' }, 2))
-                .GroupBy(pair => WebUtility.UrlDecode(pair[0]))
-                .ToDictionary(g => g.Key, g => WebUtility.UrlDecode(g.First().Length > 1 ? g.First()[1] : string.Empty));
-        }
-
-        private static string ToJson(object value)
-        {
-            using (MemoryStream stream = new MemoryStream())
-            {
-                new DataContractJsonSerializer(value.GetType()).WriteObject(stream, value);
-                return Encoding.UTF8.GetString(stream.ToArray());
+                return new Reply { ContentType = "application/xml; charset=utf-8", Body = writer.ToString() };
             }
         }
 

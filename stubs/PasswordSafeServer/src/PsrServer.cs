@@ -1,15 +1,12 @@
 // Stands in for the Password Safe server: keeps the databases, users and password containers a test puts in and answers the PsrApi client over HTTP+JSON on 127.0.0.1.
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Sockets;
 using System.Runtime.Serialization;
-using System.Runtime.Serialization.Json;
 using System.Security.Cryptography;
 using System.Text;
-using System.Threading;
+using LocalHttpServer;
 
 namespace PasswordSafeServer
 {
@@ -43,7 +40,7 @@ namespace PasswordSafeServer
         public FieldType Type { get; set; }
     }
 
-    public class PsrServer : IDisposable
+    public class PsrServer : HttpServerBase
     {
         [DataContract]
         private class Container
@@ -95,48 +92,23 @@ namespace PasswordSafeServer
             public byte[] Key;
         }
 
-        private class HttpError : Exception
-        {
-            public readonly HttpStatusCode Status;
-
-            public HttpError(HttpStatusCode status, string message) : base(message)
-            {
-                Status = status;
-            }
-        }
-
         private const string SessionHeader = "X-Psr-Session";
 
-        private readonly object sync = new object();
         private readonly Dictionary<string, Dictionary<string, string>> users = new Dictionary<string, Dictionary<string, string>>();
         private readonly Dictionary<string, List<Container>> containers = new Dictionary<string, List<Container>>();
         private readonly Dictionary<string, Session> sessions = new Dictionary<string, Session>();
-        private readonly HttpListener listener = new HttpListener();
 
         /// <param name="port">Port on 127.0.0.1; 0 takes a free one.</param>
-        public PsrServer(int port = 0)
+        public PsrServer(int port = 0) : base(port)
         {
-            if (port == 0)
-            {
-                TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
-                probe.Start();
-                port = ((IPEndPoint)probe.LocalEndpoint).Port;
-                probe.Stop();
-            }
-            Port = port;
-            listener.Prefixes.Add("http://127.0.0.1:" + port + "/");
-            listener.Start();
-            new Thread(Listen) { IsBackground = true }.Start();
         }
-
-        public int Port { get; }
 
         /// <summary>The "host:port" the client is given.</summary>
         public string Address => "127.0.0.1:" + Port;
 
         public void AddUser(string database, string user, string password)
         {
-            lock (sync)
+            lock (Sync)
             {
                 if (!users.ContainsKey(database))
                 {
@@ -150,7 +122,7 @@ namespace PasswordSafeServer
         public Guid AddContainer(string database, params ContainerField[] fields)
         {
             Container container = new Container { Id = Guid.NewGuid(), Items = fields.ToList() };
-            lock (sync)
+            lock (Sync)
             {
                 if (!containers.ContainsKey(database))
                 {
@@ -161,58 +133,19 @@ namespace PasswordSafeServer
             return container.Id;
         }
 
-        public void Dispose()
+        protected override string JsonType => "application/json";
+
+        protected override object ErrorBody(string code, string message)
         {
-            listener.Close();
+            return new ErrorMessage { Text = message };
         }
 
-        private void Listen()
-        {
-            while (true)
-            {
-                HttpListenerContext context;
-                try
-                {
-                    context = listener.GetContext();
-                }
-                catch (Exception)
-                {
-                    return; // closed
-                }
-                Handle(context);
-            }
-        }
-
-        private void Handle(HttpListenerContext context)
-        {
-            HttpStatusCode status = HttpStatusCode.OK;
-            string json;
-            try
-            {
-                lock (sync)
-                {
-                    json = Answer(context.Request);
-                }
-            }
-            catch (Exception ex)
-            {
-                status = ex is HttpError error ? error.Status : HttpStatusCode.InternalServerError;
-                json = ToJson(new ErrorMessage { Text = ex.Message });
-            }
-            byte[] bytes = Encoding.UTF8.GetBytes(json);
-            context.Response.StatusCode = (int)status;
-            context.Response.ContentType = "application/json";
-            context.Response.ContentLength64 = bytes.Length;
-            context.Response.OutputStream.Write(bytes, 0, bytes.Length);
-            context.Response.Close();
-        }
-
-        private string Answer(HttpListenerRequest request)
+        protected override Reply Answer(HttpListenerRequest request)
         {
             string path = request.Url.AbsolutePath.TrimEnd('/');
             if (path == "/api/login" && request.HttpMethod == "POST")
             {
-                return ToJson(Login(FromJson<LoginRequest>(request)));
+                return Json(Login(FromJson<LoginRequest>(request)));
             }
 
             string sessionId = request.Headers[SessionHeader];
@@ -225,13 +158,13 @@ namespace PasswordSafeServer
             if (path == "/api/logout" && request.HttpMethod == "POST")
             {
                 sessions.Remove(sessionId);
-                return "{}";
+                return new Reply { ContentType = JsonType, Body = "{}" };
             }
             if (path == "/api/containers" && request.HttpMethod == "GET")
             {
                 // Only password containers are kept.
                 bool passwords = request.QueryString["type"] == "Password";
-                return ToJson(passwords ? stored.Select(c => Encrypt(c, session.Key)).ToList() : new List<Container>());
+                return Json(passwords ? stored.Select(c => Encrypt(c, session.Key)).ToList() : new List<Container>());
             }
             if (path.StartsWith("/api/containers/") && request.HttpMethod == "GET")
             {
@@ -241,7 +174,7 @@ namespace PasswordSafeServer
                 {
                     throw new HttpError(HttpStatusCode.NotFound, "Container not found");
                 }
-                return ToJson(Encrypt(container, session.Key));
+                return Json(Encrypt(container, session.Key));
             }
             if (path == "/api/decrypt" && request.HttpMethod == "POST")
             {
@@ -256,7 +189,7 @@ namespace PasswordSafeServer
                     throw new HttpError(HttpStatusCode.BadRequest, "Value is not encrypted for this session");
                 }
                 item.Value = Encoding.UTF8.GetString(Xor(data, session.Key));
-                return ToJson(item);
+                return Json(item);
             }
             throw new HttpError(HttpStatusCode.NotFound, "Unknown request " + request.HttpMethod + " " + path);
         }
@@ -299,20 +232,6 @@ namespace PasswordSafeServer
                 result[i] = (byte)(data[i] ^ key[i % key.Length]);
             }
             return result;
-        }
-
-        private static string ToJson(object value)
-        {
-            using (MemoryStream stream = new MemoryStream())
-            {
-                new DataContractJsonSerializer(value.GetType()).WriteObject(stream, value);
-                return Encoding.UTF8.GetString(stream.ToArray());
-            }
-        }
-
-        private static T FromJson<T>(HttpListenerRequest request)
-        {
-            return (T)new DataContractJsonSerializer(typeof(T)).ReadObject(request.InputStream);
         }
     }
 }

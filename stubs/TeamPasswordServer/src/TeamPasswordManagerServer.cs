@@ -1,18 +1,15 @@
 // Stands in for the Team Password Manager web API: HTTP basic authentication and JSON REST over the users, projects and passwords a test puts in, on 127.0.0.1.
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Sockets;
 using System.Runtime.Serialization;
-using System.Runtime.Serialization.Json;
 using System.Text;
-using System.Threading;
+using LocalHttpServer;
 
 namespace TeamPasswordServer
 {
-    public class TeamPasswordManagerServer : IDisposable
+    public class TeamPasswordManagerServer : HttpServerBase
     {
         [DataContract]
         private class Project
@@ -83,43 +80,18 @@ namespace TeamPasswordServer
             public string Message { get; set; }
         }
 
-        private class HttpError : Exception
-        {
-            public readonly HttpStatusCode Status;
-
-            public HttpError(HttpStatusCode status, string message) : base(message)
-            {
-                Status = status;
-            }
-        }
-
         /// <summary>Path of the web application; the API lies under it at api/v4/.</summary>
         private const string AppPath = "/teampasswordmanager/index.php";
         private const string ApiPath = AppPath + "/api/v4/";
 
-        private readonly object sync = new object();
         private readonly Dictionary<string, string> users = new Dictionary<string, string>();
         private readonly List<Project> projects = new List<Project>();
         private readonly List<Password> passwords = new List<Password>();
-        private readonly HttpListener listener = new HttpListener();
 
         /// <param name="port">Port on 127.0.0.1; 0 takes a free one.</param>
-        public TeamPasswordManagerServer(int port = 0)
+        public TeamPasswordManagerServer(int port = 0) : base(port)
         {
-            if (port == 0)
-            {
-                TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
-                probe.Start();
-                port = ((IPEndPoint)probe.LocalEndpoint).Port;
-                probe.Stop();
-            }
-            Port = port;
-            listener.Prefixes.Add("http://127.0.0.1:" + port + "/");
-            listener.Start();
-            new Thread(Listen) { IsBackground = true }.Start();
         }
-
-        public int Port { get; }
 
         /// <summary>The application URL the client is given (no trailing slash).</summary>
         public string BaseUrl => "http://127.0.0.1:" + Port + AppPath;
@@ -127,7 +99,7 @@ namespace TeamPasswordServer
         /// <summary>Adds a user, or sets the password of an existing one.</summary>
         public void AddUser(string username, string password)
         {
-            lock (sync)
+            lock (Sync)
             {
                 users[username] = password;
             }
@@ -136,7 +108,7 @@ namespace TeamPasswordServer
         /// <summary>Adds a project (parentId 0: top level) and returns its id.</summary>
         public int AddProject(string name, int parentId = 0)
         {
-            lock (sync)
+            lock (Sync)
             {
                 Project project = new Project { Id = projects.Count + 1, Name = name, ParentId = parentId };
                 projects.Add(project);
@@ -147,7 +119,7 @@ namespace TeamPasswordServer
         /// <summary>Adds a password to the project and returns its id.</summary>
         public int AddPassword(int projectId, string name, string username, string password, string accessInfo = null, string notes = null)
         {
-            lock (sync)
+            lock (Sync)
             {
                 Project project = projects.First(p => p.Id == projectId);
                 Password entry = new Password
@@ -165,57 +137,23 @@ namespace TeamPasswordServer
             }
         }
 
-        public void Dispose()
+        protected override object ErrorBody(string code, string message)
         {
-            listener.Close();
+            return new ErrorResponse { Message = message };
         }
 
-        private void Listen()
+        /// <summary>A refused login asks for HTTP basic credentials.</summary>
+        protected override Reply Error(Exception ex)
         {
-            while (true)
+            Reply reply = base.Error(ex);
+            if (reply.Status == HttpStatusCode.Unauthorized)
             {
-                HttpListenerContext context;
-                try
-                {
-                    context = listener.GetContext();
-                }
-                catch (Exception)
-                {
-                    return; // closed
-                }
-                Handle(context);
+                reply.Headers["WWW-Authenticate"] = "Basic realm=\"Team Password Manager\"";
             }
+            return reply;
         }
 
-        private void Handle(HttpListenerContext context)
-        {
-            HttpStatusCode status = HttpStatusCode.OK;
-            string json;
-            try
-            {
-                lock (sync)
-                {
-                    json = Answer(context.Request);
-                }
-            }
-            catch (Exception ex)
-            {
-                status = ex is HttpError error ? error.Status : HttpStatusCode.InternalServerError;
-                json = ToJson(new ErrorResponse { Message = ex.Message });
-            }
-            if (status == HttpStatusCode.Unauthorized)
-            {
-                context.Response.AddHeader("WWW-Authenticate", "Basic realm=\"Team Password Manager\"");
-            }
-            byte[] bytes = Encoding.UTF8.GetBytes(json);
-            context.Response.StatusCode = (int)status;
-            context.Response.ContentType = "application/json; charset=utf-8";
-            context.Response.ContentLength64 = bytes.Length;
-            context.Response.OutputStream.Write(bytes, 0, bytes.Length);
-            context.Response.Close();
-        }
-
-        private string Answer(HttpListenerRequest request)
+        protected override Reply Answer(HttpListenerRequest request)
         {
             string header = request.Headers["Authorization"] ?? string.Empty;
             string[] login = null;
@@ -242,11 +180,11 @@ namespace TeamPasswordServer
             string[] parts = path.Substring(ApiPath.Length, path.Length - ApiPath.Length - ".json".Length).Split('/');
             if (parts.Length == 1 && parts[0] == "projects")
             {
-                return ToJson(projects);
+                return Json(projects);
             }
             if (parts.Length == 1 && parts[0] == "passwords")
             {
-                return ToJson(passwords.Select(p => p.ToItem()).ToList());
+                return Json(passwords.Select(p => p.ToItem()).ToList());
             }
             if (parts.Length == 3 && parts[0] == "projects" && parts[2] == "passwords")
             {
@@ -255,7 +193,7 @@ namespace TeamPasswordServer
                 {
                     throw new HttpError(HttpStatusCode.NotFound, "Project not found");
                 }
-                return ToJson(passwords.Where(p => p.Project.Id == project.Id).Select(p => p.ToItem()).ToList());
+                return Json(passwords.Where(p => p.Project.Id == project.Id).Select(p => p.ToItem()).ToList());
             }
             if (parts.Length == 2 && parts[0] == "passwords")
             {
@@ -264,18 +202,9 @@ namespace TeamPasswordServer
                 {
                     throw new HttpError(HttpStatusCode.NotFound, "Password not found");
                 }
-                return ToJson(entry);
+                return Json(entry);
             }
             throw new HttpError(HttpStatusCode.NotFound, "Unknown request " + request.HttpMethod + " " + path);
-        }
-
-        private static string ToJson(object value)
-        {
-            using (MemoryStream stream = new MemoryStream())
-            {
-                new DataContractJsonSerializer(value.GetType()).WriteObject(stream, value);
-                return Encoding.UTF8.GetString(stream.ToArray());
-            }
         }
     }
 }
