@@ -83,9 +83,9 @@ namespace CloudAdmin.Tests
         public void PasswordProtectedFileOpensOnlyWithItsPasswordAndWrongOneLeavesItAlone()
         {
             Assert.True(Open());
-            Guid connection = Add("srv1", Root(NodeTypeIds.FolderConnections), NodeTypeIds.Connection);
+            Guid connection = Add("srv 1.lan", Root(NodeTypeIds.FolderConnections), NodeTypeIds.Connection);
             DataAccessor.ChangeEnvPassword("s3cret");
-            Assert.DoesNotContain("srv1", File.ReadAllText(m_File));
+            Assert.DoesNotContain("srv 1.lan", File.ReadAllText(m_File));
 
             byte[] before = File.ReadAllBytes(m_File);
             Assert.False(Open("wrong"));
@@ -94,7 +94,7 @@ namespace CloudAdmin.Tests
 
             Assert.True(Open("s3cret"));
             Assert.False(DataAccessor.WrongPwd);
-            Assert.Equal("srv1", DataAccessor.BaseItemGet(connection).Text);
+            Assert.Equal("srv 1.lan", DataAccessor.BaseItemGet(connection).Text);
         }
 
         [Fact]
