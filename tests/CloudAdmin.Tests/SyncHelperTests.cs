@@ -165,13 +165,17 @@ namespace CloudAdmin.Tests
         public static void PressSync(MainFormHarness h, Control page, string button = "buttonXSync")
         {
             Exception refused = null;
-            h.Run(() =>
+            try
             {
-                Button sync = MainFormHarness.Controls(page).OfType<Button>().Single(cp => button == null ? cp.Text == CloudAdminResources.Resources.Sync_SynchNow : cp.Name == button);
-                try { sync.PerformClick(); }
-                catch (LicenseException ex) { refused = ex; }
-            });
-            // An async handler's refusal reaches the UI thread a little later: the next runs report it.
+                h.Run(() =>
+                {
+                    Button sync = MainFormHarness.Controls(page).OfType<Button>().Single(cp => button == null ? cp.Text == CloudAdminResources.Resources.Sync_SynchNow : cp.Name == button);
+                    try { sync.PerformClick(); }
+                    catch (LicenseException ex) { refused = ex; }
+                });
+            }
+            catch (AggregateException ex) { refused = ex.InnerExceptions.Single(); }
+            // An async handler's refusal reaches the UI thread a little later (this run or the next ones report it).
             for (int i = 0; refused == null && i < 100; i++)
             {
                 try { h.Run(() => { }); System.Threading.Thread.Sleep(50); }
