@@ -64,20 +64,9 @@ namespace PlugInTeamPassword.Helper
                 }
             }
 
-            try
-            {
-                SyncOptions options = new SyncOptions { DeleteOption = props.DeleteOption, ResolveCredExternal = props.SyncType != 0 };
-                DataAccessor.StartTransaction();
-                Dictionary<Guid, string> changedItems = null;
-                CredSyncHelper.SyncSubObjects(owner, startNode, syncList, options, CredSyncColumns.GetSyncColumns(), ref changedItems, "TeamPassword");
-                DataAccessor.EndTransaction(true);
-            }
-            catch (Exception ex)
-            {
-                DataAccessor.EndTransaction(false);
-                MessagesAccessor.Messages.AddMessage(owner, MessageTypes.Error, Properties.Resources.SyncErrorReadingFromTeamPassword, ex);
+            SyncOptions options = new SyncOptions { DeleteOption = props.DeleteOption, ResolveCredExternal = props.SyncType != 0 };
+            if (!CredSyncHelper.SyncSubObjectsInTransaction(owner, startNode, syncList, options, "TeamPassword", Properties.Resources.SyncErrorReadingFromTeamPassword))
                 return false;
-            }
 
             props.LastSync = DateTime.UtcNow;
             DataAccessor.PropertiesSet(new PropertiesItemData { ItemId = startItemId, PropertiesId = TeamPasswordPlugIn.PropertiesId_Sync, XmlData = SerializerFunctions.GetXmlStringForObject(typeof(TeamPasswordSyncProperties), props) });

@@ -83,20 +83,9 @@ namespace PlugInKeePass.Helper
                 database.Close();
             }
 
-            try
-            {
-                SyncOptions options = new SyncOptions { DeleteOption = props.DeleteOption, ResolveCredExternal = props.SyncType != 0 };
-                DataAccessor.StartTransaction();
-                Dictionary<Guid, string> changedItems = null;
-                CredSyncHelper.SyncSubObjects(owner, startNode, syncList, options, CredSyncColumns.GetSyncColumns(), ref changedItems, "KeePass");
-                DataAccessor.EndTransaction(true);
-            }
-            catch (Exception ex)
-            {
-                DataAccessor.EndTransaction(false);
-                MessagesAccessor.Messages.AddMessage(owner, MessageTypes.Error, Properties.Resources.ErrorReadingKeePass, ex);
+            SyncOptions options = new SyncOptions { DeleteOption = props.DeleteOption, ResolveCredExternal = props.SyncType != 0 };
+            if (!CredSyncHelper.SyncSubObjectsInTransaction(owner, startNode, syncList, options, "KeePass", Properties.Resources.ErrorReadingKeePass))
                 return false;
-            }
 
             props.LastSync = DateTime.UtcNow;
             KeePassSyncProperties stored = (KeePassSyncProperties)props.Clone();

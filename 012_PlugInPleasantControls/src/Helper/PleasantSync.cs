@@ -46,20 +46,9 @@ namespace PlugInPleasant.Helper
                 return false;
             }
 
-            try
-            {
-                SyncOptions options = new SyncOptions { DeleteOption = props.DeleteOption, ResolveCredExternal = props.SyncType != 0 };
-                DataAccessor.StartTransaction();
-                Dictionary<Guid, string> changedItems = null;
-                CredSyncHelper.SyncSubObjects(owner, startNode, syncList, options, CredSyncColumns.GetSyncColumns(), ref changedItems, "Pleasant");
-                DataAccessor.EndTransaction(true);
-            }
-            catch (Exception ex)
-            {
-                DataAccessor.EndTransaction(false);
-                MessagesAccessor.Messages.AddMessage(owner, MessageTypes.Error, Properties.Resources.SyncErrorReadingFromPleasant, ex);
+            SyncOptions options = new SyncOptions { DeleteOption = props.DeleteOption, ResolveCredExternal = props.SyncType != 0 };
+            if (!CredSyncHelper.SyncSubObjectsInTransaction(owner, startNode, syncList, options, "Pleasant", Properties.Resources.SyncErrorReadingFromPleasant))
                 return false;
-            }
 
             props.LastSync = DateTime.UtcNow;
             PleasantSyncProperties stored = (PleasantSyncProperties)props.Clone();

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
+using CloudAdminAPI.Access;
 using CloudAdminAPI.BaseIds;
 using CloudAdminAPI.DataObjects;
 using CloudAdminAPI.Interfaces;
@@ -43,6 +44,26 @@ namespace CloudAdminCommon.Helper
                     return result == "!";
             }
             return false;
+        }
+
+        /// <summary>SyncSubObjects with the credential columns in one transaction: committed when the merge
+        /// returns; when it throws, rolled back and reported under errorText, and false.</summary>
+        public static bool SyncSubObjectsInTransaction(IWin32Window owner, IBaseItem startNode, List<CredSyncParameter> syncList, SyncOptions options, string source, string errorText)
+        {
+            try
+            {
+                DataAccessor.StartTransaction();
+                Dictionary<Guid, string> changedItems = null;
+                SyncSubObjects(owner, startNode, syncList, options, CredSyncColumns.GetSyncColumns(), ref changedItems, source);
+                DataAccessor.EndTransaction(true);
+                return true;
+            }
+            catch (Exception ex)
+            {
+                DataAccessor.EndTransaction(false);
+                MessagesAccessor.Messages.AddMessage(owner, MessageTypes.Error, errorText, ex);
+                return false;
+            }
         }
 
         /// <summary>changedItems receives the external identifier of each credential created or changed.</summary>
