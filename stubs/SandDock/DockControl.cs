@@ -212,8 +212,10 @@ namespace TD.SandDock
             }
             IsOpen = true;
             Visible = true;
-            m_FloatingForm?.Show();
+            // before the floating window shows: handlers set up its window (owner, border, icon), which
+            // Mono does not apply to a shown window (one whose owner is cleared stays unmapped)
             if (oldSituation != DockSituation) DockSituationChanged?.Invoke(this, EventArgs.Empty);
+            m_FloatingForm?.Show();
             Activate();
         }
 

@@ -74,19 +74,22 @@ namespace DevComponents.DotNetBar.Controls
     }
 
     /// <summary>A combo box whose drop-down is a tree; the chosen node is SelectedNode.</summary>
-    public class ComboTree : Control
+    public class ComboTree : Control, IMessageFilter
     {
         readonly AdvTree.AdvTree m_Tree = new AdvTree.AdvTree { DragDropEnabled = false };
         readonly Label m_Text = new Label { Dock = DockStyle.Fill, TextAlign = ContentAlignment.MiddleLeft, AutoEllipsis = true };
-        readonly Button m_DropDownButton = new Button { Dock = DockStyle.Right, Width = 20, Text = "▾", TabStop = false, FlatStyle = FlatStyle.Flat };
-        readonly Button m_ClearButton = new Button { Dock = DockStyle.Right, Width = 20, Text = "×", TabStop = false, FlatStyle = FlatStyle.Flat, Visible = false };
-        ToolStripDropDown m_DropDown;
+        readonly ButtonX m_DropDownButton = new ButtonX { Dock = DockStyle.Right, Width = 20, Text = "▾", TabStop = false, FlatStyle = FlatStyle.Flat };
+        readonly ButtonX m_ClearButton = new ButtonX { Dock = DockStyle.Right, Width = 20, Text = "×", TabStop = false, FlatStyle = FlatStyle.Flat, Visible = false };
+        /// <summary>The borderless window that holds the tree while the drop-down is open.</summary>
+        Form m_DropDown;
         Node m_SelectedNode;
 
         public ComboTree()
         {
             SetStyle(ControlStyles.Selectable, true);
             BackColor = SystemColors.Window;
+            // room for the border OnPaint draws around the text and buttons
+            Padding = new Padding(1);
             Height = 21;
             ButtonClear = new InputButtonSettings(() => m_ClearButton.Visible = ButtonClear.Visible, false);
             ButtonCustom = new InputButtonSettings(() => { }, false);
@@ -97,11 +100,11 @@ namespace DevComponents.DotNetBar.Controls
             m_DropDownButton.Click += (s, e) => ShowDropDown();
             m_Text.Click += (s, e) => ShowDropDown();
             m_ClearButton.Click += (s, e) => Clear();
-            m_Tree.NodeClick += (s, e) => { if (TrySelect(e.Node, eTreeAction.Mouse)) m_DropDown?.Close(); };
+            m_Tree.NodeClick += (s, e) => { if (TrySelect(e.Node, eTreeAction.Mouse)) m_DropDown?.Hide(); };
             m_Tree.KeyDown += (s, e) =>
             {
-                if (e.KeyCode == Keys.Enter && m_Tree.SelectedNode != null && TrySelect(m_Tree.SelectedNode, eTreeAction.Keyboard)) m_DropDown?.Close();
-                else if (e.KeyCode == Keys.Escape) m_DropDown?.Close();
+                if (e.KeyCode == Keys.Enter && m_Tree.SelectedNode != null && TrySelect(m_Tree.SelectedNode, eTreeAction.Keyboard)) m_DropDown?.Hide();
+                else if (e.KeyCode == Keys.Escape) m_DropDown?.Hide();
             };
         }
 
@@ -172,16 +175,28 @@ namespace DevComponents.DotNetBar.Controls
         void ShowDropDown()
         {
             if (!Enabled) return;
+            if (m_DropDown != null && m_DropDown.Visible) { m_DropDown.Hide(); return; }
             PopupShowing?.Invoke(this, EventArgs.Empty);
             if (m_DropDown == null)
             {
-                m_DropDown = new ToolStripDropDown { Padding = Padding.Empty, AutoClose = true };
-                m_DropDown.Items.Add(new ToolStripControlHost(m_Tree) { Margin = Padding.Empty, Padding = Padding.Empty, AutoSize = false });
+                m_Tree.Dock = DockStyle.Fill;
+                m_DropDown = new Form { FormBorderStyle = FormBorderStyle.None, ShowInTaskbar = false, StartPosition = FormStartPosition.Manual, Padding = new Padding(1), BackColor = SystemColors.ControlDark };
+                m_DropDown.Controls.Add(m_Tree);
+                m_DropDown.VisibleChanged += (s, e) => { if (m_DropDown.Visible) Application.AddMessageFilter(this); else Application.RemoveMessageFilter(this); };
             }
-            ToolStripItem host = m_DropDown.Items[0];
-            host.Size = new Size(Width, DropDownHeight);
-            m_DropDown.Show(this, new Point(0, Height));
+            m_DropDown.Bounds = new Rectangle(PointToScreen(new Point(0, Height)), new Size(Width, DropDownHeight));
+            m_DropDown.Show(FindForm());
             m_Tree.Focus();
+        }
+
+        /// <summary>A mouse press outside the open drop-down and the combo closes the drop-down.</summary>
+        bool IMessageFilter.PreFilterMessage(ref Message m)
+        {
+            const int WM_LBUTTONDOWN = 0x201, WM_RBUTTONDOWN = 0x204, WM_NCLBUTTONDOWN = 0xA1;
+            if ((m.Msg == WM_LBUTTONDOWN || m.Msg == WM_RBUTTONDOWN || m.Msg == WM_NCLBUTTONDOWN)
+                && !m_DropDown.Bounds.Contains(Cursor.Position) && !RectangleToScreen(ClientRectangle).Contains(Cursor.Position))
+                m_DropDown.Hide();
+            return false;
         }
 
         protected override void OnKeyDown(KeyEventArgs e)
@@ -202,7 +217,7 @@ namespace DevComponents.DotNetBar.Controls
 
         protected override void Dispose(bool disposing)
         {
-            if (disposing) { m_DropDown?.Dispose(); m_Tree.Dispose(); }
+            if (disposing) { Application.RemoveMessageFilter(this); m_DropDown?.Dispose(); m_Tree.Dispose(); }
             base.Dispose(disposing);
         }
     }

@@ -40,7 +40,9 @@ namespace DevComponents.DotNetBar
 
         public ButtonX() { Shortcuts = new ShortcutsCollection(null); }
 
-        public override string Text { get => m_Text ?? base.Text; set { m_Text = value; base.Text = Markup.Strip(value); } }
+        bool m_PaintingFace;
+
+        public override string Text { get => m_PaintingFace ? string.Empty : m_Text ?? base.Text; set { m_Text = value; base.Text = Markup.Strip(value); } }
         public bool Checked { get => m_Checked; set { m_Checked = value; Invalidate(); } }
         public bool AutoCheckOnClick { get; set; }
         public SubItemsCollection SubItems => m_PopupHolder.SubItems;
@@ -93,9 +95,14 @@ namespace DevComponents.DotNetBar
             if (SubItems.Count > 0) Expanded = true;
         }
 
+        /// <summary>The face as a Button draws it; the caption over the whole face, as DotNetBar draws it (a Button
+        /// leaves out a caption taller than its face less its 4-pixel border).</summary>
         protected override void OnPaint(PaintEventArgs e)
         {
-            base.OnPaint(e);
+            m_PaintingFace = true;
+            try { base.OnPaint(e); }
+            finally { m_PaintingFace = false; }
+            TextRenderer.DrawText(e.Graphics, base.Text, Font, ClientRectangle, Enabled ? ForeColor : SystemColors.GrayText, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter | TextFormatFlags.EndEllipsis);
             if (m_Checked)
                 ControlPaint.DrawBorder(e.Graphics, ClientRectangle, SystemColors.Highlight, ButtonBorderStyle.Solid);
         }

@@ -309,7 +309,8 @@ namespace DevComponents.DotNetBar
             }
         }
 
-        public override string Text { get => base.Text ?? m_Command?.Text; set => base.Text = value; }
+        /// <summary>A command's text, when it has one, stands for the item's own (as for the other values the item follows).</summary>
+        public override string Text { get => m_Command?.Text ?? base.Text; set => base.Text = value; }
         public override bool Enabled { get => base.Enabled && (m_Command == null || m_Command.Enabled); set => base.Enabled = value; }
 
 
