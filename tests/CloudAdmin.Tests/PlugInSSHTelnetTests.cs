@@ -210,7 +210,7 @@ namespace CloudAdmin.Tests
             });
         }
 
-        /// <summary>The entry of the navigation tree's context menu for the item, as the menu shows it when it opens.</summary>
+        /// <summary>The entry of the navigation tree's context menu for the item, as the menu shows it when it opens (once: the entries of an earlier opening are gone).</summary>
         static ToolStripItem MenuItem(MainFormHarness h, string item, string text)
         {
             UserSteps.Select(h, item);
@@ -218,7 +218,7 @@ namespace CloudAdmin.Tests
             {
                 ContextMenuStrip menu = h.Form.NavigationTree.ContextMenuStrip;
                 menu.Show(h.Form.NavigationTree, System.Drawing.Point.Empty);
-                ToolStripItem found = All(menu.Items).First(cp => cp.Text == text);
+                ToolStripItem found = All(menu.Items).Single(cp => cp.Text == text);
                 menu.Close();
                 return found;
             });

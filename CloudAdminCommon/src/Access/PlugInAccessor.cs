@@ -107,6 +107,8 @@ namespace CloudAdminCommon.Access
                 if (added != null)
                     items.AddRange(added);
             }
+            // The menus that show them remove the entries tagged so when they close.
+            items.ForEach(cp => cp.Tag = "ExtensionItem");
             return items;
         }
 
