@@ -364,6 +364,7 @@ namespace CloudAdmin.Tests
         {
             using (MainFormHarness h = new MainFormHarness(() => Add("srv1", Root(NodeTypeIds.FolderConnections), NodeTypeIds.Connection)))
             {
+                Assert.True(h.Run(() => Field<DevComponents.DotNetBar.ButtonItem>(h.Form, "buttonItemProtectionMode").Visible));   // File > Protection Mode
                 h.Answer(ConsoleText("ChangeProtectionMethod_Question"), "Yes");
                 h.Answer<CloudAdminCommon.Dialogs.DialogChangePwd>(d => { Fill(d, "secret", "secret"); Press(d, "OK"); });
                 h.Run(() => Click(h.Form, "buttonItemProtModeEnvironmentPwd_Click"));
@@ -496,6 +497,7 @@ namespace CloudAdmin.Tests
                 // the user's next login
                 using (MainFormHarness h = new MainFormHarness(login))
                 {
+                    Assert.Equal(new[] { false, true }, h.Run(() => new[] { "buttonItemProtectionMode", "buttonItemSecurity" }.Select(cp => Field<DevComponents.DotNetBar.ButtonItem>(h.Form, cp).Visible).ToArray()));
                     string groups = null;
                     h.Answer(d => MainFormHarness.Controls(d).Any(cp => cp.Text == ConsoleText("AssignedSecurityGroupsHeader")),
                         d => { groups = string.Join("|", MainFormHarness.Controls(d).Select(cp => cp.Text)); Press(d, "OK"); });

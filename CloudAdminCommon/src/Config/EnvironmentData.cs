@@ -3,10 +3,10 @@ using System;
 namespace CloudAdminCommon.Config
 {
     /// <summary>
-    /// Kinds of environment. The parts spell them several ways: a local data file is File, Local
-    /// or Settings; a central database is Database, DB, Central, ConfigfileSQL, Application or
-    /// Custom (a database connection string given on the command line). Offline is the local
-    /// copy of a central environment.
+    /// Kinds of environment. The parts spell them several ways: a local data file is File, Local,
+    /// Settings or Offline (the main window's name for it); a central database is Database, DB,
+    /// Central, ConfigfileSQL, Application or Custom (a database connection string given on the
+    /// command line).
     /// </summary>
     public enum EnvironmentTypes
     {
@@ -19,7 +19,7 @@ namespace CloudAdminCommon.Config
         ConfigfileSQL = Database,
         Application = Database,
         Custom = Database,
-        Offline = 2
+        Offline = File
     }
 
     /// <summary>
