@@ -178,6 +178,7 @@ namespace CloudAdmin.Tests
                 });
                 Menu(h, "Administration", "Default Properties");
                 Assert.Contains("<Port>2222</Port>", DataAccessor.PropertiesGet(DataAccessor.ID_DEFAULT_CONNECTION, NodeTypeIds.Connection, NodeRolePropertyIds.ConnectionProperties));
+                Assert.Null(DataAccessor.BaseItemGet(DataAccessor.ID_DEFAULT_CONNECTION));
 
                 bool saveTreeView = ConfigDataAccessor.ApplicationSettings.SaveTreeView;
                 h.Answer<CustomPropertiesDialog>(form =>

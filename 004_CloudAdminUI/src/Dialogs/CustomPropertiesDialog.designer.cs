@@ -1028,7 +1028,7 @@ namespace CloudAdminUI.Dialogs
                         if (change.newProperties != null)
                         {
                             if ((m_DefaultSettingsMode &&
-                                 (change.newProperties.PropertiesId == BaseIds.NodeRolePropertyIds.BaseRoles ||
+                                 (change.newProperties.PropertiesId == BaseIds.NodeRolePropertyIds.BaseProperties || change.newProperties.PropertiesId == BaseIds.NodeRolePropertyIds.BaseRoles ||
                                   change.newProperties.PropertiesId == BaseIds.NodeRolePropertyIds.BaseSecurity)) ||
                                 (m_QuickConnectMode &&
                                  (change.newProperties.PropertiesId == BaseIds.NodeRolePropertyIds.BaseProperties || change.newProperties.PropertiesId == BaseIds.NodeRolePropertyIds.BaseRoles ||
