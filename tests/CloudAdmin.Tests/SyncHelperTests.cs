@@ -282,19 +282,27 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
-        public void CsvImportOnlyAddsNewRowsAndKeepsTheStoredSettings()
+        public void CsvImportOnlyAddsNewRowsKeepsTheStoredSettingsAndDeletesMissingRowsOnlyWhenAsked()
         {
             string csv = Path.Combine(m_Env.Dir, "import.csv");
-            File.WriteAllLines(csv, new[] { "ConnectionName;ConnectionDestination", "srv1;srv1.corp", "bad;line;extra" });
+            File.WriteAllLines(csv, new[] { "ConnectionName;ConnectionDestination", "srv1;srv1.corp", "srv2;srv2.corp", "bad;line;extra" });
             Guid folder = SyncTestEnvironment.AddItem("Import", DataAccessor.GetRootItem(NodeTypeIds.FolderConnections).ItemId, NodeTypeIds.FolderConnections);
-            Guid manual = SyncTestEnvironment.AddItem("manual", folder, NodeTypeIds.Connection);
-            CsvProperties props = new CsvProperties { SourceFile = csv, ImportOnly = true, MessageImport = true, DeleteOption = SyncOptions.SyncDeleteOptions.RemoveClients };
+            SyncTestEnvironment.AddItem("gone", folder, NodeTypeIds.Connection);
+            Guid srv1 = SyncTestEnvironment.AddItem("srv1", folder, NodeTypeIds.Connection);
+            SyncTestEnvironment.SetProperties(srv1, NodeRolePropertyIds.ConnectionProperties, new ConnectionProperties { Destination = "srv1.stored" });
+            // as Program.Main's import: without /syncdeleteoption NoDelete, then Delete
+            CsvProperties props = new CsvProperties { SourceFile = csv, ImportOnly = true, MessageImport = true, DeleteOption = SyncOptions.SyncDeleteOptions.NoDelete };
 
             Assert.True(PlugInSync.Helper.SyncHelper.SyncCsv(null, folder, props, null, true, null));
+            Assert.Equal(new[] { "gone", "srv1", "srv2" }, DataAccessor.BaseItemGetChilds(folder).Select(cp => cp.Text).OrderBy(cp => cp));
+            Assert.Contains("Import into 'Import': 1 new, 0 changed, 0 deleted", m_Env.Output);
+            props.DeleteOption = SyncOptions.SyncDeleteOptions.RemoveClients;
+            Assert.True(PlugInSync.Helper.SyncHelper.SyncCsv(null, folder, props, null, true, null));
 
-            Assert.Equal(new[] { "manual", "srv1" }, DataAccessor.BaseItemGetChilds(folder).Select(cp => cp.Text).OrderBy(cp => cp));
+            Assert.Equal(new[] { "srv1", "srv2" }, DataAccessor.BaseItemGetChilds(folder).Select(cp => cp.Text).OrderBy(cp => cp));
+            Assert.Equal("srv1.stored", SyncTestEnvironment.GetProperties<ConnectionProperties>(srv1, NodeRolePropertyIds.ConnectionProperties).Destination);
             Assert.Null(DataAccessor.PropertiesGet(folder, NodeTypeIds.FolderConnections, NodeRolePropertyIds.Sync_Folder_Csv));
-            Assert.Contains("Import into 'Import': 1 new", m_Env.Output);
+            Assert.Contains("Import into 'Import': 0 new, 0 changed, 1 deleted", m_Env.Output);
             Assert.False(PlugInSync.Helper.SyncHelper.SyncCsv(null, folder, new CsvProperties { SourceFile = Path.Combine(m_Env.Dir, "none.csv") }, null, true, null));
         }
 

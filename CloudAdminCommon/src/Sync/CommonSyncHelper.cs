@@ -77,13 +77,10 @@ namespace CloudAdminCommon.Helper
                     specialParams[item.ItemId] = param.ComputerName;
             }
 
-            if (!options.ImportOnly)
+            foreach (IBaseItem item in existing)
             {
-                foreach (IBaseItem item in existing)
-                {
-                    if (!matched.Contains(item) && HandleMissing(item, options.DeleteOption))
-                        counts.Removed++;
-                }
+                if (!matched.Contains(item) && HandleMissing(item, options.DeleteOption))
+                    counts.Removed++;
             }
         }
 

@@ -20,7 +20,7 @@ namespace CloudAdminCommon.Helper
         }
 
         public SyncDeleteOptions DeleteOption = SyncDeleteOptions.Delete;
-        /// <summary>Only new items are added; existing ones are neither changed nor deleted.</summary>
+        /// <summary>Only new items are added; existing ones are not changed (missing ones still follow DeleteOption).</summary>
         public bool ImportOnly;
         /// <summary>The result is reported as an import message.</summary>
         public bool MessageImport;
