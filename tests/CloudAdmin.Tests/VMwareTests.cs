@@ -145,7 +145,7 @@ namespace CloudAdmin.Tests
                 Assert.Equal(folder, SyncTestEnvironment.GetProperties<EsxMachineProperties>(db01.ItemId, NodeRolePropertyIds.VMware_Connection).EsxHostId);
 
                 // the page's other protocol mapping: every machine RDP, on the same items
-                h.Run(() => Find<ComboBox>(page, "comboBoxExProtocol").SelectedIndex = 1);
+                h.Run(() => Find<ComboBox>(page, "comboBoxExProtocol").SelectedIndex = Find<ComboBox>(page, "comboBoxExProtocol").FindStringExact("Always RDP"));
                 Assert.True(h.Run(() => SyncFromPage(page)));
                 ProgramUi.Close(h, dialog, false);
                 Assert.Equal(ConnectionProtocols.RDP, Connection(SyncTestEnvironment.Child(host.ItemId, "db01")).Protocol);

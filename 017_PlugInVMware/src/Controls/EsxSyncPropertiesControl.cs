@@ -115,9 +115,9 @@ namespace PlugInVMware.Controls
             comboBoxExMapping.Items.Add(new KeyValueIntString(1,
                                         PlugInVMware.Properties.Resources.SyncMapping_IPv4Name));
             
-            comboBoxExProtocol.Items.Add(new KeyValueIntString(0,
-                                       PlugInVMware.Properties.Resources.VMwareSettings_UseProtocolAlwaysRDP));
             comboBoxExProtocol.Items.Add(new KeyValueIntString(1,
+                                       PlugInVMware.Properties.Resources.VMwareSettings_UseProtocolAlwaysRDP));
+            comboBoxExProtocol.Items.Add(new KeyValueIntString(0,
                                        PlugInVMware.Properties.Resources.VMwareSettings_UseProtocolWindowsOthers));
 
             //disable sections if not necessary
