@@ -198,8 +198,8 @@ namespace CloudAdmin.Tests
                 h.Run(() => restart.PerformClick());
                 Assert.True(h.Answered);
                 Assert.Equal(reboots + 1, count("reboot"));
-                Assert.Contains(h.Messages, cp => cp.ToString().Contains("No credentials configured"));
-                Assert.Contains(h.Messages, cp => cp.ToString().Contains("Error during executing Command"));
+                Assert.Contains(h.Messages, cp => cp.ToString().Contains("No credentials configured for the server linux2."));
+                Assert.Contains(h.Messages, cp => cp.ToString().Contains("Error during executing Command to shutdown or restart the server linux3"));
 
                 // Shut down the one server.
                 h.Answer("Would you like to shutdown the chosen server(s)? (The Server will be closed immediately, no users will be notified)", "Yes");
