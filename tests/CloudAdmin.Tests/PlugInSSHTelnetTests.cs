@@ -198,8 +198,8 @@ namespace CloudAdmin.Tests
                 h.Run(() => restart.PerformClick());
                 Assert.True(h.Answered);
                 Assert.Equal(reboots + 1, count("reboot"));
-                Assert.Contains(h.Messages, cp => cp.ToString().Contains("No credentials configured"));
-                Assert.Contains(h.Messages, cp => cp.ToString().Contains("Error during executing Command"));
+                Assert.Contains(h.Messages, cp => cp.ToString().Contains("No credentials configured for the server linux2."));
+                Assert.Contains(h.Messages, cp => cp.ToString().Contains("Error during executing Command to shutdown or restart the server linux3"));
 
                 // Shut down the one server.
                 h.Answer("Would you like to shutdown the chosen server(s)? (The Server will be closed immediately, no users will be notified)", "Yes");
@@ -210,7 +210,7 @@ namespace CloudAdmin.Tests
             });
         }
 
-        /// <summary>The entry of the navigation tree's context menu for the item, as the menu shows it when it opens.</summary>
+        /// <summary>The entry of the navigation tree's context menu for the item, as the menu shows it when it opens (once: the entries of an earlier opening are gone).</summary>
         static ToolStripItem MenuItem(MainFormHarness h, string item, string text)
         {
             UserSteps.Select(h, item);
@@ -218,7 +218,7 @@ namespace CloudAdmin.Tests
             {
                 ContextMenuStrip menu = h.Form.NavigationTree.ContextMenuStrip;
                 menu.Show(h.Form.NavigationTree, System.Drawing.Point.Empty);
-                ToolStripItem found = All(menu.Items).First(cp => cp.Text == text);
+                ToolStripItem found = All(menu.Items).Single(cp => cp.Text == text);
                 menu.Close();
                 return found;
             });
