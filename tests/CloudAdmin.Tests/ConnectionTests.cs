@@ -1,10 +1,12 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
+using System.Threading;
 using System.Windows.Forms;
 using CloudAdminAPI.BaseIds;
 using CloudAdminAPI.DataObjects;
@@ -294,6 +296,8 @@ namespace CloudAdmin.Tests
                     h.Form.NavigationTree.SelectedNode = ProgramUi.Find(h.Form.NavigationTree.Nodes, folder);
                     ContextMenuStrip menu = h.Form.NavigationTree.ContextMenuStrip;
                     menu.Show(h.Form.NavigationTree, new System.Drawing.Point(5, 5));
+                    // it names the commands as the Edit menu does
+                    Assert.Subset(new HashSet<string>(menu.Items.Cast<ToolStripItem>().Select(cp => cp.Text.Replace("&", ""))), new HashSet<string> { "New", "Rename", "Delete", "Cut", "Copy", "Paste", "Properties..." });
                     MenuItem import = ProgramUi.Field<MenuItem>(h.Form, "buttonItemStandardEdit").SubItems.Cast<MenuItem>().Single(cp => cp.Name == "buttonItemImportRdpFiles");
                     menu.Close();
                     ProgramUi.Click(import);
@@ -319,6 +323,17 @@ namespace CloudAdmin.Tests
             }
         }
 
+        /// <summary>The X server's map state of the window (xwininfo).</summary>
+        static string MapState(IntPtr window)
+        {
+            using (Process xwininfo = Process.Start(new ProcessStartInfo("xwininfo", "-id " + window) { UseShellExecute = false, RedirectStandardOutput = true }))
+            {
+                string info = xwininfo.StandardOutput.ReadToEnd();
+                xwininfo.WaitForExit();
+                return System.Text.RegularExpressions.Regex.Match(info, "Map State: (\\w+)").Groups[1].Value;
+            }
+        }
+
         [Fact]
         public void QuickConnectToATypedHostWithRdpOpensATab_TheHistoryKeepsTheHost_TheFullDialogGetsTheHost()
         {
@@ -330,6 +345,9 @@ namespace CloudAdmin.Tests
                 {
                     h.Press(Keys.Control | Keys.Q);
                     QuickConnectControl quick = ProgramUi.Field<QuickConnectControl>(h.Form, "m_QuickConnectControl");
+                    // the floating window is on the screen: X maps it
+                    IntPtr window = h.Run(() => quick.FindForm().Handle);
+                    Assert.True(SpinWait.SpinUntil(() => MapState(window) == "IsViewable", 5000), "map state " + MapState(window));
                     string host = "127.0.0.1:" + Port(listener);
                     h.Run(() =>
                     {

@@ -158,7 +158,7 @@ namespace CloudAdmin.Tests
                     Field(form, "General", "Name:").Text = "web1a";
                     form.AcceptButton.PerformClick();
                 });
-                Menu(h, "Edit", "Properties");
+                Menu(h, "Edit", "Properties...");
                 Assert.Equal(new[] { "web1a", "web2" }, h.Run(() => Texts(Find(h.Form.NavigationTree.Nodes, "Servers").Nodes)));
 
                 // two items of one type: only the changed field is written to both
@@ -168,7 +168,7 @@ namespace CloudAdmin.Tests
                     Field(form, "General", "Description:").Text = "both";
                     form.AcceptButton.PerformClick();
                 });
-                Menu(h, "Edit", "Properties");
+                Menu(h, "Edit", "Properties...");
                 Assert.Equal(new[] { "web1a", "both", "web2", "both" }, new[] { web1, web2 }.SelectMany(cp => new[] { DataAccessor.BaseItemGet(cp).Text, DataAccessor.BaseItemGet(cp).Description }));
 
                 h.Answer<CustomPropertiesDialog>(form =>
@@ -328,7 +328,7 @@ namespace CloudAdmin.Tests
             {
                 AdvTree tree = h.Form.NavigationTree;
                 Func<string[]> newMenu = () => h.Run(() => MainFormHarness.Controls(h.Form).OfType<ToolStrip>().Single(cp => cp.Name == "barMenu").Items.OfType<ToolStripMenuItem>()
-                    .Single(cp => cp.Text == "&Edit").DropDownItems.OfType<ToolStripMenuItem>().Single(cp => cp.Text == "New").DropDownItems.Cast<ToolStripItem>().Select(cp => cp.Text).ToArray());
+                    .Single(cp => cp.Text == "&Edit").DropDownItems.OfType<ToolStripMenuItem>().Single(cp => cp.Text == "&New").DropDownItems.Cast<ToolStripItem>().Select(cp => cp.Text).ToArray());
                 Select(h, "Credentials");
                 Assert.Equal(new[] { "Folder", "Credentials" }, newMenu());
                 Select(h, "Favorites");
@@ -346,7 +346,7 @@ namespace CloudAdmin.Tests
                 // items of two types edited together
                 h.Run(() => tree.SelectedNodes.Add(Find(tree.Nodes, "admin")));
                 h.Answer("Items of different types selected", "OK");
-                Menu(h, "Edit", "Properties");
+                Menu(h, "Edit", "Properties...");
                 Assert.True(h.Answered);
                 Assert.Equal(Root(NodeTypeIds.FolderConnections), DataAccessor.BaseItemGet(servers).ParentItemId);
                 Assert.Equal(new[] { "srv1" }, h.Run(() => Texts(Find(tree.Nodes, "Sub").Nodes)));

@@ -79,6 +79,8 @@ namespace CloudAdmin.Tests
                 h.Run(() =>
                 {
                     ssh = UserSteps.Page(dialog, SshTelnetIds.Properties_SSH_Connection);
+                    // its buttons show their captions
+                    Assert.All(MainFormHarness.Controls(ssh).OfType<DevComponents.DotNetBar.ButtonX>(), cp => Assert.True(CaptionDrawn(cp), cp.Name));
                     ComboBoxEx sessions = UserSteps.Find<ComboBoxEx>(ssh, "comboBoxExSession");
                     // Mono's registry keeps key names in lower case; PuTTY gets the file's name back.
                     Assert.Equal(new[] { " (None)", "web server" }, sessions.Items.Cast<object>().Select(cp => cp.ToString()));
@@ -208,6 +210,22 @@ namespace CloudAdmin.Tests
                 Assert.True(h.Answered);
                 Assert.Equal(shutdowns + 1, count("init 0"));
             });
+        }
+
+        /// <summary>True when the button, painted as on the screen, shows text pixels (unlike its face) inside its border and focus frame.</summary>
+        static bool CaptionDrawn(Control button)
+        {
+            using (System.Drawing.Bitmap bitmap = new System.Drawing.Bitmap(button.Width, button.Height))
+            using (System.Drawing.Graphics graphics = System.Drawing.Graphics.FromImage(bitmap))
+            {
+                typeof(Control).GetMethod("OnPaint", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(button, new object[] { new PaintEventArgs(graphics, button.ClientRectangle) });
+                System.Drawing.Color face = bitmap.GetPixel(5, 5);
+                for (int x = 6; x < button.Width - 6; x++)
+                    for (int y = 6; y < button.Height - 6; y++)
+                        if (bitmap.GetPixel(x, y) != face)
+                            return true;
+                return false;
+            }
         }
 
         /// <summary>The entry of the navigation tree's context menu for the item, as the menu shows it when it opens (once: the entries of an earlier opening are gone).</summary>

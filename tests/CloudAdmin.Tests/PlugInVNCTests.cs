@@ -51,11 +51,14 @@ namespace CloudAdmin.Tests
                 UserSteps.Run(() =>
                 {
                     itemId = UserSteps.AddConnection("vnc", new ConnectionProperties { Protocol = ConnectionProtocols.VNC, Destination = "127.0.0.1" }, PlugInVNC.PlugInVNC.NodeRole_VNC);
-                    UserSteps.AssignCredential(itemId, "vncuser", "secret12");
+                    SyncTestEnvironment.AddCredential("vncuser", "secret12");
                     proxyCredential = SyncTestEnvironment.AddCredential("proxyuser", "proxypw");
                 }, h =>
                 {
                     CustomPropertiesDialog dialog = UserSteps.Properties(h, "vnc");
+                    // the connection's credential chosen from the credentials tree with the mouse
+                    Pick(h, h.Run(() => MainFormHarness.Controls(UserSteps.Page(dialog, NodeRolePropertyIds.CredAssignment)).OfType<ComboTree>().Single()), "vncuser", false);
+                    ComboTree proxy = null;
                     h.Run(() =>
                     {
                         Control page = UserSteps.Page(dialog, PlugInVNC.PlugInVNC.Properties_VNC_Connection);
@@ -64,10 +67,10 @@ namespace CloudAdmin.Tests
                         UserSteps.Find<ComboBoxEx>(page, "comboBoxExProxyType").SelectedIndex = (int)VNCProxyTypes.Socks5;
                         UserSteps.Find<TextBox>(page, "textBoxProxyIp").Text = "127.0.0.2";
                         UserSteps.Find<MaskedTextBox>(page, "textBoxProxyPort").Text = "1080";
-                        // the proxy credential chosen from the credentials tree
-                        ComboTree credentials = UserSteps.Find<ComboTree>(page, "comboTreeCredentials");
-                        credentials.SelectedNode = All(credentials.Nodes).Single(cp => cp.Text == "proxyuser");
+                        proxy = UserSteps.Find<ComboTree>(page, "comboTreeCredentials");
                     });
+                    // the proxy credential with the keys
+                    Pick(h, proxy, "proxyuser", true);
                     UserSteps.Ok(h, dialog);
                     VNCConnectionProperties stored = UserSteps.FromFile<VNCConnectionProperties>(h, itemId, PlugInVNC.PlugInVNC.Properties_VNC_Connection);
                     Assert.Equal(port + " ZRLE Socks5 127.0.0.2 1080 " + proxyCredential,
@@ -94,6 +97,36 @@ namespace CloudAdmin.Tests
                 server.Kill();
                 Directory.Delete(dir, true);
             }
+        }
+
+        /// <summary>Chooses the entry from the combo's drop-down tree as the user does: the mouse opens it with the arrow and
+        /// clicks the entry, the keys open it with Alt+Down, move with Down and take the entry with Enter. The tree opens
+        /// below the combo, as wide as it, and closes with the choice.</summary>
+        static void Pick(MainFormHarness h, ComboTree combo, string text, bool keys)
+        {
+            if (keys)
+                h.Press(Keys.Alt | Keys.Down, combo);
+            else
+                h.Run(() => combo.Controls.OfType<Button>().Single(cp => cp.Text == "▾").PerformClick());
+            AdvTree tree = h.Run(() => Application.OpenForms.Cast<Form>().Where(cp => cp.Visible).SelectMany(MainFormHarness.Controls).OfType<AdvTree>().SingleOrDefault(cp => cp.Nodes == combo.Nodes));
+            Assert.True(tree != null, "the drop-down did not open");
+            h.Run(() =>
+            {
+                System.Drawing.Rectangle shown = tree.RectangleToScreen(tree.ClientRectangle), below = combo.RectangleToScreen(combo.ClientRectangle);
+                Assert.True(Math.Abs(shown.Top - below.Bottom) <= 2 && Math.Abs(shown.Left - below.Left) <= 2 && shown.Width >= below.Width - 4 && shown.Width <= below.Width, shown + " below " + below);
+                Assert.True(shown.Height >= 100, "height " + shown.Height);
+            });
+            Node node = h.Run(() => All(combo.Nodes).Single(cp => cp.Text == text));
+            if (keys)
+            {
+                for (int i = 0; i < 10 && h.Run(() => tree.SelectedNode != node); i++)
+                    h.Press(Keys.Down, tree);
+                h.Press(Keys.Enter, tree);
+            }
+            else
+                h.Click(tree, () => node);
+            Assert.Equal(text, h.Run(() => combo.SelectedNode?.Text));
+            Assert.False(h.Run(() => tree.FindForm().Visible), "the drop-down stayed open");
         }
 
         static System.Collections.Generic.IEnumerable<Node> All(NodeCollection nodes)

@@ -302,17 +302,19 @@ namespace DevComponents.DotNetBar
             get => m_Command;
             set
             {
-                if (m_Command != null) m_Command.Changed -= UpdateViews;
+                if (m_Command != null) { m_Command.Changed -= UpdateViews; m_Command.TextSet -= TakeText; }
                 m_Command = value;
-                if (m_Command != null) m_Command.Changed += UpdateViews;
+                if (m_Command != null) { m_Command.Changed += UpdateViews; m_Command.TextSet += TakeText; }
                 UpdateViews();
             }
         }
 
-        /// <summary>A command's text, when it has one, stands for the item's own (as for the other values the item follows).</summary>
-        public override string Text { get => m_Command?.Text ?? base.Text; set => base.Text = value; }
+        public override string Text { get => base.Text ?? m_Command?.Text; set => base.Text = value; }
         public override bool Enabled { get => base.Enabled && (m_Command == null || m_Command.Enabled); set => base.Enabled = value; }
 
+
+        /// <summary>The command's new text replaces the item's (the item's own text set later stands until the next).</summary>
+        void TakeText(string text) => base.Text = text;
 
         /// <summary>Shows the current state again.</summary>
         public void Refresh() => UpdateViews();
@@ -452,11 +454,13 @@ namespace DevComponents.DotNetBar
 
         /// <summary>Raised when a value the items follow changes.</summary>
         internal event Action Changed;
+        /// <summary>Raised when Text is set: the items take it.</summary>
+        internal event Action<string> TextSet;
 
         public Command(IContainer container) { container?.Add(this); }
 
         public string Name { get; set; }
-        public string Text { get => m_Text; set { m_Text = value; Changed?.Invoke(); } }
+        public string Text { get => m_Text; set { m_Text = value; TextSet?.Invoke(value); Changed?.Invoke(); } }
         public Image Image { get => m_Image; set { m_Image = value; Changed?.Invoke(); } }
         public bool Enabled { get => m_Enabled; set { m_Enabled = value; Changed?.Invoke(); } }
         public bool Checked { get => m_Checked; set { m_Checked = value; Changed?.Invoke(); } }
