@@ -1,6 +1,8 @@
-// Stand-in for CefSharp.WinForms (ChromiumWebBrowser): loads pages over HTTP into a document of their elements, runs the page scripts the plug-in builds on it and raises the browser events on the UI thread; it renders nothing.
+// Stand-in for CefSharp.WinForms (ChromiumWebBrowser): loads pages over HTTP into a document of their elements, runs the page scripts the plug-in builds on it, asks its request handler for logins and raises the browser events on the UI thread; it renders nothing.
 using System;
 using System.Linq;
+using System.Net;
+using System.Text.RegularExpressions;
 using System.Threading.Tasks;
 using System.Windows.Forms;
 using HtmlDocumentStandIn;
@@ -99,7 +101,7 @@ namespace CefSharp
 
     namespace WinForms
     {
-        public class ChromiumWebBrowser : Control
+        public class ChromiumWebBrowser : Control, IWebBrowser
         {
             private readonly BrowserSession m_Session;
             private string m_Address;
@@ -107,7 +109,7 @@ namespace CefSharp
 
             public ChromiumWebBrowser(string address, object requestContext = null)
             {
-                m_Session = new BrowserSession { AcceptCertificate = (uri, certificate) => Cef.IgnoresCertificateErrors };
+                m_Session = new BrowserSession { AcceptCertificate = (uri, certificate) => Cef.IgnoresCertificateErrors, CredentialsRequested = AskRequestHandler };
                 m_Session.LoadStarted += (sender, e) =>
                     LoadingStateChanged?.Invoke(this, new LoadingStateChangedEventArgs(CanGoBack, CanGoForward, true));
                 m_Session.LoadFinished += Session_LoadFinished;
@@ -119,6 +121,8 @@ namespace CefSharp
             public event EventHandler<LoadingStateChangedEventArgs> LoadingStateChanged;
             public event EventHandler<TitleChangedEventArgs> TitleChanged;
             public event EventHandler<AddressChangedEventArgs> AddressChanged;
+
+            public IRequestHandler RequestHandler { get; set; }
 
             public bool CanGoBack => m_Session.CanGoBack;
             public bool CanGoForward => m_Session.CanGoForward;
@@ -166,6 +170,32 @@ namespace CefSharp
             public void ExecuteScriptAsync(string script)
             {
                 GetMainFrame().EvaluateScriptAsync(script);
+            }
+
+            /// <summary>
+            /// A server wants a login: the request handler gives it through the callback, as Chromium
+            /// asks it; with no handler, or when the handler declines, the server's answer shows.
+            /// </summary>
+            private NetworkCredential AskRequestHandler(Uri uri, bool refusedBefore, string challenge)
+            {
+                if (RequestHandler == null || string.IsNullOrEmpty(challenge))
+                    return null;
+                string scheme = challenge.Trim().Split(' ')[0].ToLowerInvariant();
+                string realm = Regex.Match(challenge, "realm=\"([^\"]*)\"", RegexOptions.IgnoreCase).Groups[1].Value;
+                var callback = new AuthCallback();
+                if (!RequestHandler.GetAuthCredentials(this, null, uri.GetLeftPart(UriPartial.Authority) + "/", false, uri.Host, uri.Port, realm, scheme, callback))
+                    return null;
+                return callback.Credential;
+            }
+
+            private class AuthCallback : IAuthCallback
+            {
+                public NetworkCredential Credential;
+
+                public void Continue(string username, string password)
+                {
+                    Credential = new NetworkCredential(username, password);
+                }
             }
 
             private void Session_LoadFinished(object sender, EventArgs e)

@@ -1,4 +1,4 @@
-// Stand-in for the CefSharp request-handler types: the interfaces, callbacks and enums the plug-in's request handlers are declared with; no browser calls them.
+// Stand-in for the CefSharp request-handler types: the interfaces, callbacks and enums the plug-in's request handlers are declared with; the browser asks its handler for credentials (GetAuthCredentials).
 namespace CefSharp
 {
     public interface IWebBrowser
@@ -64,6 +64,7 @@ namespace CefSharp
         void OnRenderProcessTerminated(IWebBrowser browserControl, IBrowser browser, CefTerminationStatus status);
         bool OnQuotaRequest(IWebBrowser browserControl, IBrowser browser, string originUrl, long newSize, IRequestCallback callback);
         void OnRenderViewReady(IWebBrowser browserControl, IBrowser browser);
+        bool GetAuthCredentials(IWebBrowser chromiumWebBrowser, IBrowser browser, string originUrl, bool isProxy, string host, int port, string realm, string scheme, IAuthCallback callback);
     }
 
     namespace Handler

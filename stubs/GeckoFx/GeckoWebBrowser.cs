@@ -118,7 +118,7 @@ namespace Gecko
         }
 
         /// <summary>A server wants a login: the prompt service fills it in, as a Gecko channel would ask it.</summary>
-        private static NetworkCredential AskPromptService(Uri uri, bool refusedBefore)
+        private static NetworkCredential AskPromptService(Uri uri, bool refusedBefore, string challenge)
         {
             if (!(PromptFactory.PromptServiceCreator?.Invoke() is nsIAuthPrompt2 prompt))
                 return null;

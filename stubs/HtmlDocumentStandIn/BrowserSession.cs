@@ -66,10 +66,11 @@ namespace HtmlDocumentStandIn
         public bool CanGoForward => m_Index >= 0 && m_Index < m_History.Count - 1;
 
         /// <summary>
-        /// Asked when a server wants a login (HTTP 401): the address and whether the credentials
-        /// given before were refused. Null gives up and shows the server's answer.
+        /// Asked when a server wants a login (HTTP 401): the address, whether the credentials
+        /// given before were refused and the server's challenge (WWW-Authenticate). Null gives up
+        /// and shows the server's answer.
         /// </summary>
-        public Func<Uri, bool, NetworkCredential> CredentialsRequested { get; set; }
+        public Func<Uri, bool, string, NetworkCredential> CredentialsRequested { get; set; }
 
         /// <summary>Asked when a server certificate does not validate; true accepts it.</summary>
         public Func<Uri, X509Certificate2, bool> AcceptCertificate { get; set; }
@@ -336,11 +337,12 @@ namespace HtmlDocumentStandIn
                         && CredentialsRequested != null && attempt < 3)
                     {
                         bool refusedBefore = credential != null;
+                        string challenge = httpResponse.Headers["WWW-Authenticate"];
                         NetworkCredential asked = null;
                         if (m_Ui != null)
-                            m_Ui.Send(_ => asked = CredentialsRequested(request.Url, refusedBefore), null);
+                            m_Ui.Send(_ => asked = CredentialsRequested(request.Url, refusedBefore, challenge), null);
                         else
-                            asked = CredentialsRequested(request.Url, refusedBefore);
+                            asked = CredentialsRequested(request.Url, refusedBefore, challenge);
                         if (asked != null)
                         {
                             credential = asked;

@@ -328,13 +328,26 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
-        public void BasicAuthentication_WithTheStoredCredential_ReachesTheProtectedPage()
+        public void BasicAuthentication_WithTheStoredCredential_ReachesTheProtectedPage_AWrongOneStaysAtThe401()
         {
-            UserSteps.Run(() => UserSteps.AssignCredential(AddWeb("basic", "basic", Engine(BrowserTypes.Gecko)), "alice", "s3cret"), h =>
+            UserSteps.Run(() =>
             {
-                IConnectionDocument tab = UserSteps.Open(h, "basic");
-                Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "basic" && m_Site.Count("/basic 200") == 1));
-                Assert.Equal(new[] { "/basic 401", "/basic 200" }, m_Site.Served);
+                UserSteps.AssignCredential(AddWeb("gecko", "basic", Engine(BrowserTypes.Gecko)), "alice", "s3cret");
+                UserSteps.AssignCredential(AddWeb("chromium", "basic", Engine(BrowserTypes.Chromium)), "alice", "s3cret");
+                UserSteps.AssignCredential(AddWeb("wrong", "basic", Engine(BrowserTypes.Chromium)), "alice", "guess");
+            }, h =>
+            {
+                IConnectionDocument gecko = UserSteps.Open(h, "gecko");
+                Assert.True(h.WaitUntil(() => Address(gecko) == m_Site.Address + "basic" && m_Site.Count("/basic 200") == 1));
+                IConnectionDocument chromium = UserSteps.Open(h, "chromium");
+                Assert.True(h.WaitUntil(() => Address(chromium) == m_Site.Address + "basic" && m_Site.Count("/basic 200") == 2), "chromium");
+                Assert.Equal(new[] { "/basic 401", "/basic 200", "/basic 401", "/basic 200" }, m_Site.Served);
+
+                // The wrong password is sent and refused; the page stays at the server's 401.
+                IConnectionDocument wrong = UserSteps.Open(h, "wrong");
+                Assert.True(h.WaitUntil(() => Address(wrong) == m_Site.Address + "basic"), "wrong");
+                Assert.Equal(2, m_Site.Count("/basic 200"));
+                Assert.True(m_Site.Count("/basic 401") > 3);
             });
         }
 

@@ -342,7 +342,7 @@ namespace PlugInHttp.Controls
 
         public void AuthenticateUsernamePwd(string username, string password)
         {
-            
+            chromiumBrowser.RequestHandler = new MyRequestHandler(username, password);
         }
 
         public HtmlRowData GetActiveElement()
