@@ -137,10 +137,8 @@ namespace CefSharp
                 m_Session.GoForward();
             }
 
-            /// <summary>Repaints and loads the page again.</summary>
-            public override void Refresh()
+            public void Reload()
             {
-                base.Refresh();
                 m_Session.Reload();
             }
 

@@ -96,10 +96,8 @@ namespace Gecko
             m_Session.GoForward();
         }
 
-        /// <summary>Repaints and loads the page again.</summary>
-        public override void Refresh()
+        public void Reload()
         {
-            base.Refresh();
             m_Session.Reload();
         }
 

@@ -14,6 +14,9 @@ using CloudAdminCommon.Helper;
 using PlugInHttp.Dialogs;
 using System.ComponentModel;
 using System.Runtime.InteropServices;
+using CefSharp;
+using CefSharp.WinForms;
+using Gecko;
 
 namespace PlugInHttp.Controls
 {
@@ -567,9 +570,14 @@ namespace PlugInHttp.Controls
         /// </summary>
         private void _Refresh()
         {
-            // This repaints the browser control through the WinForms Refresh method. It is not
-            // called through ICustomBrowser.
-            m_CustomBrowser.BrowserControl.Refresh();
+            // The WinForms WebBrowser reloads on Refresh. For the Chromium and Gecko controls
+            // Refresh only repaints, so they reload through their own Reload.
+            if (m_CustomBrowser.BrowserControl is ChromiumWebBrowser)
+                ((ChromiumWebBrowser)m_CustomBrowser.BrowserControl).Reload();
+            else if (m_CustomBrowser.BrowserControl is GeckoWebBrowser)
+                ((GeckoWebBrowser)m_CustomBrowser.BrowserControl).Reload();
+            else
+                m_CustomBrowser.BrowserControl.Refresh();
         }
         #endregion
 
