@@ -96,10 +96,8 @@ namespace Gecko
             m_Session.GoForward();
         }
 
-        /// <summary>Repaints and loads the page again.</summary>
-        public override void Refresh()
+        public void Reload()
         {
-            base.Refresh();
             m_Session.Reload();
         }
 
@@ -118,7 +116,7 @@ namespace Gecko
         }
 
         /// <summary>A server wants a login: the prompt service fills it in, as a Gecko channel would ask it.</summary>
-        private static NetworkCredential AskPromptService(Uri uri, bool refusedBefore)
+        private static NetworkCredential AskPromptService(Uri uri, bool refusedBefore, string challenge)
         {
             if (!(PromptFactory.PromptServiceCreator?.Invoke() is nsIAuthPrompt2 prompt))
                 return null;
