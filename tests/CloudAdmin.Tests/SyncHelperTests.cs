@@ -107,15 +107,7 @@ namespace CloudAdmin.Tests
 
         public static Node Find(NodeCollection nodes, Guid itemId)
         {
-            foreach (Node node in nodes)
-            {
-                if (node.Tag is Guid && (Guid)node.Tag == itemId)
-                    return node;
-                Node found = Find(node.Nodes, itemId);
-                if (found != null)
-                    return found;
-            }
-            return null;
+            return CloudAdminCommon.Helper.TreeHelper.GetNodeById(nodes, itemId);
         }
 
         /// <summary>Runs a menu item as a click on it does.</summary>
