@@ -74,13 +74,13 @@ namespace CloudAdminConsole.Helper
 
 				if (DataAccessor.StartPassThroughArgs)
 				{
-					var p = DataAccessor.StartPassThrough;
+					tmpPassThrough = DataAccessor.StartPassThrough;
 				}
 
-				// Pass-through sign-in applies to database environments with the profile option
-				// set, and to file environments whose protection grants admin rights without
-				// credentials.
-				if (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.DB && ProfileAccessor.Profile.PassThroughLogin
+				// Pass-through sign-in applies to database environments with the option set on
+				// the command line or else in the profile, and to file environments whose
+				// protection grants admin rights without credentials.
+				if (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.DB && tmpPassThrough
 				|| EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.File &&
 				(EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.PublicAsAdmin
 				|| EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.ReadOnlyAsGrantedAdmin))
