@@ -255,11 +255,14 @@ namespace CloudAdminConsole
                             BaseItem newItem = (BaseItem)((BaseItem)nodeItem).Clone();
                             // Copy item must be inserted as new item
                             // So we only copy data from other object with different ID
-                            newItem.ExternalId = nodeItem.ExternalId.ToString();
+                            newItem.ExternalId = nodeItem.ExternalId;
                             newItem.ItemId = Guid.NewGuid();
                             newItem.ParentItemId = destItem.ItemId;
-                            newItem.Description = string.Empty;
-                            newItem.Text = String.Empty;
+                            if (nodeItem.NodeTypeId != BaseIds.NodeTypeIds.FolderFavorites)
+                            {
+                                newItem.Description = string.Empty;
+                                newItem.Text = String.Empty;
+                            }
                             newItem.UserId = CloudAdminCommon.Access.DataAccessor.UserId;
                             // The tree has already placed a node carrying the source id under the
                             // new parent. It is found here and retagged with the new id so the
