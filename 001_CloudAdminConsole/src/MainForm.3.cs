@@ -441,8 +441,8 @@ namespace CloudAdminConsole
                         if (!DataAccessor.SecurityItemIsAllowedForIdent(item.ItemId, SecurityIdents.ChangeOfRoles))
                         {
                             p.UsageType = PropertiesUsageTypes.Deactivated;
-                            // PropertiesUsageSet receives null rather than the changed usage p.
-                            DataAccessor.PropertiesUsageSet(null);
+                            // PropertiesUsageSet receives the changed usage p.
+                            DataAccessor.PropertiesUsageSet(p);
                         }
                     }
                     else if (p.PropertiesId == NodeRolePropertyIds.CredAssignment)
@@ -450,7 +450,7 @@ namespace CloudAdminConsole
                         if (!DataAccessor.SecurityItemIsAllowedForIdent(item.ItemId, SecurityIdents.ChangeOfCreds))
                         {
                             p.UsageType = PropertiesUsageTypes.Deactivated;
-                            DataAccessor.PropertiesUsageSet(null);
+                            DataAccessor.PropertiesUsageSet(p);
                         }
                     }
                     else if (p.PropertiesId == NodeRolePropertyIds.BaseSecurity)
@@ -458,14 +458,14 @@ namespace CloudAdminConsole
                         if (!DataAccessor.SecurityItemIsAllowedForIdent(item.ItemId, SecurityIdents.SecurityItemAdmin))
                         {
                             p.UsageType = PropertiesUsageTypes.Deactivated;
-                            DataAccessor.PropertiesUsageSet(null);
+                            DataAccessor.PropertiesUsageSet(p);
                         }
                     }
                     else if (p.UsageType == PropertiesUsageTypes.Local &&
                              !DataAccessor.SecurityItemIsAllowedForIdent(item.ItemId, "_EditPer_"))
                     {
                         p.UsageType = PropertiesUsageTypes.Deactivated;
-                        DataAccessor.PropertiesUsageSet(null);
+                        DataAccessor.PropertiesUsageSet(p);
                     }
             }
         }
