@@ -580,6 +580,11 @@ namespace CloudAdminConsole
 
         private void bgwDelItems_ProgressChanged(object sender, ProgressChangedEventArgs e)
         {
+            if (progressWindow == null)
+            {
+                return;
+            }
+
             progressWindow.SetProgress(String.Format(Resources.DeleteItem, (string)e.UserState), e.ProgressPercentage);
         }
 
@@ -881,7 +886,8 @@ namespace CloudAdminConsole
                     // -1 and nothing is removed.
                     int currentIndex = -1;
                     Node currentParentNode = TreeHelper.GetNodeById(GetCurrentNavigationTree().Nodes, origParentId);
-                    foreach (Node cn in currentParentNode.Nodes)
+                    NodeCollection currentParentNodes = currentParentNode != null ? currentParentNode.Nodes : GetCurrentNavigationTree().Nodes;
+                    foreach (Node cn in currentParentNodes)
                     {
                         if ((Guid)cn.Tag == (Guid)origNode.Tag)
                         {
@@ -891,7 +897,7 @@ namespace CloudAdminConsole
 
                     if (currentIndex > -1)
                     {
-                        currentParentNode.Nodes.RemoveAt(currentIndex);
+                        currentParentNodes.RemoveAt(currentIndex);
                     }
                 }
             }
