@@ -540,9 +540,9 @@ namespace CloudAdminConsole
                 }
             }
 
-            // A session placed in a window is switched to full screen inside its client control
+            // A session placed in full screen is switched to full screen inside its client control
             // once it has connected.
-            if (connDoc.ClientControl != null && connDoc.ConnectionParameter.ConnPlace == ConnectionPlace.Window)
+            if (connDoc.ClientControl != null && connDoc.ConnectionParameter.ConnPlace == ConnectionPlace.FullScreen)
             {
                 connDoc.ClientControl.FullScreen();
             }
