@@ -68,9 +68,12 @@ namespace CloudAdminConsole
 
     private void timeOfflineReconnect_Tick(object sender, EventArgs e)
     {
-      // RunWorkerAsync throws if the worker is still busy. This can happen when a reconnect
-      // attempt takes longer than one interval.
-      backgroundWorkerOfflineReconnect.RunWorkerAsync();
+      // A tick that comes while a reconnect attempt still runs (one taking longer than the
+      // interval) is skipped, since RunWorkerAsync throws on a busy worker.
+      if (!backgroundWorkerOfflineReconnect.IsBusy)
+      {
+        backgroundWorkerOfflineReconnect.RunWorkerAsync();
+      }
     }
 
     private void backgroundWorkerOfflineReconnect_RunWorkerCompleted(object sender, System.ComponentModel.RunWorkerCompletedEventArgs e)
@@ -463,9 +466,9 @@ namespace CloudAdminConsole
                 dataInternal.UPConfig = Convert.ToBase64String(vSecureIT2.SetClearTextPassword(dialog.Username));
                 ConfigDataAccessor.InternalSettings = dataInternal;
                 ProfileAccessor.Profile.LastLoginDomain = string.Empty;
-                // The saved profile records the Windows type and a non-integrated logon together
-                // with the internal user name.
-                ProfileAccessor.Profile.LastLoginType = (int)vCCAuthType.Windows;
+                // The saved profile records the internal login type and a non-integrated logon
+                // together with the internal user name.
+                ProfileAccessor.Profile.LastLoginType = (int)vCCAuthType.LoginOwn;
                 ProfileAccessor.Profile.LastLoginUsername = dialog.Username;
                 ProfileAccessor.Profile.LastLoginIntegrated = false;
               }
