@@ -791,6 +791,7 @@ namespace CloudAdminConsole
         // m_RestoreConnections holds the connections to restore only while SetLayout runs. The
         // finally block clears it and sets it to null afterwards.
         this.m_RestoreConnections = new List<ConnStateParams>();
+        if (restoreConnections != null)
         foreach (ConnStateParams id in restoreConnections)
         {
           this.m_RestoreConnections.Add(id);
