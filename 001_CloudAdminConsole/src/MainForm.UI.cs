@@ -331,12 +331,8 @@ namespace CloudAdminConsole
 
 		bool IsWindowInLayout(Guid guid)
 		{
-			// True only when the Guid text occurs exactly once in the saved layout: both IndexOf
-			// and LastIndexOf find it, but the comparison is negated, so a single occurrence makes
-			// both results agree and the whole expression false; a missing Guid makes both -1 and
-			// also false. The result is therefore true only when the two searches disagree on
-			// being found, which cannot happen, so read this carefully before relying on it.
-			return (!(sandDockManager1.GetLayout().ToLower().IndexOf(guid.ToString().ToLower()) > -1 == sandDockManager1.GetLayout().ToLower().LastIndexOf(guid.ToString().ToLower()) > -1));
+			// True when the Guid text occurs in the saved layout, compared without regard to case.
+			return (sandDockManager1.GetLayout().ToLower().IndexOf(guid.ToString().ToLower()) > -1);
 		}
 
 		#endregion
@@ -608,7 +604,9 @@ namespace CloudAdminConsole
 		/// </summary>
 		private DockControl FindNextOrPreviousTab(bool prev)
 		{
-			// Throws if no tabbed document is active.
+			// Returns null if no tabbed document is active.
+			if (sandDockManager1.ActiveTabbedDocument == null)
+				return null;
 			ControlLayoutSystem lsys = sandDockManager1.ActiveTabbedDocument.LayoutSystem;
 			ControlLayoutSystem.DockControlCollection dcs = lsys.Controls;
 			DockControl dc = lsys.SelectedControl;
