@@ -559,13 +559,13 @@ namespace CloudAdminDataAccess
             }
         }
         /// <summary>
-        /// Empties the old list before swapping in the new one. Any list handed out earlier by
-        /// ConsoleUserGetAll therefore becomes empty, and a null argument leaves the cache holding
-        /// null.
+        /// Empties the old list before swapping in the new one, unless the same list is passed
+        /// back. Any other list handed out earlier by ConsoleUserGetAll therefore becomes empty,
+        /// and a null argument leaves the cache holding null.
         /// </summary>
         public void ConsoleUserSetList(List<ConsoleUser> users)
         {
-            if (m_ConsoleUsers != null)
+            if (m_ConsoleUsers != null && !ReferenceEquals(m_ConsoleUsers, users))
             {
                 m_ConsoleUsers.Clear();
             }
@@ -599,7 +599,7 @@ namespace CloudAdminDataAccess
         /// </summary>
         public void SecurityGroupSetList(List<SecurityGroup> groups)
         {
-            if (m_SecurityGroups != null)
+            if (m_SecurityGroups != null && !ReferenceEquals(m_SecurityGroups, groups))
             {
                 m_SecurityGroups.Clear();
             }
@@ -754,9 +754,15 @@ namespace CloudAdminDataAccess
             ds.Properties.AddRange(ExportHelper.ConvertIPropertiesItemDataList(m_Properties));
             ds.PropertiesUsage.AddRange(ExportHelper.ConvertIPropertiesItemUsageList(m_PropertiesUsage));
             ds.Roles.AddRange(ExportHelper.ConvertIBaseItemRoleAssignmentsList(m_BaseItemRoles));
-            ds.SecurityGroups.AddRange(m_SecurityGroups);
+            if (m_SecurityGroups != null)
+            {
+                ds.SecurityGroups.AddRange(m_SecurityGroups);
+            }
             ds.SecurityGroupAssignments.AddRange(m_SecurityGroupAssignments);
-            ds.ConsoleUsers.AddRange(m_ConsoleUsers);
+            if (m_ConsoleUsers != null)
+            {
+                ds.ConsoleUsers.AddRange(m_ConsoleUsers);
+            }
             // The assigned groups for the current user come from the desktop interface. If that
             // call throws, the export still succeeds and AssignedGroups keeps whatever value
             // XmlDataStruct gives it.
