@@ -1140,7 +1140,7 @@ namespace CloudAdminDataAccess
         public void ClearAll(Guid currentUserId)
         {
             this.xmlData.BaseItems.Clear();
-            this.xmlData.Logs.Clear();
+            if (this.xmlData.Logs != null) this.xmlData.Logs.Clear();
             this.xmlData.Properties.Clear();
             this.xmlData.PropertiesUsage.Clear();
             this.xmlData.Roles.Clear();
