@@ -45,8 +45,8 @@ namespace CloudAdminDataAccess
                     reader.Close();
             }
 
-            // Returns true even when serialization failed; only m_Exception records the failure.
-            return true;
+            // Returns false when serialization failed; m_Exception records the failure.
+            return m_Exception == null;
         }
 
         public bool ReadOfflineChanges()
