@@ -1218,6 +1218,7 @@ namespace CloudAdminUI.Dialogs
             catch (Exception)
             {
                 DataAccessor.EndTransaction(false);
+                returnValue = false;
             }
             return returnValue;
         }
@@ -1507,7 +1508,7 @@ namespace CloudAdminUI.Dialogs
                         if (m_MultiEditUsageTypes.ContainsKey(nodeRole.RolePropertiesId))
                         {
                             m_MultiEditUsageTypes.Remove(nodeRole.RolePropertiesId);
-                            m_MultiEditUsageTypes.Remove(nodeRole.RolePropertiesId);
+                            m_MultiEditSetUsage.Remove(nodeRole.RolePropertiesId);
                         }
                     }
                 }
