@@ -279,7 +279,8 @@ namespace CloudAdminUI.Dialogs
 					// both.
 					EnvironmentAccessor.RemoveEnvironment(env);
 
-					EnvironmentAccessor.AddEnvironment(dlgW.CurrentEnvironment);
+					if (!EnvironmentAccessor.AddEnvironment(dlgW.CurrentEnvironment))
+						EnvironmentAccessor.AddEnvironment(env);
 
 					ListEnvironmentsInListView(EnvironmentAccessor.ReadAllEnvironments());
 				}
@@ -292,7 +293,8 @@ namespace CloudAdminUI.Dialogs
 				{
 					EnvironmentAccessor.RemoveEnvironment(env);
 
-					EnvironmentAccessor.AddEnvironment(dlgW.CurrentEnvironment);
+					if (!EnvironmentAccessor.AddEnvironment(dlgW.CurrentEnvironment))
+						EnvironmentAccessor.AddEnvironment(env);
 
 					ListEnvironmentsInListView(EnvironmentAccessor.ReadAllEnvironments());
 				}
