@@ -57,7 +57,7 @@ namespace CloudAdminUI.Dialogs
         /// </summary>
         void TextBoxFind_LostFocus(object sender, EventArgs e)
         {
-            buttonItemRemove.Enabled = true;
+            buttonItemRemove.Enabled = buttonXRemove.Enabled;
         }
 
         void TextBoxFind_GotFocus(object sender, EventArgs e)
@@ -176,8 +176,8 @@ namespace CloudAdminUI.Dialogs
                         CloudAdminAPI.Security.SecurityGroup securityGroup = ((CloudAdminAPI.Security.SecurityGroup)advTree1.SelectedNode.Tag);
 
                         // The name is written onto the tagged object before the duplicate check,
-                        // so a rejected rename leaves the in-memory group holding the refused name
-                        // until it is renamed again.
+                        // and the previous name is put back if the rename is rejected.
+                        string previousName = securityGroup.Groupname;
                         securityGroup.Groupname = e.NewText;
 
                         //Check whether group name already exists
@@ -195,6 +195,7 @@ namespace CloudAdminUI.Dialogs
                                         CloudAdminResources.Resources.Warning,
                                         MessageBoxButtons.OK,
                                         MessageBoxIcon.Warning);
+                                    securityGroup.Groupname = previousName;
                                     e.Cancel = true;
                                     return;
                                 }
@@ -572,10 +573,13 @@ namespace CloudAdminUI.Dialogs
                         // Remove SelectedNodes
                         List<Node> nodesToRemove = new List<Node>();
 
-                        // Every selected node is cast to a member, so this path assumes the
-                        // selection holds only members.
+                        // Only selected member nodes are removed; selected group nodes are skipped.
                         foreach (Node node in advTree1.SelectedNodes)
                         {
+                            if (!(node.Tag is SecurityGroupUsers))
+                            {
+                                continue;
+                            }
                             CloudAdminCommon.Access.DataAccessor.SecurityGroupUsersRemove((SecurityGroupUsers)node.Tag);
                             nodesToRemove.Add(node);                            
                         }
