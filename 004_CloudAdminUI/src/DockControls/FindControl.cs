@@ -77,7 +77,9 @@ namespace CloudAdminUI.DockControls {
       // find text is restored therefore sees a null m_Timer and returns early.
       m_Timer = new Timer();
       //set the timer interval from the settings
-      m_Timer.Interval = ConfigDataAccessor.QuickSearchSettings.SearchBufferExpireTimeout;
+      if (ConfigDataAccessor.QuickSearchSettings.SearchBufferExpireTimeout > 0) {
+        m_Timer.Interval = ConfigDataAccessor.QuickSearchSettings.SearchBufferExpireTimeout;
+      }
       m_Timer.Tick += new EventHandler(m_Timer_Tick);
     }
     #endregion
