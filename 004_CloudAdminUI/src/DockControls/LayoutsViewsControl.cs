@@ -56,7 +56,8 @@ namespace CloudAdminUI.DockControls
             textBoxXSearch.Leave += textBoxXSearch_Leave;
 
             m_Timer = new Timer();
-            m_Timer.Interval = ConfigDataAccessor.QuickSearchSettings.SearchBufferExpireTimeout;
+            if (ConfigDataAccessor.QuickSearchSettings.SearchBufferExpireTimeout > 0)
+                m_Timer.Interval = ConfigDataAccessor.QuickSearchSettings.SearchBufferExpireTimeout;
             m_Timer.Tick += m_Timer_Tick;
             
         }
