@@ -388,6 +388,9 @@ namespace CloudAdminUI.DockControls
             // selected entry.
             QuickConnectItem item = (QuickConnectItem)this.comboBoxServerName.SelectedItem;
 
+            if (item == null)
+                return;
+
             this.comboBoxProtocol.SelectedIndex = (int)item.Protocol;
 
             DotNetBarHelper.SelectItemInComboTree(item.CredentialsId, this.comboBoxCredentials);
@@ -532,11 +535,11 @@ namespace CloudAdminUI.DockControls
             }
             
 
-            // The port text after the colon must be a plain integer, because Int32.Parse accepts
-            // nothing else. With no colon, Port keeps the value loaded from the default
-            // connection.
-            if (port != string.Empty)
-                m_ConnParams.Port=Int32.Parse(port);
+            // The port text after the colon is used only when it is a plain integer. Otherwise,
+            // or with no colon, Port keeps the value loaded from the default connection.
+            int parsedPort;
+            if (port != string.Empty && Int32.TryParse(port, out parsedPort))
+                m_ConnParams.Port=parsedPort;
 
             m_ConnParams.QuickConnect = true;
             // This runs after the port override so that QuickConnectPort holds either the typed
