@@ -154,7 +154,7 @@ namespace PlugInTeamPassword.Controls
             // callers holding the returned reference see later edits.
             if (this.m_Properties == null)
             {
-                this.m_Properties = new TeamPasswordSyncProperties();
+                this.m_Properties = m_OrgProperties != null ? (TeamPasswordSyncProperties)m_OrgProperties.Clone() : new TeamPasswordSyncProperties();
             }
             m_Properties.Url = textBoxApiUrl.Text;
             m_Properties.Username = textBoxUsername.Text;
