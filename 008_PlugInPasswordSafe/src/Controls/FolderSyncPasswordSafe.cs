@@ -101,6 +101,7 @@ namespace PlugInPasswordSafe.Controls
                 {
                     m_OrgProperties = new PasswordSafeSyncProperties();
                 }
+                m_Properties = (PasswordSafeSyncProperties)m_OrgProperties.Clone();
                 this.SetProperties(m_OrgProperties);
             }
         }
