@@ -51,7 +51,7 @@ namespace PlugInHttp.Controls
             DataGridView dgv = (DataGridView)sender;
             // Column indexes follow the AddRange order in InitializeComponent: 1 is CaptureFieldId
             // and 3 is CaptureFieldValue. Reordering the columns there changes which branch runs.
-            if (dgv.Columns[e.ColumnIndex] is DataGridViewButtonColumn)
+            if (!m_ReadOnly && dgv.Columns[e.ColumnIndex] is DataGridViewButtonColumn)
             {
                 // Row index -1 is the header row.
                 if (e.RowIndex >= 0)
@@ -208,7 +208,12 @@ namespace PlugInHttp.Controls
         {
             // The captured id is written only when a TextBox inside this control is active;
             // otherwise it is discarded.
-            string captureFieldId = m_Browser.GetActiveElement().FieldId;
+            HtmlRowData activeElement = m_Browser != null ? m_Browser.GetActiveElement() : null;
+            if (activeElement == null)
+            {
+                return;
+            }
+            string captureFieldId = activeElement.FieldId;
             if (ActiveControl is TextBox)
             {
                 ((TextBox)ActiveControl).Text = captureFieldId;
