@@ -243,6 +243,7 @@ namespace PlugInHttp.Controls
             // Ctrl_OnConnected re-enables it, which blocks a second parse while one is running.
             if (this.buttonParseDoc.Enabled)
             {
+                this.labelReadDoc.Text = Localization.Properties_ParseInProgress;
                 this.labelReadDoc.Visible = true;
                 this.buttonParseDoc.Enabled = false;
                 this.ctrl = new HttpClientControl();
@@ -252,6 +253,12 @@ namespace PlugInHttp.Controls
                 ConnectionParameter parameter = StandardItemHelper.GetConnection(this.m_BaseItem.ItemId);
 
                 this.ctrl.OnConnected += this.Ctrl_OnConnected;
+
+                this.m_Timer = new Timer();
+                this.m_Timer.Interval = 30000;
+                this.m_Timer.Tick += this.Timer_Tick;
+                this.m_Timer.Start();
+
                 this.ctrl.Connect(parameter, null);
             }
         }
@@ -260,7 +267,7 @@ namespace PlugInHttp.Controls
         {
             m_Timer.Stop();
 
-            this.ctrl.OnConnected += this.Ctrl_OnConnected;
+            this.ctrl.OnConnected -= this.Ctrl_OnConnected;
             this.buttonParseDoc.Enabled = true;
             this.labelReadDoc.Text = Localization.AquireHtmlFields_ParseError;
         }
@@ -268,6 +275,9 @@ namespace PlugInHttp.Controls
 
         private void Ctrl_OnConnected()
         {
+            if (this.m_Timer != null)
+                this.m_Timer.Stop();
+
             // ParseDocument fills both outputs through ref: a list of names and the page markup.
             List<string> lst = new List<string>();
             string xml = string.Empty;
