@@ -198,7 +198,7 @@ namespace PlugInHttp.Controls
 
     /// <summary>
     /// Depth-first search. The first match wins, tested in this order: name containing "submit", a
-    /// button whose name contains "login", a tag containing "submit". Frames are searched only
+    /// button whose name contains "login", a type attribute containing "submit". Frames are searched only
     /// after the whole collection.
     /// </summary>
     public string GetSubmitButtonFromDocument(System.Windows.Forms.HtmlElementCollection coll, string prefix, System.Windows.Forms.HtmlDocument doc)
@@ -213,7 +213,7 @@ namespace PlugInHttp.Controls
         {
           return prefix + he.Name;
         }
-        if (he.TagName != null && he.TagName.ToLower().Contains("submit"))
+        if (he.GetAttribute("type") != null && he.GetAttribute("type").ToLower().Contains("submit"))
         {
           if (!string.IsNullOrEmpty(he.Id))
           {
