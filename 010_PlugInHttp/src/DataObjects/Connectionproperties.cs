@@ -35,7 +35,35 @@ namespace PlugInHttp.DataObjects
                 return false;
             }
             HttpConnectionProperties compare = (HttpConnectionProperties) obj;
-            return Url.Equals(compare.Url) && BrowserType.Equals(compare.BrowserType) && AuthType.Equals(compare.AuthType) && UseStandardBrowser.Equals(compare.UseStandardBrowser) && AutoSubmit.Equals(compare.AutoSubmit) && Arguments.Equals(compare.Arguments) && IgnoreSecurityCertGecko.Equals(compare.IgnoreSecurityCertGecko);
+            return Url.Equals(compare.Url) && BrowserType.Equals(compare.BrowserType) && AuthType.Equals(compare.AuthType) && UseStandardBrowser.Equals(compare.UseStandardBrowser) && AutoSubmit.Equals(compare.AutoSubmit) && ArgumentsEqual(Arguments, compare.Arguments) && IgnoreSecurityCertGecko.Equals(compare.IgnoreSecurityCertGecko);
+        }
+
+        private static bool ArgumentsEqual(List<HtmlRowData> a, List<HtmlRowData> b)
+        {
+            if (a == null || b == null)
+            {
+                return a == b;
+            }
+            if (a.Count != b.Count)
+            {
+                return false;
+            }
+            for (int i = 0; i < a.Count; i++)
+            {
+                if (a[i] == null || b[i] == null)
+                {
+                    if (a[i] != b[i])
+                    {
+                        return false;
+                    }
+                    continue;
+                }
+                if (!a[i].FieldType.Equals(b[i].FieldType) || !string.Equals(a[i].FieldId, b[i].FieldId) || !string.Equals(a[i].FieldContent, b[i].FieldContent))
+                {
+                    return false;
+                }
+            }
+            return true;
         }
 
         public override int GetHashCode()
