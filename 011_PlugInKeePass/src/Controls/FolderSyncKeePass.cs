@@ -122,6 +122,7 @@ namespace PlugInKeePass.Controls
                 else m_OrgProperties = new KeePassSyncProperties();
 
                 SetProperties(m_OrgProperties);
+                m_Properties = (KeePassSyncProperties)m_OrgProperties.Clone();
             }
         }
         #endregion
@@ -166,8 +167,9 @@ namespace PlugInKeePass.Controls
             else m_Properties.SyncType = comboBoxExType.SelectedIndex;
             m_Properties.DeleteOption = (SyncOptions.SyncDeleteOptions)comboBoxExDeleteObjects.SelectedIndex;
             m_Properties.FlatSync = checkBoxFlat.Checked;
-            // Relies on a selected node whose Tag is a Guid.
-            m_Properties.CredentialsId = (Guid)comboTreeCredentials.SelectedNode.Tag;
+            // Taken only from a selected node whose Tag is a Guid; otherwise the current value is kept.
+            if (comboTreeCredentials.SelectedNode != null && comboTreeCredentials.SelectedNode.Tag is Guid)
+                m_Properties.CredentialsId = (Guid)comboTreeCredentials.SelectedNode.Tag;
         }
 
         private void CustomizeControls()
