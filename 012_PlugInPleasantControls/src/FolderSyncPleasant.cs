@@ -133,6 +133,7 @@ namespace PlugInPleasant.Controls
                 else
                     m_OrgProperties = new DataObjects.PleasantSyncProperties();
 
+                m_Properties = null;
                 SetProperties(m_OrgProperties);
             }
         }
@@ -176,7 +177,9 @@ namespace PlugInPleasant.Controls
         private void GetProperties()
         {
             if (m_Properties == null)
-                m_Properties = new DataObjects.PleasantSyncProperties();
+                m_Properties = m_OrgProperties != null
+                    ? (DataObjects.PleasantSyncProperties) m_OrgProperties.Clone()
+                    : new DataObjects.PleasantSyncProperties();
 
             m_Properties.Url = textBoxApiUrl.Text;
 
