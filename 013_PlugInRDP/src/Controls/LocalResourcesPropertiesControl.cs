@@ -178,9 +178,12 @@ namespace PlugInRDP.Controls
             // m_Drives holds Clone() results, so edits made through this control land on those
             // entries and not on the caller's own drive objects.
             m_Drives = new List<RdpDrive>();
-            foreach (RdpDrive drive in props.RdpDrives)
+            if (props.RdpDrives != null)
             {
-                m_Drives.Add((RdpDrive)drive.Clone());
+                foreach (RdpDrive drive in props.RdpDrives)
+                {
+                    m_Drives.Add((RdpDrive)drive.Clone());
+                }
             }
             m_DynamicLocalDrives = props.DynamicLocalDrives;
             checkBoxPnpDevices.Checked = props.PlugAndPlayDevices;
