@@ -195,9 +195,9 @@ namespace PlugInRDP.Controls
             {
                 this.textBoxCustomKeys.Text += ";";
             }
-            // Shift wins over the key itself, so Shift+A records only "<SHIFT>" and drops the
-            // letter.
-            if (e.Shift)
+            // The Shift key itself records "<SHIFT>" and the following key its own code, so
+            // Shift+A gives "<SHIFT>;65".
+            if (e.KeyCode == Keys.ShiftKey)
             {
                 this.textBoxCustomKeys.Text += "<SHIFT>";
             }
