@@ -201,9 +201,6 @@ namespace PlugInRDP.Controls
             m_rdpControl.OnRequestContainerMinimize += rdpControl_OnRequestContainerMinimize;
             m_rdpControl.OnConfirmClose += rdpControl_OnConfirmClose;
             m_rdpControl.OnFatalError += rdpControl_OnFatalError;
-            // OnLoginComplete is subscribed twice, so rdpControl_OnLoginCompleted runs twice per
-            // login and OnLoginCompleted is raised twice.
-            m_rdpControl.OnLoginComplete += rdpControl_OnLoginCompleted;
 
             //initialize the reconnect timer
             m_Timer.Tick += new EventHandler(AutomaticConnectRetry);
@@ -708,6 +705,7 @@ namespace PlugInRDP.Controls
 
         private void rdpControl_OnConnected(object sender, System.EventArgs e)
         {
+            m_ReconnectAttempts = 0;
             if (OnConnected != null)
             {
                 OnConnected();
