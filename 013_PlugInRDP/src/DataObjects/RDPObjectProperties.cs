@@ -264,13 +264,13 @@ namespace PlugInRDP.DataObjects
             if (!(obj is RDPLocalResourcesProperties)) return false;
 
             RDPLocalResourcesProperties d = (RDPLocalResourcesProperties)obj;
-            // RdpDevices is not part of this comparison. RdpDrives is compared with List.Equals,
-            // which is reference equality.
+            // RdpDevices is not part of this comparison. RdpDrives is compared element by element,
+            // in order.
             return (ClipBoard.Equals(d.ClipBoard) &&
                         Serial.Equals(d.Serial) && Printer.Equals(d.Printer) &&
                             PlugAndPlayDevices.Equals(d.PlugAndPlayDevices) && SmartCard.Equals(d.SmartCard) &&
                             LocalDrives.Equals(d.LocalDrives) && DynamicLocalDrives.Equals(d.DynamicLocalDrives) &&
-                            RdpDrives.Equals(d.RdpDrives) && KeyboardMode.Equals(d.KeyboardMode) &&
+                            (RdpDrives == d.RdpDrives || (RdpDrives != null && d.RdpDrives != null && RdpDrives.SequenceEqual(d.RdpDrives))) && KeyboardMode.Equals(d.KeyboardMode) &&
                             RemoteAudioPlayback.Equals(d.RemoteAudioPlayback) && RemoteAudioRecording.Equals(d.RemoteAudioRecording)
                             );
         }

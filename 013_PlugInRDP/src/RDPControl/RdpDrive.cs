@@ -26,6 +26,18 @@ namespace PlugInRDP.RDPControl
         {
             return MemberwiseClone();
         }
+
+        /// <summary>Equal when name, redirection and place are the same.</summary>
+        public override bool Equals(object obj)
+        {
+            RdpDrive d = obj as RdpDrive;
+            return d != null && Name == d.Name && Redirect == d.Redirect && Index == d.Index;
+        }
+
+        public override int GetHashCode()
+        {
+            return (Name ?? string.Empty).GetHashCode() ^ Index;
+        }
     }
 
     /// <summary>A local device to redirect to the remote session; stored with the local resources.</summary>
