@@ -47,11 +47,15 @@ namespace PlugInRDP.Helper {
                 // File.ReadLines reads lazily, so the file stays open until the loop ends.
                 foreach (string sLine in File.ReadLines(filename)) {
                     // The key is the text before the first colon, lower-cased, and the value is
-                    // the text after the last colon, so the type marker in between is dropped. For
+                    // the text after the second colon, so the type marker in between is dropped. For
                     // example, "Full Address:s:host" gives key "full address" and value "host".
-                    // Every line is expected to hold at least one colon.
+                    // Lines without a colon are skipped.
+                    if (sLine.IndexOf(":") < 0) {
+                        continue;
+                    }
                     string firstVar = sLine.Substring(0, sLine.IndexOf(":")).ToLower();
-                    string lastVar = sLine.Substring(sLine.LastIndexOf(":") + 1);
+                    int sepIndex = sLine.IndexOf(":", sLine.IndexOf(":") + 1);
+                    string lastVar = sLine.Substring((sepIndex < 0 ? sLine.IndexOf(":") : sepIndex) + 1);
                     // Keys must match exactly after lower-casing. A key repeated in the file is
                     // applied again, so the last occurrence wins.
                     switch (firstVar) {
@@ -103,7 +107,7 @@ namespace PlugInRDP.Helper {
                                     // This reuses the "server port" branch, so a later "server
                                     // port" line in the file overwrites the port taken from the
                                     // address, and the reverse.
-                                    this.SetRdpConnectionProperty("server port", lastVar, rdpConProp);
+                                    this.SetRdpConnectionProperty("server port", msgs[3], rdpConProp);
                                 }
                                 break;
                             }
@@ -344,11 +348,11 @@ namespace PlugInRDP.Helper {
             try {
                 switch (firstvar) {
                     // "negotiate security layer" and "enablecredsspsupport" both write
-                    // DisableCredSSP with opposite senses, so the one that comes later in the file
+                    // DisableCredSSP, so the one that comes later in the file
                     // wins. For example, "negotiate security layer:i:1" then
                     // "enablecredsspsupport:i:1" ends with DisableCredSSP false.
                     case "negotiate security layer":
-                        props.DisableCredSSP = (Convert.ToInt32(lastvar) == 1);
+                        props.DisableCredSSP = (Convert.ToInt32(lastvar) == 0);
                         break;
                     case "autoreconnection enabled":
                         props.ReconnectIfConnectionDroped = (Convert.ToInt32(lastvar) == 1);
@@ -374,14 +378,14 @@ namespace PlugInRDP.Helper {
                         props.LoadBalancerInfo = lastvar;
                         break;
                     case "authentication level":
-                        // Levels 0 and 2 both map to AttemptAuth, and 1 and 3 both map to NoAuth.
+                        // Level 1 maps to RequireAuth, 2 to AttemptAuth, and 0 and 3 both map to NoAuth.
                         // Any other number leaves Authentication unchanged.
                         switch (Convert.ToInt32(lastvar)) {
                             case 0:
-                                props.Authentication = RDPConnectionProperties.AuthenticationLevel.AttemptAuth;
+                                props.Authentication = RDPConnectionProperties.AuthenticationLevel.NoAuth;
                                 break;
                             case 1:
-                                props.Authentication = RDPConnectionProperties.AuthenticationLevel.NoAuth;
+                                props.Authentication = RDPConnectionProperties.AuthenticationLevel.RequireAuth;
                                 break;
                             case 2:
                                 props.Authentication = RDPConnectionProperties.AuthenticationLevel.AttemptAuth;
@@ -444,12 +448,12 @@ namespace PlugInRDP.Helper {
                             }
                         }
                         break;
-                    case "videoplaybackmode":
-                        // 1 means play on the server and 2 means redirect. Any other number,
-                        // including 0, means None.
+                    case "audiomode":
+                        // 1 means play on the server and 0 means redirect. Any other number,
+                        // including 2, means None.
                         if (Convert.ToInt32(lastvar) == 1) {
                             props.RemoteAudioPlayback = RDPLocalResourcesProperties.RDPRemoteAudioPlayback.PlayOnServer;
-                        } else if (Convert.ToInt32(lastvar) == 2) {
+                        } else if (Convert.ToInt32(lastvar) == 0) {
                             props.RemoteAudioPlayback = RDPLocalResourcesProperties.RDPRemoteAudioPlayback.Redirect;
                         } else {
                             props.RemoteAudioPlayback = RDPLocalResourcesProperties.RDPRemoteAudioPlayback.None;
