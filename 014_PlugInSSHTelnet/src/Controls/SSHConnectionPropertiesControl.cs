@@ -121,7 +121,7 @@ namespace PlugInSSHTelnet.Controls
             psi.FileName = PuttyClientControl.PuttyPath;
 
             // get selected putty session
-            string session = ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value;
+            string session = comboBoxExSession.SelectedItem is PuttySessionComboItem ? ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value : null;
 
             // Starts the terminal client from the application folder with no arguments; the
             // selected session is only remembered so it can be reselected afterwards.
@@ -140,7 +140,7 @@ namespace PlugInSSHTelnet.Controls
         private void buttonXPuttyStore_Click(object sender, EventArgs e)
         {
             // get selected putty session
-            string session = ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value;
+            string session = comboBoxExSession.SelectedItem is PuttySessionComboItem ? ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value : null;
 
             var dlg = new PuttyStoreDialog();
             dlg.ShowDialog(this);
@@ -260,9 +260,8 @@ namespace PlugInSSHTelnet.Controls
             m_Properties.Compression = checkBoxCompression.Checked;
             m_Properties.Port = textBoxPort.Text;
             // The session combo is a drop-down list, so the selected item must be a
-            // PuttySessionComboItem; with no selection this cast yields null and reading Value
-            // throws.
-            m_Properties.PuTTYSession = ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value;
+            // PuttySessionComboItem; with no selection the session is stored empty, as for "(None)".
+            m_Properties.PuTTYSession = comboBoxExSession.SelectedItem is PuttySessionComboItem ? ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value : string.Empty;
             m_Properties.AppendLogFile = checkBoxAppendLog.Checked;
             m_Properties.Logfile = textBoxLogFile.Text;
             m_Properties.RemoteCommand = textBoxRemoteCommand.Text;
