@@ -93,6 +93,8 @@ namespace PlugInSSHTelnet.Helper
                                     vSecureIT2.GetClearTextPassword(connection.CredentialsParameter.CredentialsProperties.Password),
                                     remoteCommand,
                                     intTimeOut);
+                                if (!success)
+                                    MessagesAccessor.Messages.AddMessage(null, MessageTypes.Error, Properties.Resources.RemoteCommandError_Title, string.Format(Properties.Resources.MessageBox_ErrorOnShutdownOrRestartLinux, connection.BaseItem.Text) + "\r\n" + output);
                             }
                             catch (Exception ex)
                             {
