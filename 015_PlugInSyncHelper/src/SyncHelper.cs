@@ -499,6 +499,10 @@ namespace PlugInSync.Helper
                     }
                 }
                 #endregion
+                if (linesWrong.Count > 0)
+                {
+                    MessagesAccessor.Messages.AddMessage(null, MessageTypes.Error, PlugInSync.Properties.Resources.Error_CSV_Import, string.Join(", ", linesWrong.ConvertAll(n => n.ToString()).ToArray()));
+                }
             }
             catch (Exception ex)
             {
@@ -628,11 +632,9 @@ namespace PlugInSync.Helper
                             // filter for only computers
                             if (props.SyncOnlyOSType != ActiveDirectoryProperties.SyncOSType.All)
                             {
-                                // The OS filter reads the search object while the other fields
-                                // here are read from the bound object; an entry without
-                                // operatingSystem gives a null os, which throws and ends the whole
-                                // group sync.
-                                string os = adCon.GetStringForSearchObject("operatingSystem");
+                                // The OS filter reads the bound member like the other fields
+                                // here; an entry without operatingSystem counts as an empty os.
+                                string os = adCon.GetStringForObject("operatingSystem") ?? string.Empty;
                                 if (props.SyncOnlyOSType == ActiveDirectoryProperties.SyncOSType.Servers)
                                 {
                                     if (!os.ToLower().Contains("server"))
@@ -684,7 +686,7 @@ namespace PlugInSync.Helper
                             {
                                 try
                                 {
-                                    child.Custom1 = adCon.GetStringForSearchObject(props.Custom1);
+                                    child.Custom1 = adCon.GetStringForObject(props.Custom1);
                                 }
                                 catch (Exception ex)
                                 {
@@ -694,7 +696,7 @@ namespace PlugInSync.Helper
                             {
                                 try
                                 {
-                                    child.Custom2 = adCon.GetStringForSearchObject(props.Custom2);
+                                    child.Custom2 = adCon.GetStringForObject(props.Custom2);
                                 }
                                 catch (Exception ex)
                                 {
@@ -704,7 +706,7 @@ namespace PlugInSync.Helper
                             {
                                 try
                                 {
-                                    child.Custom3 = adCon.GetStringForSearchObject(props.Custom3);
+                                    child.Custom3 = adCon.GetStringForObject(props.Custom3);
                                 }
                                 catch (Exception ex)
                                 {
@@ -968,7 +970,7 @@ namespace PlugInSync.Helper
                             #region filter for only computers
                             if (props.SyncOnlyOSType != ActiveDirectoryProperties.SyncOSType.All)
                             {
-                                string os = adCon.GetStringForSearchObject("operatingSystem");
+                                string os = adCon.GetStringForSearchObject("operatingSystem") ?? string.Empty;
                                 if (props.SyncOnlyOSType == ActiveDirectoryProperties.SyncOSType.Servers)
                                 {
                                     if (!os.ToLower().Contains("server"))
