@@ -74,9 +74,12 @@ namespace PlugInVMware.Controls
             }
 
             this.m_Properties.UseSyncCreds = this.checkBoxUseSyncCredentials.Checked;
-            // Throws when no node is selected, or when the node's Tag is not a Guid. This happens
-            // if LostFocus fires before SetProperties has filled and selected the tree.
-            this.m_Properties.CredId = (Guid)this.comboTreeCredentials.SelectedNode.Tag;
+            // Keeps the previous CredId when no node is selected, or when the node's Tag is not a Guid.
+            // This happens if LostFocus fires before SetProperties has filled and selected the tree.
+            if (this.comboTreeCredentials.SelectedNode != null && this.comboTreeCredentials.SelectedNode.Tag is Guid)
+            {
+                this.m_Properties.CredId = (Guid)this.comboTreeCredentials.SelectedNode.Tag;
+            }
 
             return this.m_Properties;
         }
