@@ -83,9 +83,10 @@ namespace PlugInVMware.Controls
       }
       
       m_Properties.HyperVHost = textBoxHyperVHost.Text;
-      // This assumes a credential node is selected and its Tag holds a Guid; the two combo casts
-      // below likewise assume an item is selected in each.
-      m_Properties.CredId = (Guid)comboTreeCredentials.SelectedNode.Tag;
+      // The credential id is only taken when a credential node is selected, whose Tag holds a Guid;
+      // the two combo casts below assume an item is selected in each.
+      if (comboTreeCredentials.SelectedNode != null)
+        m_Properties.CredId = (Guid)comboTreeCredentials.SelectedNode.Tag;
       m_Properties.DeleteOption = (SyncOptions.SyncDeleteOptions)((KeyValueIntString)comboBoxExDeleteObjects.SelectedItem).Key;
       m_Properties.SyncType = (SyncType)((KeyValueIntString)comboBoxExSyncType.SelectedItem).Key;
       m_Properties.FlatSync = checkBoxFlat.Checked;
