@@ -61,7 +61,7 @@ namespace PlugInVMware.DataObjects
 
 		/// <summary>
 		/// LastSync is included, so each successful sync makes the new object unequal to the old
-		/// one. A null HyperVHost throws.
+		/// one. A null HyperVHost compares equal only to another null HyperVHost.
 		/// </summary>
 		public override bool Equals(object obj)
 		{
@@ -69,7 +69,7 @@ namespace PlugInVMware.DataObjects
 				return false;
 			
 			HyperVSyncProperties esp = (HyperVSyncProperties)obj;
-			return	(HyperVHost.Equals(esp.HyperVHost) &&
+			return	(string.Equals(HyperVHost, esp.HyperVHost) &&
 				CredId.Equals(esp.CredId) && SyncType.Equals(esp.SyncType) &&
 				CompareField.Equals(esp.CompareField) &&
 				DeleteOption.Equals(esp.DeleteOption) &&
