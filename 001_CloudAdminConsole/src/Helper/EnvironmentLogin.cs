@@ -76,13 +76,14 @@ namespace CloudAdminConsole.Helper
 
                 if (DataAccessor.StartPassThroughArgs)
                 {
-                    bool tmp = DataAccessor.StartPassThrough;
+                    profilePassThrough = DataAccessor.StartPassThrough;
                 }
 
-                // Pass-through is used for Local environments only when the profile enables it and
-                // it has not already failed with an enforced password. Central environments with
-                // Windows or SQL Windows protection always try it, even after such a failure.
-                if ((!PassThroughPwdFailed && EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Database && ProfileAccessor.Profile.PassThroughLogin) ||
+                // Pass-through is used for Local environments only when the command line, or else
+                // the profile, enables it and it has not already failed with an enforced password.
+                // Central environments with Windows or SQL Windows protection always try it, even
+                // after such a failure.
+                if ((!PassThroughPwdFailed && EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Database && profilePassThrough) ||
                     (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Central &&
                     (EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.SQL_WinAuth ||
                     EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.Windows)))
