@@ -258,6 +258,22 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
+        public void AFavoritesFolderCopiedIntoAnotherKeepsItsName()
+        {
+            Guid daily = Guid.Empty;
+            using (MainFormHarness h = new MainFormHarness(() =>
+            {
+                Add("Admin", Root(NodeTypeIds.FolderFavorites), NodeTypeIds.FolderFavorites);
+                daily = Add("Daily", Root(NodeTypeIds.FolderFavorites), NodeTypeIds.FolderFavorites);
+            }))
+            {
+                AdvTree tree = h.Form.NavigationTree;
+                Assert.True(h.Drag(tree, () => Find(tree.Nodes, "Admin"), () => Find(tree.Nodes, "Daily"), true));
+                Assert.Equal("Admin", DataAccessor.BaseItemGetChilds(daily).Single().Text);
+            }
+        }
+
+        [Fact]
         public void FindListsTheItemsMatchingTheNameAndGoesToTheChosenOneInTheTree()
         {
             using (MainFormHarness h = new MainFormHarness(() =>
