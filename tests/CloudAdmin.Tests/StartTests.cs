@@ -44,6 +44,7 @@ namespace CloudAdmin.Tests
             File.Delete(PathOf("reset.xml"));
             ProfileAccessor.ProfileFilePath = m_Profile;
             DataAccessor.StartEnvironment = string.Empty;
+            DataAccessor.StartPassThroughArgs = false;
             DataAccessor.OfflineFile = PathOf("offline.xml");
             DataAccessor.Offline = false;
             CloudAdminConsole.Helper.EnvironmentLogin._LoginSilent = false;
@@ -198,6 +199,19 @@ namespace CloudAdmin.Tests
             Assert.True(DataAccessor.Offline);
             Assert.Equal("Central", EnvironmentAccessor.CurrentEnvironment.EnvironmentName);
             Assert.Equal("srv1", DataAccessor.BaseItemGet(srv1).Text);
+        }
+
+        [Fact]
+        public void PassThroughOffOnTheCommandLineAsksForTheLoginThoughTheProfileAsksForPassThrough()
+        {
+            EnvironmentAccessor.AddEnvironment(new EnvironmentData { EnvironmentName = "Central", EnvironmentType = EnvironmentTypes.Database, ConnectionString = "Server=127.0.0.1;Port=1;Database=cloudadmin_none;User ID=cloudadmin;Password=cloudadmin" });
+            ProfileAccessor.Profile.CurrentEnvironment = "Central";
+            ProfileAccessor.Profile.PassThroughLogin = true;
+            ProfileAccessor.SaveProfile();
+            List<string> shown = new List<string>();
+
+            Assert.Equal(0, MainFormHarness.StartProgram(new[] { "/profilefile:" + m_Profile, "/passthrough:false" }, CancelLogin(shown)));
+            Assert.Equal(new[] { "Central" }, shown);
         }
 
         [Fact]
