@@ -219,7 +219,7 @@ namespace CloudAdminUI.DockControls {
             this.buttonXRefresh.Dock = System.Windows.Forms.DockStyle.Left;
             this.buttonXRefresh.Location = new System.Drawing.Point(8, 8);
             this.buttonXRefresh.Name = "buttonXRefresh";
-            this.buttonXRefresh.Shortcuts.Add(DevComponents.DotNetBar.eShortcut.F6);
+            this.buttonXRefresh.Shortcuts.Add(DevComponents.DotNetBar.eShortcut.F5);
             this.buttonXRefresh.Size = new System.Drawing.Size(80, 21);
             this.buttonXRefresh.Style = DevComponents.DotNetBar.eDotNetBarStyle.StyleManagerControlled;
             this.buttonXRefresh.TabIndex = 10;
