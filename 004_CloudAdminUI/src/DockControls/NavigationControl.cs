@@ -34,7 +34,8 @@ namespace CloudAdminUI.DockControls
       textBoxXSearch.Leave += new EventHandler(textBoxXSearch_Leave);
 
       m_Timer = new Timer();
-      m_Timer.Interval = ConfigDataAccessor.QuickSearchSettings.SearchBufferExpireTimeout;
+      if (ConfigDataAccessor.QuickSearchSettings.SearchBufferExpireTimeout > 0)
+        m_Timer.Interval = ConfigDataAccessor.QuickSearchSettings.SearchBufferExpireTimeout;
       m_Timer.Tick += new EventHandler(m_Timer_Tick);
 
       CustomizeButtons();
