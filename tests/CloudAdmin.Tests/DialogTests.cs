@@ -572,5 +572,28 @@ namespace CloudAdmin.Tests
                 }
             }
         }
+
+        [Fact]
+        public void EnvironmentManagerKeepsADatabaseEnvironmentEditedToAnotherOnesName()
+        {
+            using (MainFormHarness h = new MainFormHarness(() =>
+            {
+                foreach (string name in new[] { "Central", "Branch" })
+                    EnvironmentAccessor.AddEnvironment(new EnvironmentData { EnvironmentName = name, EnvironmentType = EnvironmentTypes.Database, ConnectionString = "Server=127.0.0.1;Database=cloudadmin_" + name.ToLowerInvariant() });
+            }))
+            {
+                h.Answer<EnvironmentManager>(m => Later(m, () =>
+                {
+                    Select(Field<ListView>(m, "listViewExEnvironments"), "Central");
+                    Click(m, "editToolStripMenuItem_Click");
+                    m.Close();
+                }));
+                h.Answer<DatabaseWizard>(w => { Fill(w, "Branch"); Press(w, "OK"); });
+                h.Run(() => Click(h.Form, "commandEnvironments_Executed"));
+
+                Assert.True(h.Answered);
+                Assert.Equal(new[] { "Branch", "Central" }, EnvironmentAccessor.ReadAllEnvironments().Select(cp => cp.EnvironmentName).OrderBy(cp => cp).ToArray());
+            }
+        }
     }
 }
