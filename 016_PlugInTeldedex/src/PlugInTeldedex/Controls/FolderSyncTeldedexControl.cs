@@ -83,6 +83,7 @@ namespace PlugInTeldedex.Controls
                 else
                     m_OrgProperties = new TeldedexSyncProperties();
 
+                m_Properties = (TeldedexSyncProperties)m_OrgProperties.Clone();
                 SetProperties(m_OrgProperties);
             }
         }
@@ -106,8 +107,8 @@ namespace PlugInTeldedex.Controls
 
         private void GetProperties()
         {
-            // m_Properties is created once and reused, so the object returned by Properties is the
-            // same instance across calls and reflects the controls at the moment of each read.
+            // m_Properties is a copy of the loaded values (defaults before any) and is reused, so the
+            // object returned by Properties keeps LastSync and reflects the controls at each read.
             if (m_Properties == null)
                 m_Properties = new TeldedexSyncProperties();
 
