@@ -149,8 +149,8 @@ namespace PlugInVMware.DataObjects
 		public string Custom3 = string.Empty;
 
 		/// <summary>
-		/// All settings, including LastSync, take part; a null EsxHost throws here instead of
-		/// comparing.
+		/// All settings, including LastSync, take part; a null EsxHost compares equal only to another
+		/// null EsxHost.
 		/// </summary>
 		public override bool Equals(object obj)
 		{
@@ -158,7 +158,7 @@ namespace PlugInVMware.DataObjects
 				return false;
 			
 			EsxSyncProperties esp = (EsxSyncProperties)obj;
-			return	(EsxHost.Equals(esp.EsxHost) &&
+			return	(string.Equals(EsxHost, esp.EsxHost) &&
 				CredId.Equals(esp.CredId) && SyncType.Equals(esp.SyncType) &&
 				CompareField.Equals(esp.CompareField) &&
 				Mapping.Equals(esp.Mapping) && ProtocolMapping.Equals(esp.ProtocolMapping) &&
