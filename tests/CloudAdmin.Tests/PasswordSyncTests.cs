@@ -215,6 +215,37 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
+        public void SavingTheFoldersPropertiesKeepsTheLastSyncOfEachSyncPage()
+        {
+            using (MainFormHarness h = Start("Synced", out Guid folder))
+            {
+                DateTime synced = new DateTime(2024, 5, 1, 8, 30, 0);
+                Guid login = SyncTestEnvironment.AddCredential("sync", "s3");
+                var stored = new System.Collections.Generic.Dictionary<Guid, object>
+                {
+                    { PlugInKeePass.KeePassPlugIn.PropertiesId_Sync, new PlugInKeePass.DataObjects.KeePassSyncProperties { Filename = "vault.kdbx", LastSync = synced } },
+                    { NodeRolePropertyIds.Sync_CredFolder_PasswordSafe, new PlugInPasswordSafe.DataObjects.PasswordSafeSyncProperties { HostIp = "safe:11016", CredentialsId = login, LastSync = synced } },
+                    { PlugInPleasant.PleasantPlugIn.PropertiesId_Sync, new PlugInPleasant.DataObjects.PleasantSyncProperties { Url = "https://pleasant/", CredentialsId = login, LastSync = synced } },
+                    { PlugInTeamPassword.TeamPasswordPlugIn.PropertiesId_Sync, new PlugInTeamPassword.DataObjects.TeamPasswordSyncProperties { Url = "https://tpm/", LastSync = synced } },
+                    { NodeRolePropertyIds.Sync_CredFolder_Teldedex, new PlugInTeldedex.DataObjects.TeldedexSyncProperties { LastSync = synced } },
+                };
+                foreach (var props in stored)
+                    SyncTestEnvironment.SetProperties(folder, props.Key, props.Value);
+
+                // each page is shown, its values go back to the dialog, OK saves them
+                CustomPropertiesDialog dialog = ProgramUi.OpenProperties(h, folder);
+                foreach (Guid id in stored.Keys)
+                    ProgramUi.ShowPage<System.Windows.Forms.Control>(h, dialog, id);
+                ProgramUi.Close(h, dialog, true);
+                foreach (var props in stored)
+                {
+                    object saved = CommonHelper.Helper.SerializerFunctions.GetObjectFromXmlString(props.Value.GetType(), DataAccessor.PropertiesGet(folder, NodeTypeIds.FolderCredentials, props.Key));
+                    Assert.Equal(synced, (DateTime)props.Value.GetType().GetField("LastSync").GetValue(saved));
+                }
+            }
+        }
+
+        [Fact]
         public void KeyHubVaultsBecomeCredentialFoldersAndAFailedLoginIsReportedAndDeletesNothing()
         {
             using (MainFormHarness h = Start("KeyHub", out Guid folder))
