@@ -330,6 +330,31 @@ namespace CloudAdmin.Tests
             }
         }
 
+        [Fact]
+        public void ActiveDirectorySyncOfServersOnlySkipsAComputerWithoutOperatingSystemAndReadsEachGroupMember()
+        {
+            using (Slapd slapd = new Slapd(m_Env.Dir))
+            {
+                slapd.Add(
+                    Entry("ou=Servers,dc=corp,dc=local", "objectClass: organizationalUnit", "ou: Servers"),
+                    Entry("cn=SRV1,ou=Servers,dc=corp,dc=local", "objectClass: computer", "cn: SRV1", "objectCategory: computer", "objectSid:: AQUV", "dNSHostName: srv1.corp.local", "operatingSystem: Windows Server 2019", "userAccountControl: 4096"),
+                    Entry("cn=NEW1,ou=Servers,dc=corp,dc=local", "objectClass: computer", "cn: NEW1", "objectCategory: computer", "objectSid:: AQUW", "dNSHostName: new1.corp.local", "userAccountControl: 4096"),
+                    Entry("cn=Admins,ou=Servers,dc=corp,dc=local", "objectClass: groupOfNames", "cn: Admins", "member: cn=SRV1,ou=Servers,dc=corp,dc=local", "member: cn=NEW1,ou=Servers,dc=corp,dc=local"));
+                CloudAdminCommon.Config.GetDirProvider.Server = "127.0.0.1:" + slapd.Port;
+                Guid ou = SyncTestEnvironment.AddFolder(NodeTypeIds.FolderConnections, "OU", NodeRolePropertyIds.Sync_Folder_ActiveDirectory,
+                    new ActiveDirectoryProperties { OU = "OU=Servers,DC=corp,DC=local", SyncOnlyOSType = ActiveDirectoryProperties.SyncOSType.Servers });
+                Guid group = SyncTestEnvironment.AddFolder(NodeTypeIds.FolderConnections, "Group", NodeRolePropertyIds.Sync_Folder_ActiveDirectory,
+                    new ActiveDirectoryProperties { OU = "CN=Admins,OU=Servers,DC=corp,DC=local", SyncType = ActiveDirectoryProperties.ADSyncType.Group, SyncOnlyOSType = ActiveDirectoryProperties.SyncOSType.Servers, Custom1 = "operatingSystem" });
+
+                Assert.Equal(1, PlugInAccessor.SyncSilent(ou, "ActiveDirectory", null));
+                Assert.Equal(new[] { "SRV1" }, DataAccessor.BaseItemGetChilds(ou).Select(cp => cp.Text));
+                Assert.Equal(1, PlugInAccessor.SyncSilent(group, "ActiveDirectory", null));
+                IBaseItem srv1 = DataAccessor.BaseItemGetChilds(group).Single();
+                Assert.Equal("SRV1", srv1.Text);
+                Assert.Equal("Windows Server 2019", SyncTestEnvironment.GetProperties<ConnectionProperties>(srv1.ItemId, NodeRolePropertyIds.ConnectionProperties).Custom1);
+            }
+        }
+
         static string Entry(string dn, params string[] lines)
         {
             return "dn: " + dn + "\n" + string.Join("\n", lines) + "\n";
