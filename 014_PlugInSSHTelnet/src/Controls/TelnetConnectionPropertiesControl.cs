@@ -77,7 +77,7 @@ namespace PlugInSSHTelnet.Controls
             if (m_Properties == null)
                 m_Properties = new TelnetConnectionProperties();
             m_Properties.Port = textBoxPort.Text;
-            m_Properties.PuTTYSession = ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value;
+            m_Properties.PuTTYSession = comboBoxExSession.SelectedItem is PuttySessionComboItem ? ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value : string.Empty;
         }
 
         #region Component Designer generated code
