@@ -471,7 +471,7 @@ namespace PlugInHttp.Controls
                     if (node is GeckoInputElement)
                     {
                         GeckoInputElement element = (GeckoInputElement)node;
-                        if (element.Id.ToLower().Contains("submit") || element.TagName.ToLower().Contains("submit"))
+                        if (element.Id.ToLower().Contains("submit") || (element.Id != string.Empty && element.GetAttribute("type") != null && element.GetAttribute("type").ToLower().Contains("submit")))
                         {
                             return element.Id;
                         }
