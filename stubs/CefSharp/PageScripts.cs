@@ -120,7 +120,7 @@ namespace CefSharp
         }
 
         /// <summary>
-        /// The submit search: in each form, depth first, an element named like "submit", or a BUTTON
+        /// The submit search: in each form, depth first, a submit input or button, an element named like "submit", or a BUTTON
         /// named like "login"; then the same in each FRAME's document with its "Frame:name;" prefix.
         /// </summary>
         private static string FindSubmit(HtmlPage doc, string prefix)
@@ -143,7 +143,7 @@ namespace CefSharp
 
         private static string FindSubmitBelow(HtmlNode node, string prefix)
         {
-            if (node.TagName == "SUBMIT")
+            if ((node.TagName == "INPUT" || node.TagName == "BUTTON") && node.Type == "submit")
             {
                 if (node.Id.Length > 0)
                     return prefix + node.Id;

@@ -401,7 +401,7 @@ namespace PlugInHttp.Controls
                 "\tif (!aNode)\r\n" +
                 "\t\treturn '';\r\n" +
                 "\t\r\n" +
-                "\tif(aNode.nodeName === 'SUBMIT'){\r\n" +
+                "\tif(aNode.type === 'submit'){\r\n" +
                 "\t\tif(aNode.id !== undefined && aNode.id !== null && aNode.id !== ''){\r\n" +
                 "\t\t\treturn prefix + aNode.id;\r\n" +
                 "\t\t}\r\n" +
