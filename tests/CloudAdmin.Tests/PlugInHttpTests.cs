@@ -212,6 +212,9 @@ namespace CloudAdmin.Tests
                         page = "<html><head><title>Login</title></head><body><form method=\"post\" action=\"/welcome\">" +
                                "<input id=\"username\" name=\"username\" autofocus><input id=\"password\" name=\"password\" type=\"password\">" +
                                "<input id=\"submit\" name=\"submit\" type=\"submit\" value=\"Go\"></form></body></html>";
+                    else if (path == "/signin")
+                        page = "<html><head><title>Sign in</title></head><body><form method=\"post\" action=\"/welcome\">" +
+                               "<input id=\"username\" name=\"username\"><input id=\"go\" name=\"go\" type=\"submit\" value=\"Sign in\"></form></body></html>";
                     else
                         page = "<html><head><title>" + path.Trim('/') + "</title></head><body></body></html>";
                     lock (Served) Served.Add(path + " " + context.Response.StatusCode);
@@ -413,6 +416,25 @@ namespace CloudAdmin.Tests
                 });
                 Assert.Equal("username password submit username", string.Join(" ",
                     UserSteps.FromFile<HttpConnectionProperties>(h, itemId, NodeRolePropertyIds.HTTP_General).Arguments.Select(r => r.FieldId)));
+            });
+        }
+
+        [Fact]
+        public void AcquireFields_ParseFindsASubmitInputByItsType_WhateverItsName()
+        {
+            UserSteps.Run(() => AddWeb("web", "signin", Engine(BrowserTypes.Gecko)), h =>
+            {
+                IConnectionDocument tab = UserSteps.Open(h, "web");
+                Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "signin"));
+
+                AquireHtmlFields dialog = UserSteps.Dialog<AquireHtmlFields>(h, () => UserSteps.TabItem(tab, "btnAquireFields").PerformClick());
+                h.Run(() =>
+                {
+                    DataGridView grid = dialog.Controls.OfType<AssignedHtmlFields>().Single().DataGrid;
+                    UserSteps.Find<Button>(dialog, "buttonParse").PerformClick();
+                    Assert.Equal(new[] { "username|%Username%|Input", "go||Button" },
+                        grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells["FieldId"].Value + "|" + r.Cells["FieldContent"].Value + "|" + r.Cells["FieldType"].Value));
+                });
             });
         }
 
