@@ -201,6 +201,21 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
+        public void ReadFile_StoresTheSettingsAsTheFileMeansThem()
+        {
+            Guid folder = DataAccessor.GetRootItem(NodeTypeIds.FolderConnections).ItemId;
+            string errors = null;
+            Assert.True(new ReadRdpFile().ReadFile(WriteRdp("b.rdp", "full address:s:meant", "alternate shell:s:C:\\Tools\\app.exe", "authentication level:i:1",
+                "negotiate security layer:i:1", "audiomode:i:1", ""), folder, ref errors, new ImportOptionsRdp()));
+
+            Guid item = DataAccessor.BaseItemGetChilds(folder).Single(i => i.Text == "meant").ItemId;
+            Assert.Equal("C:\\Tools\\app.exe", Stored<RDPStartProgramProperties>(item, NodeRolePropertyIds.RDP_Program).ExecutablePath);
+            RDPConnectionProperties connection = Stored<RDPConnectionProperties>(item, NodeRolePropertyIds.RDP_Connection);
+            Assert.Equal(new object[] { RDPConnectionProperties.AuthenticationLevel.RequireAuth, false }, new object[] { connection.Authentication, connection.DisableCredSSP });
+            Assert.Equal(RDPLocalResourcesProperties.RDPRemoteAudioPlayback.PlayOnServer, Stored<RDPLocalResourcesProperties>(item, NodeRolePropertyIds.RDP_Resources).RemoteAudioPlayback);
+        }
+
+        [Fact]
         public void ComponentCheck_ReportsTheRdpClientVersion()
         {
             ComponentCheckData check = m_PlugIn.ExecuteCheck().Single();
