@@ -26,7 +26,6 @@ using DevComponents.AdvTree;
 using DevComponents.DotNetBar;
 using TD.SandDock;
 using DataObjects = CloudAdminCommon.DataObjects;
-using BaseItem = DevComponents.DotNetBar.BaseItem;
 
 namespace CloudAdminConsole
 {
@@ -73,14 +72,14 @@ namespace CloudAdminConsole
 				// SelectedNode and settings, not its arguments.
 				advTree1_SelectionChanged(null, null);
 
-				((PopupItem) buttonItemStandardEdit).PopupOpen += buttonItemStandardEdit_PopupOpen;
-				((PopupItem) buttonItemStandardEdit).PopupFinalized += buttonItemStandardEdit_PopupFinalized;
+				buttonItemStandardEdit.PopupOpen += buttonItemStandardEdit_PopupOpen;
+				buttonItemStandardEdit.PopupFinalized += buttonItemStandardEdit_PopupFinalized;
 
 				notifyIcon1.ContextMenuStrip.Opening += ContextMenuStrip_Opening;
 				notifyIcon1.DoubleClick += notifyIcon1_DoubleClick;
 
-				((BaseItem) buttonItemMultiEdit).Click += buttonItemMultiEdit_Click;
-				((BaseItem) buttonItemContextMultiEdit).Click += buttonItemContextMultiEdit_Click;
+				buttonItemMultiEdit.Click += buttonItemMultiEdit_Click;
+				buttonItemContextMultiEdit.Click += buttonItemContextMultiEdit_Click;
 
 				Resize += MainForm_Resize;
 
@@ -115,22 +114,22 @@ namespace CloudAdminConsole
 
 				#region commands
 
-				((PopupItem) buttonItemToolbarNavigation).PopupOpen += buttonItemToolbarNavigation_PopupOpen;
-				((PopupItem) buttonItemToolbarFavorites).PopupOpen += buttonItemToolbarFavorites_PopupOpen;
+				buttonItemToolbarNavigation.PopupOpen += buttonItemToolbarNavigation_PopupOpen;
+				buttonItemToolbarFavorites.PopupOpen += buttonItemToolbarFavorites_PopupOpen;
 
-				((BaseItem) buttonItemContextRename).Click += buttonItemContextRename_Click;
-				((BaseItem) buttonItemContextDelete).Click += buttonItemContextDelete_Click;
-				((BaseItem) buttonItemContextCut).Click += buttonItemContextCut_Click;
-				((BaseItem) buttonItemContextCopy).Click += buttonItemContextCopy_Click;
-				((BaseItem) buttonItemContextPaste).Click += buttonItemContextPaste_Click;
-				((BaseItem) buttonItemContextExport).Click += buttonItemContextExport_Click;
-				((BaseItem) buttonItemContextImport).Click += buttonItemContextImport_Click;
-				((BaseItem) buttonItemContextProperties).Click += buttonItemContextProperties_Click;
+				buttonItemContextRename.Click += buttonItemContextRename_Click;
+				buttonItemContextDelete.Click += buttonItemContextDelete_Click;
+				buttonItemContextCut.Click += buttonItemContextCut_Click;
+				buttonItemContextCopy.Click += buttonItemContextCopy_Click;
+				buttonItemContextPaste.Click += buttonItemContextPaste_Click;
+				buttonItemContextExport.Click += buttonItemContextExport_Click;
+				buttonItemContextImport.Click += buttonItemContextImport_Click;
+				buttonItemContextProperties.Click += buttonItemContextProperties_Click;
 
-				((BaseItem)buttonItemRotate1Sec).Click += buttonItemRotateSec_Click;
-				((BaseItem)buttonItemRotate2Sec).Click += buttonItemRotateSec_Click;
-				((BaseItem)buttonItemRotate5Sec).Click += buttonItemRotateSec_Click;
-				((BaseItem)buttonItemRotate10Sec).Click += buttonItemRotateSec_Click;
+				buttonItemRotate1Sec.Click += buttonItemRotateSec_Click;
+				buttonItemRotate2Sec.Click += buttonItemRotateSec_Click;
+				buttonItemRotate5Sec.Click += buttonItemRotateSec_Click;
+				buttonItemRotate10Sec.Click += buttonItemRotateSec_Click;
 
 				#endregion
 
