@@ -500,8 +500,7 @@ namespace CloudAdminConsole
         {
             // MousePosition is in screen coordinates and must be converted to tree client
             // coordinates for GetNodeAt.
-            System.Drawing.Point testPoint1 = System.Windows.Forms.Control.MousePosition;
-            return advTreeNavigation.GetNodeAt(advTreeNavigation.PointToClient(testPoint1));
+            return advTreeNavigation.GetNodeAt(advTreeNavigation.PointToClient(System.Windows.Forms.Control.MousePosition));
         }
 
         #endregion Functions
