@@ -344,20 +344,20 @@ Partial Public Class MSHEnvironment
                 If TypeOf (VirtualNetworkAdapter) Is ArrayList Then
 
                     Dim MSHVirtualNetworkAdapters As ArrayList = DirectCast(VirtualNetworkAdapter, ArrayList)
-                    ' V_i counts only PSObject entries, so identifiers stay contiguous from 0 even
+                    ' adapterIndex counts only PSObject entries, so identifiers stay contiguous from 0 even
                     ' when other entries are skipped.
-                    Dim V_i As Integer = 0
+                    Dim adapterIndex As Integer = 0
 
                     For Each mshVirtualnetworkAdapterObject As Object In MSHVirtualNetworkAdapters
                         If TypeOf mshVirtualnetworkAdapterObject Is PSObject Then
                             Dim mshVirtualNetworkAdapterProperties As PSMemberInfoCollection(Of PSPropertyInfo) = DirectCast(mshVirtualnetworkAdapterObject, PSObject).Properties
                             Dim VirtualNetworkAdapterInstance As New VENetworkAdapter()
 
-                            VirtualNetworkAdapterInstance.Identifier = V_i
+                            VirtualNetworkAdapterInstance.Identifier = adapterIndex
                             ' Order equals Identifier and is the key used when the adapter is
                             ' added below, so each adapter in this loop gets a distinct key.
                             VirtualNetworkAdapterInstance.Order = VirtualNetworkAdapterInstance.Identifier
-                            V_i += 1
+                            adapterIndex += 1
 
                             SetGuidStringFromPSPropertyInfo(mshVirtualNetworkAdapterProperties("ID"), VirtualNetworkAdapterInstance.VEAdapterID)
 
