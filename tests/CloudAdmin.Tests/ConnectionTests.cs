@@ -27,7 +27,7 @@ using MenuItem = DevComponents.DotNetBar.BaseItem;
 namespace CloudAdmin.Tests
 {
     /// <summary>
-    /// Connections from the running main window (issue 7): RDP items open in tabs whose client, the RDP
+    /// Connections from the running main window: RDP items open in tabs whose client, the RDP
     /// client stand-in, connects by TCP to a listener on 127.0.0.1; their property pages, the import of
     /// .rdp files, quick connect, screenshots and videos of a tab.
     /// </summary>

@@ -22,7 +22,7 @@ using Xunit;
 
 namespace CloudAdmin.Tests
 {
-    /// <summary>The dialogs of issue 9, opened from the running MainForm behind the licence check.</summary>
+    /// <summary>The dialogs, opened from the running MainForm behind the licence check.</summary>
     [Collection("DataAccessor")]
     public class DialogTests
     {

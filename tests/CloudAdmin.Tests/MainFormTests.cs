@@ -15,7 +15,7 @@ using Xunit;
 
 namespace CloudAdmin.Tests
 {
-    /// <summary>The main window's jobs (issue 6), driven through the real MainForm behind the licence check.</summary>
+    /// <summary>The main window's jobs, driven through the real MainForm behind the licence check.</summary>
     [Collection("DataAccessor")]
     public class MainFormTests
     {

@@ -16,7 +16,7 @@ using Xunit;
 namespace CloudAdmin.Tests
 {
     /// <summary>
-    /// Issue 13: credential folders synced from KeePass and the password servers, started on the folder's
+    /// Credential folders synced from KeePass and the password servers, started on the folder's
     /// page in the running program (the page's sync button stops at the licence check; the test runs the
     /// step behind it with the page's values) and from the command line where the plug-in offers it.
     /// </summary>

@@ -165,7 +165,7 @@ namespace CloudAdmin.Tests
     }
 
     /// <summary>
-    /// Issue 10: the HTTP plug-in's jobs from the running main window against a small web site on
+    /// The HTTP plug-in's jobs from the running main window against a small web site on
     /// 127.0.0.1, with the Gecko and Chromium stand-in engines. (IE, the default engine, is the
     /// WinForms WebBrowser, which does not navigate under Mono.)
     /// </summary>

@@ -23,7 +23,7 @@ using Xunit;
 namespace CloudAdmin.Tests
 {
     /// <summary>
-    /// Issue 11: the SSH/Telnet plug-in's jobs from the running main window: PuTTY's sessions
+    /// The SSH/Telnet plug-in's jobs from the running main window: PuTTY's sessions
     /// (files under ~/.putty on Unix, seen through the registry), PuTTY started for an item, and
     /// the Linux restart/shutdown menu against Debian's OpenSSH server started by SshTestServer.sh.
     /// </summary>

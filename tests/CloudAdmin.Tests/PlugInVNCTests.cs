@@ -21,7 +21,7 @@ using Xunit;
 
 namespace CloudAdmin.Tests
 {
-    /// <summary>Issue 11: the VNC plug-in from the running main window, against Debian's TigerVNC server on 127.0.0.1.</summary>
+    /// <summary>The VNC plug-in from the running main window, against Debian's TigerVNC server on 127.0.0.1.</summary>
     [Collection("DataAccessor")]
     public class PlugInVNCTests
     {

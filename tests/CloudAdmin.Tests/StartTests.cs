@@ -24,7 +24,7 @@ using Xunit;
 namespace CloudAdmin.Tests
 {
     /// <summary>
-    /// The start (issue 5): Program.Main run in this process as a new start, its dialogs answered
+    /// The start: Program.Main run in this process as a new start, its dialogs answered
     /// as a user does; then the command line, environment, licence and export rules it rests on.
     /// </summary>
     [Collection("DataAccessor")]

@@ -203,7 +203,7 @@ namespace CloudAdmin.Tests
         }
     }
 
-    /// <summary>Issue 12: folders synced from a CSV file and from Active Directory, from their page in the
+    /// <summary>Folders synced from a CSV file and from Active Directory, from their page in the
     /// running program and from the command line (the plug-in's silent sync).</summary>
     [Collection("DataAccessor")]
     public class SyncHelperTests : IDisposable

@@ -23,7 +23,7 @@ using BrowserTypes = PlugInHttp.DataObjects.BrowserTypes;
 
 namespace CloudAdmin.Tests
 {
-    /// <summary>The main window's tool windows (issue 8), opened by their shortcuts in the running MainForm.</summary>
+    /// <summary>The main window's tool windows, opened by their shortcuts in the running MainForm.</summary>
     [Collection("DataAccessor")]
     public class ToolWindowTests
     {

@@ -23,7 +23,7 @@ using Xunit;
 namespace CloudAdmin.Tests
 {
     /// <summary>
-    /// Issue 14: folders synced from an ESX/vCenter server (the vSphere stand-in) and from SCVMM
+    /// Folders synced from an ESX/vCenter server (the vSphere stand-in) and from SCVMM
     /// (the PowerShell stand-in), the ESX console and power actions, the settings pages, in the running
     /// program. A page's sync button stops at the licence check that no licence passes here; the test
     /// then runs the step behind it, SyncHelper.SyncVMFolder, with the page's values.
