@@ -40,11 +40,11 @@ namespace PlugInHttp.Settings
             checkBoxEnableHighDPI.Text = global::PlugInHttp.Properties.Resources.HttpSettings_EnableHighDpiChromium;
 
             comboBoxExBrowser.Items.Clear();
-            // The keys are cast straight to BrowserTypes in ReadValues, so 0, 1 and 2 must keep
-            // matching the enum values.
-            comboBoxExBrowser.Items.Add(new KeyValueIntString(0, Resources.Properties_Browser_IE));
-            comboBoxExBrowser.Items.Add(new KeyValueIntString(1, Resources.Properties_Browser_GeckoFx));
-            comboBoxExBrowser.Items.Add(new KeyValueIntString(2, Resources.Properties_Browser_Chromium));
+            // The keys are the enum values as ints; ReadValues casts them straight back to
+            // BrowserTypes.
+            comboBoxExBrowser.Items.Add(new KeyValueIntString((int) BrowserTypes.Default, Resources.Properties_Browser_IE));
+            comboBoxExBrowser.Items.Add(new KeyValueIntString((int) BrowserTypes.GeckoFx, Resources.Properties_Browser_GeckoFx));
+            comboBoxExBrowser.Items.Add(new KeyValueIntString((int) BrowserTypes.Cef, Resources.Properties_Browser_Chromium));
         }
         #endregion //Controls fill
 
