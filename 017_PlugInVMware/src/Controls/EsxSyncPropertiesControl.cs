@@ -95,14 +95,14 @@ namespace PlugInVMware.Controls
             buttonXCommandLine.Text = CloudAdminResources.Resources.Button_CommandLineSync;
             labelNameMapping.Text = PlugInVMware.Properties.Resources.Properties_NameMapping;
 
-            // Keys 0 to 2 are cast to SyncDeleteOptions in GetProperties and looked up by
+            // The keys are cast to SyncDeleteOptions in GetProperties and looked up by
             // SetComboIndexKeyString, so they must match the enum values. The same holds for the
             // sync type, mapping and protocol lists below.
-            comboBoxExDeleteObjects.Items.Add(new KeyValueIntString(0,
+            comboBoxExDeleteObjects.Items.Add(new KeyValueIntString((int)CloudAdminCommon.Helper.SyncOptions.SyncDeleteOptions.Delete,
                                         CloudAdminResources.Resources.Sync_DeleteOptionDelete));
-            comboBoxExDeleteObjects.Items.Add(new KeyValueIntString(1,
+            comboBoxExDeleteObjects.Items.Add(new KeyValueIntString((int)CloudAdminCommon.Helper.SyncOptions.SyncDeleteOptions.ShowDeleteIcon,
                                         CloudAdminResources.Resources.Sync_DeleteOptionShowDeleteIcon));
-            comboBoxExDeleteObjects.Items.Add(new KeyValueIntString(2,
+            comboBoxExDeleteObjects.Items.Add(new KeyValueIntString((int)CloudAdminCommon.Helper.SyncOptions.SyncDeleteOptions.Ignore,
                                         CloudAdminResources.Resources.Sync_DeleteOptionIgnore));
 
             comboBoxExSyncType.Items.Add(new KeyValueIntString(0,
@@ -110,9 +110,9 @@ namespace PlugInVMware.Controls
             comboBoxExSyncType.Items.Add(new KeyValueIntString(1,
                                      PlugInVMware.Properties.Resources.SyncType_VMsAndTemplates));
 
-            comboBoxExMapping.Items.Add(new KeyValueIntString(0,
+            comboBoxExMapping.Items.Add(new KeyValueIntString((int)SyncMapping.NameName,
                                         PlugInVMware.Properties.Resources.SyncMapping_NameName));
-            comboBoxExMapping.Items.Add(new KeyValueIntString(1,
+            comboBoxExMapping.Items.Add(new KeyValueIntString((int)SyncMapping.NameIPv4,
                                         PlugInVMware.Properties.Resources.SyncMapping_IPv4Name));
             
             comboBoxExProtocol.Items.Add(new KeyValueIntString(1,

@@ -36,8 +36,8 @@ namespace PlugInVMware.Controls
             // Clearing first means a second call replaces the two entries instead of adding
             // duplicates.
             this.comboBoxExBrowser.Items.Clear();
-            this.comboBoxExBrowser.Items.Add(new KeyValueIntString(1, CloudAdminResources.Resources.Properties_Browser_GeckoFx));
-            this.comboBoxExBrowser.Items.Add(new KeyValueIntString(2, CloudAdminResources.Resources.Properties_Browser_Chromium));
+            this.comboBoxExBrowser.Items.Add(new KeyValueIntString((int)CloudAdminCommon.DataObjects.BrowserTypes.GeckoFx, CloudAdminResources.Resources.Properties_Browser_GeckoFx));
+            this.comboBoxExBrowser.Items.Add(new KeyValueIntString((int)CloudAdminCommon.DataObjects.BrowserTypes.Chromium, CloudAdminResources.Resources.Properties_Browser_Chromium));
         }
         #endregion
 
@@ -100,8 +100,8 @@ namespace PlugInVMware.Controls
                 m_Properties = new VMwareSettings();
             }
             // SelectedItem must be set here: a null item makes this cast fail. The Key is cast
-            // straight to BrowserTypes, so the keys 1 and 2 added in LocalizeControls must equal
-            // the matching enum values.
+            // straight to BrowserTypes, which works because LocalizeControls adds the enum values
+            // as the keys.
             m_Properties.Browser = (CloudAdminCommon.DataObjects.BrowserTypes)((KeyValueIntString)this.comboBoxExBrowser.SelectedItem).Key;
             m_Properties.IgnoreCertificates = this.checkBoxIgnoreCertificateWarnings.Checked;
             m_Properties.UseHTMLClient = this.checkBoxUseHTML5.Checked;
