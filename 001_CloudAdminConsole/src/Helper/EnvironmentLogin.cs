@@ -340,14 +340,14 @@ namespace CloudAdminConsole.Helper
             {
                 // Only "0" or "1" are accepted. Any other number, non-numeric text or overflow is
                 // swallowed and leaves method 0.
-                int iLoginMethod = 0;
+                int iLoginMethod = (int)vCCAuthType.Windows;
                 if (!String.IsNullOrEmpty(cmd.LoginMethod))
                 {
                     try
                     {
                         int iTmp = Convert.ToInt32(cmd.LoginMethod);
-                        if (iTmp == 0 ||
-                            iTmp == 1)
+                        if (iTmp == (int)vCCAuthType.Windows ||
+                            iTmp == (int)vCCAuthType.LoginOwn)
                         {
                             iLoginMethod = iTmp;
                         }
