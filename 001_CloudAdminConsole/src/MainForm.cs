@@ -607,10 +607,8 @@ namespace CloudAdminConsole
         /// Menu entries are matched to windows by the window Guid kept in the item's Tag. Returns
         /// null if the window has no entry.
         /// </summary>
-        private ButtonItem GetButtonItemFromWindow(DockableWindow sender)
+        private ButtonItem GetButtonItemFromWindow(DockableWindow dockWindow)
         {
-            DockableWindow dockWindow = (DockableWindow)sender;
-
             // Assumes every sub item is a ButtonItem. Another item type in this menu would make
             // the foreach cast throw.
             foreach (ButtonItem item in buttonItemToolbarGotoConnection.SubItems)

@@ -117,8 +117,7 @@ namespace CommonHelper.Directory
             LdapAttribute attr = GetAttribute(entry, attribute);
             if (attr == null && entry != null && string.Equals(attribute, "name", StringComparison.OrdinalIgnoreCase))
             {
-                string rdn = LdapDN.explodeDN(entry.DN, true)[0];
-                return rdn;
+                return LdapDN.explodeDN(entry.DN, true)[0];
             }
             return attr == null ? null : attr.StringValue;
         }
