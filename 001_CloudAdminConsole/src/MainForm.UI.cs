@@ -585,7 +585,7 @@ namespace CloudAdminConsole
 				Control dockChild = dockControl.Controls[0];
 				if (dockChild.GetType() == typeof(ConnectionControl))
 				{
-					if (PlugInAccessor.CheckClientControlForKnwonType((Control)((ConnectionControl)dockChild), proc.Id))
+					if (PlugInAccessor.CheckClientControlForKnwonType(dockChild, proc.Id))
 						return true;
 				}
 				else if (dockChild.GetType() == typeof(ExternalAppControl))

@@ -678,7 +678,7 @@ namespace CloudAdminConsole
                 // first existing item whose text compares greater, so "Beta" lands between "Alpha"
                 // and "Gamma". String.Compare uses the current culture, so the order follows the
                 // UI culture set in the constructor.
-                if (String.Compare((String)buttonItemToolbarGotoConnection.SubItems[i].Text, (String)bItem.Text) > 0)
+                if (String.Compare(buttonItemToolbarGotoConnection.SubItems[i].Text, bItem.Text) > 0)
                 {
                     buttonItemToolbarGotoConnection.SubItems.Insert(i, bItem);
                     buttonItemToolbarGotoConnection.Refresh();

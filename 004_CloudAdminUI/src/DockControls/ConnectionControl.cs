@@ -542,8 +542,8 @@ namespace CloudAdminUI.DockControls
             toolStripMenuItemSendMessageAllUsers.Text = Resources.Connection_MenuExtension_SendMessageAll;
             sendMessageAllToolStripMenuItem.Text = Resources.Connection_MenuExtension_SendMessageAll;
 
-            this.administrationToolStripMenuItem.Image = (Image)CloudAdminResources.Images.user_monitor16;
-            this.toolStripButtonAdministration.Image = (Image)CloudAdminResources.Images.user_monitor16;
+            this.administrationToolStripMenuItem.Image = CloudAdminResources.Images.user_monitor16;
+            this.toolStripButtonAdministration.Image = CloudAdminResources.Images.user_monitor16;
 
             // The record button starts in its "start recording" state.
             // SwitchVideoRecordItems(true) shows the stop state.
@@ -2022,7 +2022,7 @@ namespace CloudAdminUI.DockControls
 
                 // The base item is stored first, because the property records written next are
                 // keyed by its new ItemId.
-                CloudAdminCommonAccess.DataAccessor.BaseItemSet((CloudAdminAPIInterfaces.IBaseItem)this.m_ConnectionParameter.BaseItem);
+                CloudAdminCommonAccess.DataAccessor.BaseItemSet(this.m_ConnectionParameter.BaseItem);
 
                 var pi = new CloudAdminAPIDataObjects.PropertiesItemData()
                 {

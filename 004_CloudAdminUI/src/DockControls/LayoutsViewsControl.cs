@@ -98,7 +98,7 @@ namespace CloudAdminUI.DockControls
             }
             foreach (Node node in m_NavTree.Nodes)
             {
-                node.Visible = TreeHelper.CheckNodeVisibleBySearch(node, textBoxXSearch.Text, ConfigDataAccessor.QuickSearchSettings.ExtendNavigationSearch, ConfigDataAccessor.QuickSearchSettings.UseRegEx, (ViewProperties)null, (List<Node>)null, false, false);
+                node.Visible = TreeHelper.CheckNodeVisibleBySearch(node, textBoxXSearch.Text, ConfigDataAccessor.QuickSearchSettings.ExtendNavigationSearch, ConfigDataAccessor.QuickSearchSettings.UseRegEx, null, null, false, false);
             }
 
             if (m_NavTree.SelectedNode != null)

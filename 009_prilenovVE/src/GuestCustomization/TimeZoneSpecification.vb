@@ -33,7 +33,7 @@ Namespace GuestCustomization
 
             ' ToArray builds a new array on each call, so a caller can reorder or clear it without
             ' touching the shared list. The elements are still the shared instances.
-            Return CType(m_TimeZoneList.ToArray, TimeZoneSpecification())
+            Return m_TimeZoneList.ToArray
         End Function
 
         ''' <summary>

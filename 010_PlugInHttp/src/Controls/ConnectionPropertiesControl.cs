@@ -51,7 +51,7 @@ namespace PlugInHttp.Controls
             this.tableLayoutPanel1.Controls.Add(this.m_AssignedHtmlFields, 1, 7);
             this.tableLayoutPanel1.SetColumnSpan(this.m_AssignedHtmlFields, 3);
 
-            ((DataGridView)this.m_AssignedHtmlFields.DataGrid).SelectionChanged += this.DataGrid_SelectionChanged;
+            this.m_AssignedHtmlFields.DataGrid.SelectionChanged += this.DataGrid_SelectionChanged;
             // Registration runs after the assigned-fields grid is added, so its nested controls
             // also get the handler. The recursion reaches controls at any depth.
             this.RegisterFocusLostHandlers(Controls);

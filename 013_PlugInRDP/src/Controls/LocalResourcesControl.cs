@@ -186,7 +186,7 @@ namespace PlugInRDP.Controls
             // not its tree parent.
             if (e.Cell.Parent != null)
             {
-                Node parent = (Node)e.Cell.Parent;
+                Node parent = e.Cell.Parent;
                 if (parent.Parent == null)
                 {   //root node
 

@@ -300,7 +300,7 @@ namespace PlugInVMware.Controls
                 this.m_Env.Password = vSecureIT2.GetClearTextPassword(credentials.CredentialsProperties.Password);
 
                 // Connnect to ENV
-                ((VEConnector)this.m_Environment).ConnectEnvironment(this.m_Env);
+                this.m_Environment.ConnectEnvironment(this.m_Env);
                 this.m_VirtualMachine.Identifier = connParams.BaseItem.ExternalId;
                 this.m_VirtualMachine.Name = connParams.BaseItem.Text;
                 this.m_VirtualMachine.VMVirtualEnvironment = this.m_Env;

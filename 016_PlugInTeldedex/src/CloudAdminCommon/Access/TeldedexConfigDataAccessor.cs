@@ -30,7 +30,7 @@ namespace CloudAdminCommon.Access
                     ItemId = ConfigDataAccessor.SettingsId,
                     PropertiesId = BaseIds.NodeRolePropertyIds.EnvironmentSettings_Teldedex,
                     UserId = Guid.Empty,
-                    XmlData = CommonHelper.Helper.SerializerFunctions.GetXmlStringForObject(typeof(TeldedexSettings), (object) value)
+                    XmlData = CommonHelper.Helper.SerializerFunctions.GetXmlStringForObject(typeof(TeldedexSettings), value)
                 });
             }
         }
