@@ -607,10 +607,8 @@ namespace CloudAdminConsole
         /// Menu entries are matched to windows by the window Guid kept in the item's Tag. Returns
         /// null if the window has no entry.
         /// </summary>
-        private ButtonItem GetButtonItemFromWindow(DockableWindow sender)
+        private ButtonItem GetButtonItemFromWindow(DockableWindow dockWindow)
         {
-            DockableWindow dockWindow = (DockableWindow)sender;
-
             // Assumes every sub item is a ButtonItem. Another item type in this menu would make
             // the foreach cast throw.
             foreach (ButtonItem item in buttonItemToolbarGotoConnection.SubItems)
@@ -680,7 +678,7 @@ namespace CloudAdminConsole
                 // first existing item whose text compares greater, so "Beta" lands between "Alpha"
                 // and "Gamma". String.Compare uses the current culture, so the order follows the
                 // UI culture set in the constructor.
-                if (String.Compare((String)buttonItemToolbarGotoConnection.SubItems[i].Text, (String)bItem.Text) > 0)
+                if (String.Compare(buttonItemToolbarGotoConnection.SubItems[i].Text, bItem.Text) > 0)
                 {
                     buttonItemToolbarGotoConnection.SubItems.Insert(i, bItem);
                     buttonItemToolbarGotoConnection.Refresh();
