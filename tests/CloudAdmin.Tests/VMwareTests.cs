@@ -190,7 +190,7 @@ namespace CloudAdmin.Tests
                 Assert.Equal("10.0.0.5", Connection(app01).IpAddress);
                 // StartSyncHyperV's last step after the sync: the tree shows the folder's new items
                 h.Run(() => h.Form.RefreshNodeChilds(DataAccessor.BaseItemGet(folder)));
-                // the main window's part, a tab with the RDP client (013), stands aside: the parameter it gets is kept
+                // the main window's part, a tab with the RDP client (PlugInRDP), stands aside: the parameter it gets is kept
                 ConnectionParameter opened = null;
                 ConnectionManagerAccessor.ConnectionManager.Initialize(new RecordingPanel(p => opened = p));
                 ContextMenuClick(h, app01.ItemId, "buttonItemHyperVConsole");

@@ -1,6 +1,6 @@
 namespace CloudAdminCommon.Access
 {
-    /// <summary>What the console (001) calls at each start of the main window and of a silent action.</summary>
+    /// <summary>What the console (CloudAdminConsole) calls at each start of the main window and of a silent action.</summary>
     public static partial class DataAccessor
     {
         /// <summary>
