@@ -275,8 +275,7 @@ namespace PlugInHttp.Controls
 
         private void Ctrl_OnConnected()
         {
-            if (this.m_Timer != null)
-                this.m_Timer.Stop();
+            this.m_Timer.Stop();
 
             // ParseDocument fills both outputs through ref: a list of names and the page markup.
             List<string> lst = new List<string>();

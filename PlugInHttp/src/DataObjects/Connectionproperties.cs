@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using CloudAdminAPI.Interfaces;
 using CloudAdminCommon.DataObjects;
 
@@ -15,6 +16,18 @@ namespace PlugInHttp.DataObjects
         public HtmlRowType FieldType;
         public string FieldId = string.Empty;
         public string FieldContent = string.Empty;
+
+        /// <summary>Equal when type, id and content are the same.</summary>
+        public override bool Equals(object obj)
+        {
+            HtmlRowData d = obj as HtmlRowData;
+            return d != null && FieldType == d.FieldType && FieldId == d.FieldId && FieldContent == d.FieldContent;
+        }
+
+        public override int GetHashCode()
+        {
+            return (FieldId ?? string.Empty).GetHashCode() ^ (int)FieldType;
+        }
     }
 
     [Serializable]
@@ -35,35 +48,7 @@ namespace PlugInHttp.DataObjects
                 return false;
             }
             HttpConnectionProperties compare = (HttpConnectionProperties) obj;
-            return Url.Equals(compare.Url) && BrowserType.Equals(compare.BrowserType) && AuthType.Equals(compare.AuthType) && UseStandardBrowser.Equals(compare.UseStandardBrowser) && AutoSubmit.Equals(compare.AutoSubmit) && ArgumentsEqual(Arguments, compare.Arguments) && IgnoreSecurityCertGecko.Equals(compare.IgnoreSecurityCertGecko);
-        }
-
-        private static bool ArgumentsEqual(List<HtmlRowData> a, List<HtmlRowData> b)
-        {
-            if (a == null || b == null)
-            {
-                return a == b;
-            }
-            if (a.Count != b.Count)
-            {
-                return false;
-            }
-            for (int i = 0; i < a.Count; i++)
-            {
-                if (a[i] == null || b[i] == null)
-                {
-                    if (a[i] != b[i])
-                    {
-                        return false;
-                    }
-                    continue;
-                }
-                if (!a[i].FieldType.Equals(b[i].FieldType) || !string.Equals(a[i].FieldId, b[i].FieldId) || !string.Equals(a[i].FieldContent, b[i].FieldContent))
-                {
-                    return false;
-                }
-            }
-            return true;
+            return Url.Equals(compare.Url) && BrowserType.Equals(compare.BrowserType) && AuthType.Equals(compare.AuthType) && UseStandardBrowser.Equals(compare.UseStandardBrowser) && AutoSubmit.Equals(compare.AutoSubmit) && (Arguments == compare.Arguments || (Arguments != null && compare.Arguments != null && Arguments.SequenceEqual(compare.Arguments))) && IgnoreSecurityCertGecko.Equals(compare.IgnoreSecurityCertGecko);
         }
 
         public override int GetHashCode()
