@@ -168,8 +168,8 @@ namespace PlugInKeePass.Controls
             m_Properties.DeleteOption = (SyncOptions.SyncDeleteOptions)comboBoxExDeleteObjects.SelectedIndex;
             m_Properties.FlatSync = checkBoxFlat.Checked;
             // Taken only from a selected node whose Tag is a Guid; otherwise the current value is kept.
-            if (comboTreeCredentials.SelectedNode != null && comboTreeCredentials.SelectedNode.Tag is Guid)
-                m_Properties.CredentialsId = (Guid)comboTreeCredentials.SelectedNode.Tag;
+            if (comboTreeCredentials.SelectedNode?.Tag is Guid credentialsId)
+                m_Properties.CredentialsId = credentialsId;
         }
 
         private void CustomizeControls()

@@ -121,7 +121,7 @@ namespace PlugInSSHTelnet.Controls
             psi.FileName = PuttyClientControl.PuttyPath;
 
             // get selected putty session
-            string session = comboBoxExSession.SelectedItem is PuttySessionComboItem ? ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value : null;
+            string session = comboBoxExSession.SelectedItem is PuttySessionComboItem item ? item.Value : null;
 
             // Starts the terminal client from the application folder with no arguments; the
             // selected session is only remembered so it can be reselected afterwards.
@@ -140,7 +140,7 @@ namespace PlugInSSHTelnet.Controls
         private void buttonXPuttyStore_Click(object sender, EventArgs e)
         {
             // get selected putty session
-            string session = comboBoxExSession.SelectedItem is PuttySessionComboItem ? ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value : null;
+            string session = comboBoxExSession.SelectedItem is PuttySessionComboItem item ? item.Value : null;
 
             var dlg = new PuttyStoreDialog();
             dlg.ShowDialog(this);
@@ -261,7 +261,7 @@ namespace PlugInSSHTelnet.Controls
             m_Properties.Port = textBoxPort.Text;
             // The session combo is a drop-down list, so the selected item must be a
             // PuttySessionComboItem; with no selection the session is stored empty, as for "(None)".
-            m_Properties.PuTTYSession = comboBoxExSession.SelectedItem is PuttySessionComboItem ? ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value : string.Empty;
+            m_Properties.PuTTYSession = comboBoxExSession.SelectedItem is PuttySessionComboItem item ? item.Value : string.Empty;
             m_Properties.AppendLogFile = checkBoxAppendLog.Checked;
             m_Properties.Logfile = textBoxLogFile.Text;
             m_Properties.RemoteCommand = textBoxRemoteCommand.Text;

@@ -77,7 +77,7 @@ namespace PlugInSSHTelnet.Controls
             if (m_Properties == null)
                 m_Properties = new TelnetConnectionProperties();
             m_Properties.Port = textBoxPort.Text;
-            m_Properties.PuTTYSession = comboBoxExSession.SelectedItem is PuttySessionComboItem ? ((PuttySessionComboItem)comboBoxExSession.SelectedItem).Value : string.Empty;
+            m_Properties.PuTTYSession = comboBoxExSession.SelectedItem is PuttySessionComboItem item ? item.Value : string.Empty;
         }
 
         #region Component Designer generated code

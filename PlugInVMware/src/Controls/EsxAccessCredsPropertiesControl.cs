@@ -76,9 +76,9 @@ namespace PlugInVMware.Controls
             this.m_Properties.UseSyncCreds = this.checkBoxUseSyncCredentials.Checked;
             // Keeps the previous CredId when no node is selected, or when the node's Tag is not a Guid.
             // This happens if LostFocus fires before SetProperties has filled and selected the tree.
-            if (this.comboTreeCredentials.SelectedNode != null && this.comboTreeCredentials.SelectedNode.Tag is Guid)
+            if (this.comboTreeCredentials.SelectedNode?.Tag is Guid credId)
             {
-                this.m_Properties.CredId = (Guid)this.comboTreeCredentials.SelectedNode.Tag;
+                this.m_Properties.CredId = credId;
             }
 
             return this.m_Properties;
