@@ -151,21 +151,19 @@ Partial Public Class MSHEnvironment
                 params += String.Format(" -{0} {1}", "JobGroup", QuotePSLiteral(jobGroup))
             End If
 
-            ' A "None" connection, or a drive with no disk object, yields -NoMedia and clears
-            ' the lookup command.
-            If Not String.Equals(floppyDrive.Connection, "None", StringComparison.InvariantCultureIgnoreCase) AndAlso floppyDrive.VirtualFloppyDisk IsNot Nothing Then
-                If Not String.IsNullOrEmpty(floppyDrive.VirtualFloppyDisk.ID) Then
-                    Dim db As MSHVirtualFloppyDisk = floppyDrive.VirtualFloppyDisk
-                    getFloppyDiskCmd = String.Format("$virtualFloppyDisk = Get-SCVirtualFloppyDisk -{0} {1}", "ID", QuotePSLiteral(db.ID))
-                    If Not String.IsNullOrEmpty(db.Name) Then
-                        ' The name filter narrows the ID lookup. An empty name leaves the
-                        ' lookup by ID alone.
-                        getFloppyDiskCmd += String.Format("| Where-Object {{$_.Name -eq {0}}}", QuotePSLiteral(db.Name))
-                    End If
-                    ' This is passed as a variable reference and not quoted. It only resolves
-                    ' after getFloppyDiskCmd has set $virtualFloppyDisk.
-                    params += String.Format(" -{0} $virtualFloppyDisk", "VirtualFloppyDisk")
+            ' A "None" connection, or a drive with no disk object or a disk with no ID, yields
+            ' -NoMedia and clears the lookup command.
+            If Not String.Equals(floppyDrive.Connection, "None", StringComparison.InvariantCultureIgnoreCase) AndAlso floppyDrive.VirtualFloppyDisk IsNot Nothing AndAlso Not String.IsNullOrEmpty(floppyDrive.VirtualFloppyDisk.ID) Then
+                Dim db As MSHVirtualFloppyDisk = floppyDrive.VirtualFloppyDisk
+                getFloppyDiskCmd = String.Format("$virtualFloppyDisk = Get-SCVirtualFloppyDisk -{0} {1}", "ID", QuotePSLiteral(db.ID))
+                If Not String.IsNullOrEmpty(db.Name) Then
+                    ' The name filter narrows the ID lookup. An empty name leaves the
+                    ' lookup by ID alone.
+                    getFloppyDiskCmd += String.Format("| Where-Object {{$_.Name -eq {0}}}", QuotePSLiteral(db.Name))
                 End If
+                ' This is passed as a variable reference and not quoted. It only resolves
+                ' after getFloppyDiskCmd has set $virtualFloppyDisk.
+                params += String.Format(" -{0} $virtualFloppyDisk", "VirtualFloppyDisk")
             Else
                 getFloppyDiskCmd = Nothing
                 params += String.Format(" -{0}", "NoMedia")
@@ -209,7 +207,7 @@ Partial Public Class MSHEnvironment
                     getISOCmd += String.Format("| Where-Object {{$_.Name -eq {0}}}", QuotePSLiteral(dvdDrive.ISO))
                 End If
                 params += String.Format(" -{0} $iso", "ISO")
-            ElseIf String.Equals(dvdDrive.Connection, "HostDrive") AndAlso Not String.IsNullOrEmpty(dvdDrive.HostDrive) Then
+            ElseIf String.Equals(dvdDrive.Connection, "HostDrive", StringComparison.InvariantCultureIgnoreCase) AndAlso Not String.IsNullOrEmpty(dvdDrive.HostDrive) Then
                 params += String.Format(" -{0} {1}", "VMHostDrive", QuotePSLiteral(dvdDrive.HostDrive))
             End If
         End If
@@ -303,10 +301,10 @@ Partial Public Class MSHEnvironment
             getVMNetworkCmd = Nothing
             getVMSubnetCmd = Nothing
             If Not String.IsNullOrEmpty(networkAdapter.NetworkId) Then
-                ' When a name is given, the network lookup passes both the ID and the name.
+                ' When a name is given, the network found by ID is also filtered by name.
                 getVMNetworkCmd = String.Format("$vmNetwork = Get-SCVMNetwork -ID {0}", QuotePSLiteral(networkAdapter.NetworkId))
                 If Not String.IsNullOrEmpty(networkAdapter.NetworkName) Then
-                    getVMNetworkCmd += String.Format(" -Name {0}", QuotePSLiteral(networkAdapter.NetworkName))
+                    getVMNetworkCmd += String.Format(" | Where-Object {{$_.Name -eq {0}}}", QuotePSLiteral(networkAdapter.NetworkName))
                 End If
                 params += String.Format(" -{0} $vmNetwork", "VMNetwork")
 
@@ -424,7 +422,7 @@ Partial Public Class MSHEnvironment
                 params += String.Format(" -{0} {1}", "CPUReserve", hardwareProfile.CPUReserve.Value)
             End If
 
-            If Not String.IsNullOrEmpty(hardwareProfile.Description) Then
+            If String.IsNullOrEmpty(newProfileDescription) AndAlso Not String.IsNullOrEmpty(hardwareProfile.Description) Then
                 params += String.Format(" -{0} {1}", "Description", QuotePSLiteral(hardwareProfile.Description))
             End If
 
