@@ -299,8 +299,10 @@ Partial Public Class MSHEnvironment
                         getOperatingSystemCmd &= String.Format(" -VMMServer ""{0}""", EscapePSDoubleQuoted(vmmServer))
                     End If
                     getOperatingSystemCmd &= String.Format(" -ID ""{0}""", EscapePSDoubleQuoted(guestOSProperties.OperatingSystemId))
-                    ' $operatingSystem is set only when both the ID and the name match.
-                    getOperatingSystemCmd &= String.Format(" | Where-Object {{$_.Name -eq ""{0}""}}", EscapePSDoubleQuoted(guestOSProperties.OperatingSystem))
+                    ' When a name is given, $operatingSystem is set only when both the ID and the name match.
+                    If Not String.IsNullOrEmpty(guestOSProperties.OperatingSystem) Then
+                        getOperatingSystemCmd &= String.Format(" | Where-Object {{$_.Name -eq ""{0}""}}", EscapePSDoubleQuoted(guestOSProperties.OperatingSystem))
+                    End If
                     getPrerequisiteCmds.Add(getOperatingSystemCmd)
                     psParams &= String.Format(" -{0} $operatingSystem", "OperatingSystem")
                 End If
