@@ -290,8 +290,8 @@ Partial Public Class MSHEnvironment
         Dim bolExit As Boolean
         Dim jobStatus As TaskItemComplete
 
-        ' Polls once a second. Only Completed or Errored end the wait. Any other state,
-        ' including Cancelled, keeps polling.
+        ' Polls once a second. Only Completed, Errored or Cancelled end the wait. Any other
+        ' state keeps polling.
         Do Until bolExit
             jobStatus = GetTaskStatus(strJobID, Nothing, Nothing)
             If jobStatus Is Nothing Then
@@ -306,6 +306,10 @@ Partial Public Class MSHEnvironment
                         clsResult.TargetMachine = GetVirtualMachineOrTemplate(jobStatus.EntityIdentifier, True)
                         bolExit = True
                     Case TaskStatus.Errored
+                        clsResult.ErrorDescription = jobStatus.ErrorMessage
+                        bolExit = True
+                        clsResult.Result = CloneCreateResults.Failed
+                    Case TaskStatus.Cancelled
                         clsResult.ErrorDescription = jobStatus.ErrorMessage
                         bolExit = True
                         clsResult.Result = CloneCreateResults.Failed
