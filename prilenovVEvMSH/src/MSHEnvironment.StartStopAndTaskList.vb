@@ -202,7 +202,7 @@ Partial Public Class MSHEnvironment
                     Return VEFunctionsResult.OperationNotPossible
                 End If
                 strPSCommands = New String() {strPSCommand_Object_By_Params, My.Resources.PSSC_Suspend_VM_Asynchron}
-                EndPowerState = PowerState.Suspended
+                EndPowerState = PowerState.Paused
             Case VMRequestedStateChange.ResetVM
                 If VMObject.PowerStatus <> PowerState.PoweredOn Then
                     Return VEFunctionsResult.OperationNotPossible

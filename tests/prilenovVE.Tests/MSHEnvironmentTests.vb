@@ -52,9 +52,16 @@ Public Class MSHEnvironmentTests
     End Sub
 
     <Fact>
-    Public Sub StopChangesTheServersStateAndIsRefusedWhenOff()
+    Public Sub PauseAndStopChangeTheServersStateAndStopIsRefusedWhenOff()
         Dim msh = Connect("secret")
         Dim web01 = msh.GetVirtualMachineOrTemplate("0b8f4c2e-0000-4000-8000-000000000011", False)
+
+        ' A paused machine ends in the Paused state, which the wait for a synchronous pause must expect.
+        Assert.Equal(VEFunctionsResult.Success, msh.PauseVM(web01, False))
+        web01 = msh.GetVirtualMachineOrTemplate(web01.Identifier, False)
+        Assert.Equal(PowerState.Paused, web01.PowerStatus)
+        Assert.Equal(VEFunctionsResult.Success, msh.StartVM(web01, False))
+        web01 = msh.GetVirtualMachineOrTemplate(web01.Identifier, False)
 
         Assert.Equal(VEFunctionsResult.Success, msh.StopVM(web01, False))
         web01 = msh.GetVirtualMachineOrTemplate(web01.Identifier, False)
