@@ -30,13 +30,13 @@ Partial Public Class MSHEnvironment
     ''' instead of using m_PowerShellHelper.
     ''' </summary>
     Private Shared Sub m_bgwMonitoringjob_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        Dim vmPShelper As CPowershellHelper = Nothing
         Try
             Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
 
             Dim taskItem As TaskItemComplete
             Dim virtEnv As VirtualEnvironment
             Dim virtMC As VirtualMachine
-            Dim vmPShelper As CPowershellHelper = Nothing
 
             'Loop through all tasks, until task list is empty.
             Do While TaskListCount <> 0
@@ -72,6 +72,7 @@ Partial Public Class MSHEnvironment
                     If vmPShelper Is Nothing OrElse vmPShelper.ConnectedAddress <> virtEnv.ServerAddress OrElse
                         vmPShelper.Username <> virtEnv.Username OrElse vmPShelper.Password <> virtEnv.Password Then
                         worker.ReportProgress(1) 'Reset the heartbeat in the publisher, just in case. This part is rare and could take a long(er) time to test together
+                        If vmPShelper IsNot Nothing Then vmPShelper.Dispose()
                         vmPShelper = New CPowershellHelper(virtEnv)
                         worker.ReportProgress(1) 'Reset the heartbeat in the publisher, just in case. This part is rare and could take a long(er) time to test together
                         vmPShelper.PrepareForSCVMM()
@@ -167,6 +168,7 @@ Partial Public Class MSHEnvironment
                     ' not list it yet, or may already have purged it.
                     If taskItem.State = TaskStatus.NotFound Then
                         'The job no longer exists, it will be removed from tasklist once it has timed out
+                        If taskEntry.TimeStamp = 0 Then taskEntry.TimeStamp = Environment.TickCount
                         If taskEntry.TimeStamp > 0 AndAlso taskEntry.TimeStamp < (Environment.TickCount - 600000) Then
                             ' 600000 ms is 10 minutes. For example, with TimeStamp = 2,000,000 the
                             ' error and removal happen on the first pass after tick 2,600,000. An
@@ -303,8 +305,8 @@ Partial Public Class MSHEnvironment
 
             ' Report worker is done now
             worker.ReportProgress(100)
-        Catch ex As Exception
-
+        Finally
+            If vmPShelper IsNot Nothing Then vmPShelper.Dispose()
         End Try
     End Sub
 
@@ -816,9 +818,7 @@ Partial Public Class MSHEnvironment
     ''' Gets all environment structure information from the MCVE.
     ''' </summary>
     ''' <returns>Environment structure in a sorted list of VEStructureItem objects.</returns>
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
     Public Overrides Function GetEnvironmentInfrastructure() As SortedList(Of String, VEStructureItem)
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
-        GetEnvironmentInfrastructure(Nothing)
+        Return GetEnvironmentInfrastructure(Nothing)
     End Function
 End Class
