@@ -54,7 +54,7 @@ Partial Public Class MSHEnvironment
     End If
 
     'getting library servers and shares -------------------
-    Dim nLibraryServerDict As New Dictionary(Of String, VEStructureItem)()
+    Dim nLibraryServerDict As New Dictionary(Of String, VEStructureItem)(StringComparer.OrdinalIgnoreCase)
     If (Not nLibraryServerResult Is Nothing AndAlso nLibraryServerResult.Count > 0) Then
       For Each nHostPSObject In nLibraryServerResult
         Dim nHostPSObjectMemberCollection = nHostPSObject.Properties
@@ -91,7 +91,7 @@ Partial Public Class MSHEnvironment
           End If
           Dim nLibraryServerName As String = Nothing
           SetStringFromPSPropertyInfo(nHostPSObjectMemberCollection("LibraryServer"), nLibraryServerName)
-          ' The lookup matches the server Name exactly, case-sensitively. A share whose server
+          ' The lookup matches the server Name, ignoring case. A share whose server
           ' is unknown is dropped and never reaches the result. All servers are read before any
           ' share, so their order in the query output does not matter here.
           If Not String.IsNullOrEmpty(nLibraryServerName) AndAlso nLibraryServerDict.ContainsKey(nLibraryServerName) Then
@@ -208,11 +208,11 @@ Partial Public Class MSHEnvironment
           Dim nVMPathStr As String = nVMPath.ToString()
           ' Trailing backslashes are collapsed to one on both sides before the prefix test.
           ' Volume "D:\Data" then matches "D:\Data\VMs" but not "D:\Data2\VMs". StartsWith here
-          ' is case-sensitive, so "d:\vms" does not fall under volume "D:\".
+          ' ignores case, so "d:\vms" falls under volume "D:\".
           Dim nToTest As String = String.Format("{0}\", nVMPathStr.TrimEnd(New Char() {"\"c}))
           Dim nIsInStoragePath As Boolean = False
           For Each nInvolvedPath In nDatastoresInolvedPath
-            If nToTest.StartsWith(nInvolvedPath) Then
+            If nToTest.StartsWith(nInvolvedPath, StringComparison.OrdinalIgnoreCase) Then
               nIsInStoragePath = True
               Exit For
             End If
