@@ -453,7 +453,9 @@ Partial Public Class MSHEnvironment
                         SetSubnetVLanProperties(subnetVLanPSObject, vLan)
                     End If
 
-                    subnet.SubnetVLans.Add(vLan)
+                    If vLan IsNot Nothing Then
+                        subnet.SubnetVLans.Add(vLan)
+                    End If
 
                 Next
             End If
