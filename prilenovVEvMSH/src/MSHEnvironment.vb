@@ -379,7 +379,7 @@ Partial Public Class MSHEnvironment
 
 
         If p_PowerShellHelperPrepared Is Nothing OrElse Not p_PowerShellHelperPrepared.IsPowerShellAvailable() Then
-            If Not EnforceSynchronous Then Return Nothing
+            If p_PowerShellHelperPrepared Is Nothing OrElse Not EnforceSynchronous Then Return Nothing
         End If
 
         Dim objReadObj As Collection(Of PSObject)
@@ -434,10 +434,14 @@ Partial Public Class MSHEnvironment
                     If Not serr.ErrorRecord.FullyQualifiedErrorId.Contains("System.InvalidCastException") AndAlso _
                        Not serr.ErrorRecord.FullyQualifiedErrorId.Contains("2915") Then Throw
                 End If
+            Else
+                Throw
             End If
         Catch ex As System.Management.Automation.RemoteException
             If ex.ErrorRecord.FullyQualifiedErrorId.Contains("System.InvalidCastException") OrElse _
                ex.ErrorRecord.FullyQualifiedErrorId.Contains("2915") Then
+            Else
+                Throw
             End If
         End Try
         If Not VM Is Nothing Then
@@ -483,10 +487,12 @@ Partial Public Class MSHEnvironment
                     Throw
                 ElseIf ex.ErrorRecord.FullyQualifiedErrorId.Contains("2915") OrElse _
                        ex.ErrorRecord.FullyQualifiedErrorId.Contains("801") Then
+                Else
+                    Throw
                 End If
             End Try
             If Not VM Is Nothing Then
-                Return SetVMProperties(VM, ObjectTypes.VirtualMachineTemplate, p_PowershellHelper, False)
+                Return SetVMProperties(VM, ObjectTypes.VirtualMachineTemplate, p_PowershellHelper, p_AllProperties)
             Else
                 Return Nothing
             End If
@@ -528,7 +534,7 @@ Partial Public Class MSHEnvironment
             End Try
 
             If Not VM Is Nothing Then
-                Return SetVMProperties(VM, ObjectTypes.VirtualMachine, p_PowershellHelper, False)
+                Return SetVMProperties(VM, ObjectTypes.VirtualMachine, p_PowershellHelper, AllProperties)
             Else
                 If AllProperties Then
                     commandstring = String.Format(My.Resources.PSSC_Get_Template_ByName_Select, VMName, c_VMTemplatePropertyNamesExtended)
@@ -555,13 +561,14 @@ Partial Public Class MSHEnvironment
                     End If
                 End Try
                 If Not VM Is Nothing Then
-                    Return SetVMProperties(VM, ObjectTypes.VirtualMachineTemplate, p_PowershellHelper, False)
+                    Return SetVMProperties(VM, ObjectTypes.VirtualMachineTemplate, p_PowershellHelper, AllProperties)
                 Else
                     Return Nothing
                 End If
             End If
 
         Catch
+            Throw
         End Try
 
         Return Nothing
