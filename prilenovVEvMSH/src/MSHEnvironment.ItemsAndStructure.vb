@@ -149,7 +149,7 @@ Partial Public Class MSHEnvironment
                 ' before the Set command, because cmd only refers to $vmNetwork and $vmSubnet.
                 getVMNetworkCmd = String.Format("$vmNetwork = Get-SCVMNetwork -ID ""{0}""", EscapePSString(networkAdapter.NetworkId))
                 If Not String.IsNullOrEmpty(networkAdapter.NetworkName) Then
-                    getVMNetworkCmd &= String.Format(" -Name ""{0}""", EscapePSString(networkAdapter.NetworkName))
+                    getVMNetworkCmd &= String.Format(" | Where-Object {{$_.Name -eq ""{0}""}}", EscapePSString(networkAdapter.NetworkName))
                 End If
                 cmd &= String.Format(" -{0} $vmNetwork", "VMNetwork")
 
