@@ -63,9 +63,9 @@ Partial Public Class MSHEnvironment
         ' Only a PSObject whose base object is an ArrayList is read. Any other collection type
         ' leaves AdditionalMessages unset.
         If jobPSMemberInfoCollection("AdditionalMessages") IsNot Nothing AndAlso
-            TypeOf (DirectCast(jobPSMemberInfoCollection("AdditionalMessages"), PSPropertyInfo).Value) Is PSObject Then
+            TypeOf (jobPSMemberInfoCollection("AdditionalMessages").Value) Is PSObject Then
 
-            propertyPSObject = DirectCast(DirectCast(jobPSMemberInfoCollection("AdditionalMessages"), PSPropertyInfo).Value, PSObject)
+            propertyPSObject = DirectCast(jobPSMemberInfoCollection("AdditionalMessages").Value, PSObject)
             If TypeOf (propertyPSObject.BaseObject) Is ArrayList Then
                 Dim arraylist = DirectCast(propertyPSObject.BaseObject, ArrayList)
 
@@ -89,10 +89,10 @@ Partial Public Class MSHEnvironment
 
         Dim jobStep As MSHJobStep
         If jobPSMemberInfoCollection("CurrentStep") IsNot Nothing AndAlso
-            TypeOf (DirectCast(jobPSMemberInfoCollection("CurrentStep"), PSPropertyInfo).Value) Is PSObject Then
+            TypeOf (jobPSMemberInfoCollection("CurrentStep").Value) Is PSObject Then
 
             ' CurrentStep and RootStep are converted independently of the Steps list.
-            jobStep = SetJobStepProperties(DirectCast(DirectCast(jobPSMemberInfoCollection("CurrentStep"), PSPropertyInfo).Value, PSObject))
+            jobStep = SetJobStepProperties(DirectCast(jobPSMemberInfoCollection("CurrentStep").Value, PSObject))
             job.CurrentStep = jobStep
         End If
 
@@ -101,9 +101,9 @@ Partial Public Class MSHEnvironment
 
         Dim errInfo As MSHErrorInfo
         If jobPSMemberInfoCollection("ErrorInfo") IsNot Nothing AndAlso
-            TypeOf (DirectCast(jobPSMemberInfoCollection("ErrorInfo"), PSPropertyInfo).Value) Is PSObject Then
+            TypeOf (jobPSMemberInfoCollection("ErrorInfo").Value) Is PSObject Then
 
-            errInfo = SetErrorInfoProperties(DirectCast(DirectCast(jobPSMemberInfoCollection("ErrorInfo"), PSPropertyInfo).Value, PSObject))
+            errInfo = SetErrorInfoProperties(DirectCast(jobPSMemberInfoCollection("ErrorInfo").Value, PSObject))
             job.ErrorInfo = errInfo
         End If
 
@@ -129,17 +129,17 @@ Partial Public Class MSHEnvironment
 
         Dim jobStepResult As MSHJobStep
         If jobPSMemberInfoCollection("RootStep") IsNot Nothing AndAlso
-            TypeOf (DirectCast(jobPSMemberInfoCollection("RootStep"), PSPropertyInfo).Value) Is PSObject Then
+            TypeOf (jobPSMemberInfoCollection("RootStep").Value) Is PSObject Then
 
-            jobStepResult = SetJobStepProperties(DirectCast(DirectCast(jobPSMemberInfoCollection("RootStep"), PSPropertyInfo).Value, PSObject))
+            jobStepResult = SetJobStepProperties(DirectCast(jobPSMemberInfoCollection("RootStep").Value, PSObject))
             job.RootStep = jobStepResult
         End If
 
         Dim serverConnectionPSObject As PSObject
         If jobPSMemberInfoCollection("ServerConnection") IsNot Nothing AndAlso
-            TypeOf (DirectCast(jobPSMemberInfoCollection("ServerConnection"), PSPropertyInfo).Value) Is PSObject Then
+            TypeOf (jobPSMemberInfoCollection("ServerConnection").Value) Is PSObject Then
 
-            serverConnectionPSObject = DirectCast(DirectCast(jobPSMemberInfoCollection("ServerConnection"), PSPropertyInfo).Value, PSObject)
+            serverConnectionPSObject = DirectCast(jobPSMemberInfoCollection("ServerConnection").Value, PSObject)
             job.ServerConnection = SetVMMServerProperties(serverConnectionPSObject)
         End If
 
@@ -152,9 +152,9 @@ Partial Public Class MSHEnvironment
         ' Read the same way as AdditionalMessages. Non-PSObject items and steps the converter
         ' returns as Nothing are skipped.
         If jobPSMemberInfoCollection("Steps") IsNot Nothing AndAlso
-            TypeOf (DirectCast(jobPSMemberInfoCollection("Steps"), PSPropertyInfo).Value) Is PSObject Then
+            TypeOf (jobPSMemberInfoCollection("Steps").Value) Is PSObject Then
 
-            propertyPSObject = DirectCast(DirectCast(jobPSMemberInfoCollection("Steps"), PSPropertyInfo).Value, PSObject)
+            propertyPSObject = DirectCast(jobPSMemberInfoCollection("Steps").Value, PSObject)
             If TypeOf (propertyPSObject.BaseObject) Is ArrayList Then
                 Dim arraylist = DirectCast(propertyPSObject.BaseObject, ArrayList)
 
@@ -455,9 +455,9 @@ Partial Public Class MSHEnvironment
         SetNullableLongFromPSPropertyInfo(hostRatingPSMemberInfoCollection("EstimatedHostMemoryRemaining"), hostRating.EstimatedHostMemoryRemaining)
 
         If hostRatingPSMemberInfoCollection("EstimatedHostPerf") IsNot Nothing AndAlso
-            TypeOf (DirectCast(hostRatingPSMemberInfoCollection("EstimatedHostPerf"), PSPropertyInfo).Value) Is PSObject Then
+            TypeOf (hostRatingPSMemberInfoCollection("EstimatedHostPerf").Value) Is PSObject Then
 
-            propertyPSObject = DirectCast(DirectCast(hostRatingPSMemberInfoCollection("EstimatedHostPerf"), PSPropertyInfo).Value, PSObject)
+            propertyPSObject = DirectCast(hostRatingPSMemberInfoCollection("EstimatedHostPerf").Value, PSObject)
             hostRating.EstimatedHostPerf = SetHostPerfProperties(propertyPSObject)
         End If
 
@@ -471,10 +471,10 @@ Partial Public Class MSHEnvironment
 
         ' OBJECT!
         If hostRatingPSMemberInfoCollection("PreferredStorage") IsNot Nothing AndAlso
-            TypeOf (DirectCast(hostRatingPSMemberInfoCollection("PreferredStorage"), PSPropertyInfo).Value) Is PSObject Then
+            TypeOf (hostRatingPSMemberInfoCollection("PreferredStorage").Value) Is PSObject Then
 
             Dim hostStorageProperty As PSObject
-            hostStorageProperty = DirectCast(DirectCast(hostRatingPSMemberInfoCollection("PreferredStorage"), PSPropertyInfo).Value, PSObject)
+            hostStorageProperty = DirectCast(hostRatingPSMemberInfoCollection("PreferredStorage").Value, PSObject)
             hostRating.PreferredStorage = SetIHostStorage(hostStorageProperty)
             ' PreferredVolume gets the storage object read from PreferredStorage. The result's
             ' own PreferredVolume value, a string such as 'CSV:vd-lun1', is not read. If
@@ -486,18 +486,18 @@ Partial Public Class MSHEnvironment
         FillSanErrorDescriptionList(hostRatingPSMemberInfoCollection("SANErrorDescriptionList"), hostRating.SANErrorDescriptionList)
 
         If hostRatingPSMemberInfoCollection("ServerConnection") IsNot Nothing AndAlso
-            TypeOf (DirectCast(hostRatingPSMemberInfoCollection("ServerConnection"), PSPropertyInfo).Value) Is PSObject Then
+            TypeOf (hostRatingPSMemberInfoCollection("ServerConnection").Value) Is PSObject Then
 
-            propertyPSObject = DirectCast(DirectCast(hostRatingPSMemberInfoCollection("ServerConnection"), PSPropertyInfo).Value, PSObject)
+            propertyPSObject = DirectCast(hostRatingPSMemberInfoCollection("ServerConnection").Value, PSObject)
             hostRating.ServerConnection = SetVMMServerProperties(propertyPSObject)
         End If
 
         SetStringFromPSPropertyInfo(hostRatingPSMemberInfoCollection("TransferType"), hostRating.TransferType)
 
         If hostRatingPSMemberInfoCollection("VMHost") IsNot Nothing AndAlso
-            TypeOf (DirectCast(hostRatingPSMemberInfoCollection("VMHost"), PSPropertyInfo).Value) Is PSObject Then
+            TypeOf (hostRatingPSMemberInfoCollection("VMHost").Value) Is PSObject Then
 
-            propertyPSObject = DirectCast(DirectCast(hostRatingPSMemberInfoCollection("VMHost"), PSPropertyInfo).Value, PSObject)
+            propertyPSObject = DirectCast(hostRatingPSMemberInfoCollection("VMHost").Value, PSObject)
             hostRating.VMHost = SetHostRatingHostDetails(propertyPSObject)
         End If
 
@@ -547,8 +547,8 @@ Partial Public Class MSHEnvironment
         Dim sanErrorDescription = New MSHSANErrorDescription
 
         If TypeOf (sanErrorObject) Is PSObject Then
-            Dim zeroRatingPsObject As PSObject = DirectCast(sanErrorObject, PSObject)
-            Dim objectInfo = zeroRatingPsObject.Properties
+            Dim sanErrorPsObject As PSObject = DirectCast(sanErrorObject, PSObject)
+            Dim objectInfo = sanErrorPsObject.Properties
             SetStringFromPSPropertyInfo(objectInfo("Description"), sanErrorDescription.Description)
             SetStringFromPSPropertyInfo(objectInfo("ErrorInfo"), sanErrorDescription.ErrorInfo)
         Else
