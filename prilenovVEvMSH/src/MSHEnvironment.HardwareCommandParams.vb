@@ -16,7 +16,7 @@ Partial Public Class MSHEnvironment
         Dim hostProperties As PSMemberInfoCollection(Of PSPropertyInfo) = hostPSObject.Properties
         ' The object is tagged as host details so consumers can tell it apart from other
         ' structure types.
-        Dim vmHost_det As MSHVMHostRatingHostDetails = DirectCast(New MSHVMHostRatingHostDetails With {.MyType = VEStructureTypes.HostDetails}, MSHVMHostRatingHostDetails)
+        Dim vmHost_det As MSHVMHostRatingHostDetails = New MSHVMHostRatingHostDetails With {.MyType = VEStructureTypes.HostDetails}
 
         With vmHost_det
             ' Properties.Item returns Nothing for a name the host object does not carry. The
