@@ -374,12 +374,8 @@ Partial Public Class MSHEnvironment
     ''' </summary>
     ''' <params name="p_PowerShellHelperPrepared">A PowershellHelper object to use.</params>
     Private Shared Function GetFirstPSObject(ByVal Commandstring As String, ByRef p_PowerShellHelperPrepared As CPowershellHelper) As PSObject
-        Dim EnforceSynchronous As Boolean = False
-        If p_PowerShellHelperPrepared Is Nothing Then EnforceSynchronous = True
-
-
         If p_PowerShellHelperPrepared Is Nothing OrElse Not p_PowerShellHelperPrepared.IsPowerShellAvailable() Then
-            If p_PowerShellHelperPrepared Is Nothing OrElse Not EnforceSynchronous Then Return Nothing
+            Return Nothing
         End If
 
         Dim objReadObj As Collection(Of PSObject)
