@@ -305,11 +305,7 @@ Partial Public Class MSHEnvironment
                         ' machine or template.
                         clsResult.TargetMachine = GetVirtualMachineOrTemplate(jobStatus.EntityIdentifier, True)
                         bolExit = True
-                    Case TaskStatus.Errored
-                        clsResult.ErrorDescription = jobStatus.ErrorMessage
-                        bolExit = True
-                        clsResult.Result = CloneCreateResults.Failed
-                    Case TaskStatus.Cancelled
+                    Case TaskStatus.Errored, TaskStatus.Cancelled
                         clsResult.ErrorDescription = jobStatus.ErrorMessage
                         bolExit = True
                         clsResult.Result = CloneCreateResults.Failed
