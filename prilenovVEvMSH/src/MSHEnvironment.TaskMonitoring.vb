@@ -171,8 +171,8 @@ Partial Public Class MSHEnvironment
                         If taskEntry.TimeStamp = 0 Then taskEntry.TimeStamp = Environment.TickCount
                         If taskEntry.TimeStamp > 0 AndAlso taskEntry.TimeStamp < (Environment.TickCount - 600000) Then
                             ' 600000 ms is 10 minutes. For example, with TimeStamp = 2,000,000 the
-                            ' error and removal happen on the first pass after tick 2,600,000. An
-                            ' entry whose TimeStamp is still 0 is never timed out here.
+                            ' error and removal happen on the first pass after tick 2,600,000. A job
+                            ' never seen running is stamped on its first missing pass, so it times out too.
                             EventTaskErrorOccurred(taskEntry.VMName, _
                                                    DirectCast(taskItem, TaskItem).ErrorMessage, _
                                                    taskEntry.VMName, _
@@ -230,8 +230,8 @@ Partial Public Class MSHEnvironment
                         Continue For
                     End If
 
-                    ' TimeStamp 0 marks the first pass that sees the job running. From here on it
-                    ' also enables the 10-minute NotFound timeout.
+                    ' TimeStamp 0 marks the first pass that sees the job running, unless a pass that
+                    ' did not find the job has already stamped it.
                     If taskEntry.TimeStamp = 0 Then
                         'If Timestamp is 0, we are just starting monitoring this job
                         taskEntry.TimeStamp = Environment.TickCount
