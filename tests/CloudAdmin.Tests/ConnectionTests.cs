@@ -237,12 +237,12 @@ namespace CloudAdmin.Tests
                 }
                 ProgramUi.Close(h, dialog, true);
 
-                // both items get the fields whose multi-edit box is ticked (the load balancer field has none)
+                // both items get the fields whose multi-edit box is ticked
                 dialog = OpenProperties(h, srv2, srv3);
                 foreach (Guid id in RdpPages)
                 {
                     Control page = ProgramUi.ShowPage<Control>(h, dialog, id);
-                    h.Run(() => Edit(page, "textBoxLoadBalancerInfo"));
+                    h.Run(() => Edit(page));
                     edited[id] = h.Run(() => Xml(((IPropertiesControl)page).Properties));
                 }
                 ProgramUi.Close(h, dialog, true);

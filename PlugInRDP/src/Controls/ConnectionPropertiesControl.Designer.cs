@@ -142,7 +142,7 @@ namespace PlugInRDP.Controls
             this.checkBoxX11.Size = new System.Drawing.Size(19, 21);
             this.checkBoxX11.Style = DevComponents.DotNetBar.eDotNetBarStyle.StyleManagerControlled;
             this.checkBoxX11.TabIndex = 17;
-            this.checkBoxX11.Tag = "MultiEdit:RdpClientProtocolSpec";
+            this.checkBoxX11.Tag = "MultiEdit:RdpLoadBalancerInfo";
             this.checkBoxX11.Visible = false;
             // 
             // checkBoxRestrictedAdmin

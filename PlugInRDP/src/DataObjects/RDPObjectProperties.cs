@@ -150,6 +150,8 @@ namespace PlugInRDP.DataObjects
                 // The page tags this field "RdpClientProtocolSpec".
                 if (multiEditTags.Contains("RdpClientProtocolSpec"))
                     ClientProtocolSpec = property.ClientProtocolSpec;
+                if (multiEditTags.Contains("RdpLoadBalancerInfo"))
+                    LoadBalancerInfo = property.LoadBalancerInfo;
             }
         }
 
