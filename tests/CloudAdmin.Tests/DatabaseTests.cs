@@ -133,6 +133,21 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
+        public void AWindowsLogonToADatabaseWithAnEnforcedPasswordAsksForTheLoginOnceItsPassThroughFails()
+        {
+            EnvironmentAccessor.StartCustomEnvironment(m_ConnectionString, "Central", EnvironmentTypes.Custom);
+            Assert.True(DataAccessor.Initialize(string.Empty));
+            CloudAdminCommon.DataObjects.InternalSettings settings = ConfigDataAccessor.InternalSettings;
+            settings.UPConfig = "internal users";
+            ConfigDataAccessor.InternalSettings = settings;
+            EnvironmentAccessor.AddEnvironment(new EnvironmentData { EnvironmentName = "Central", EnvironmentType = EnvironmentTypes.Central, EnvironmentProtection = EnvironmentProtectionTypes.Windows, ConnectionString = m_ConnectionString });
+            ProfileAccessor.Profile.CurrentEnvironment = "Central";
+            ProfileAccessor.SaveProfile();
+
+            Assert.Equal(0, MainFormHarness.StartProgram(new[] { "/profilefile:" + ProfileAccessor.ProfileFilePath }, Answer<LoginDialog>(form => form.CancelButton.PerformClick())));
+        }
+
+        [Fact]
         public void TwoProgramsOnOneDatabaseSeeEachOthersChangesAfterRefresh()
         {
             // the first program is started with /dcs, the second works on the same database

@@ -44,8 +44,8 @@ namespace CloudAdminConsole.Helper
             bool loop = true;
             bool reselect = false;
             bool profilePassThrough = ProfileAccessor.Profile.PassThroughLogin;
-            // Once set, this stays true for the rest of the call, so a Local environment falls
-            // back to the login dialog on later passes instead of retrying pass-through.
+            // Once set, this stays true for the rest of the call, so later passes fall back to
+            // the login dialog instead of retrying pass-through.
             bool PassThroughPwdFailed = false;
 
             while (loop)
@@ -79,14 +79,14 @@ namespace CloudAdminConsole.Helper
                     profilePassThrough = DataAccessor.StartPassThrough;
                 }
 
-                // Pass-through is used for Local environments only when the command line, or else
-                // the profile, enables it and it has not already failed with an enforced password.
-                // Central environments with Windows or SQL Windows protection always try it, even
-                // after such a failure.
-                if ((!PassThroughPwdFailed && EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Database && profilePassThrough) ||
+                // Pass-through is used only when it has not already failed with an enforced
+                // password: for Local environments when the command line, or else the profile,
+                // enables it, and always for Central environments with Windows or SQL Windows
+                // protection.
+                if (!PassThroughPwdFailed && ((EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Database && profilePassThrough) ||
                     (EnvironmentAccessor.CurrentEnvironment.EnvironmentType == EnvironmentTypes.Central &&
                     (EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.SQL_WinAuth ||
-                    EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.Windows)))
+                    EnvironmentAccessor.CurrentEnvironment.EnvironmentProtection == EnvironmentProtectionTypes.Windows))))
                 {
                     Cursor.Current = Cursors.WaitCursor;
 
