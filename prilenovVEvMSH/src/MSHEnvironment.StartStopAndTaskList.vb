@@ -1,5 +1,6 @@
 Imports System.Collections.ObjectModel
 Imports System.Management.Automation
+Imports System.Management.Automation.Language
 
 Partial Public Class MSHEnvironment
     Inherits VEConnector
@@ -143,8 +144,8 @@ Partial Public Class MSHEnvironment
                 strPSCommand_Reboot_VM_Asynchron = My.Resources.PSSC_Reboot_VM_ByID_Asynchron.Replace("{0}", VMObject.Identifier)
             Case Not String.IsNullOrEmpty(VMObject.Name)
                 Dim strName As String = VMObject.Name
-                strPSCommand_Object_By_Params = String.Format(My.Resources.PSSC_Get_VM_ByName, VMObject.Name)
-                strPSCommand_Reboot_VM_Asynchron = My.Resources.PSSC_Reboot_VM_ByName_Asynchron.Replace("{0}", VMObject.Name)
+                strPSCommand_Object_By_Params = String.Format(My.Resources.PSSC_Get_VM_ByName, CodeGeneration.EscapeSingleQuotedStringContent(VMObject.Name))
+                strPSCommand_Reboot_VM_Asynchron = My.Resources.PSSC_Reboot_VM_ByName_Asynchron.Replace("{0}", CodeGeneration.EscapeSingleQuotedStringContent(VMObject.Name))
             Case Else
                 Return VEFunctionsResult.Failed
         End Select

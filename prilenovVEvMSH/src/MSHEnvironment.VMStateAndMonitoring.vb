@@ -2,6 +2,7 @@ Imports System.Collections.ObjectModel
 Imports System.ComponentModel
 Imports System.Management
 Imports System.Management.Automation
+Imports System.Management.Automation.Language
 Imports System.Runtime.Remoting.Messaging
 Imports System.Text
 Imports System.Threading
@@ -42,7 +43,7 @@ Partial Public Class MSHEnvironment
             Next
             outstr = "@{" & outstr & "}"
 
-            MshCommand = String.Format(My.Resources.PSSC_Read_GuestInfo, vmName, outstr)
+            MshCommand = String.Format(My.Resources.PSSC_Read_GuestInfo, CodeGeneration.EscapeSingleQuotedStringContent(vmName), outstr)
             ReadGuestInfoCmdletResults = p_PowerShellHelper.ExecuteCommand(MshCommand, False)
             For Each mshObject As PSObject In ReadGuestInfoCmdletResults
                 ' Only results that carry a KvpMap property wrapping a Hashtable are read. Any

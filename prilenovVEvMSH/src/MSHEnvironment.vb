@@ -2,6 +2,7 @@ Imports System.Collections.ObjectModel
 Imports System.ComponentModel
 Imports System.Management
 Imports System.Management.Automation
+Imports System.Management.Automation.Language
 Imports System.Reflection
 Imports System.Resources
 Imports System.Text
@@ -511,9 +512,9 @@ Partial Public Class MSHEnvironment
             Dim commandstring As String
 
             If AllProperties Then
-                commandstring = String.Format(My.Resources.PSSC_Get_VM_ByName_Select, VMName, c_VmPropertyNamesExtended)
+                commandstring = String.Format(My.Resources.PSSC_Get_VM_ByName_Select, CodeGeneration.EscapeSingleQuotedStringContent(VMName), c_VmPropertyNamesExtended)
             Else
-                commandstring = String.Format(My.Resources.PSSC_Get_VM_ByName_Select, VMName, c_VmPropertyNamesBase)
+                commandstring = String.Format(My.Resources.PSSC_Get_VM_ByName_Select, CodeGeneration.EscapeSingleQuotedStringContent(VMName), c_VmPropertyNamesBase)
             End If
             Try
                 VM = GetFirstPSObject(commandstring, p_PowershellHelper)
@@ -533,9 +534,9 @@ Partial Public Class MSHEnvironment
                 Return SetVMProperties(VM, ObjectTypes.VirtualMachine, p_PowershellHelper, AllProperties)
             Else
                 If AllProperties Then
-                    commandstring = String.Format(My.Resources.PSSC_Get_Template_ByName_Select, VMName, c_VMTemplatePropertyNamesExtended)
+                    commandstring = String.Format(My.Resources.PSSC_Get_Template_ByName_Select, CodeGeneration.EscapeSingleQuotedStringContent(VMName), c_VMTemplatePropertyNamesExtended)
                 Else
-                    commandstring = String.Format(My.Resources.PSSC_Get_Template_ByName_Select, VMName, c_VMTemplatePropertyNamesBase)
+                    commandstring = String.Format(My.Resources.PSSC_Get_Template_ByName_Select, CodeGeneration.EscapeSingleQuotedStringContent(VMName), c_VMTemplatePropertyNamesBase)
                 End If
                 Try
                     VM = GetFirstPSObject(commandstring, p_PowershellHelper)
@@ -599,9 +600,9 @@ Partial Public Class MSHEnvironment
 
         Dim commandstring As String
         If IsTemplate Then
-            commandstring = String.Format(My.Resources.PSSC_Get_SCSIAdaptersOfTemplate_ByName, VMorTemplateName)
+            commandstring = String.Format(My.Resources.PSSC_Get_SCSIAdaptersOfTemplate_ByName, CodeGeneration.EscapeSingleQuotedStringContent(VMorTemplateName))
         Else
-            commandstring = String.Format(My.Resources.PSSC_Get_SCSIAdaptersOfVM_ByName, VMorTemplateName)
+            commandstring = String.Format(My.Resources.PSSC_Get_SCSIAdaptersOfVM_ByName, CodeGeneration.EscapeSingleQuotedStringContent(VMorTemplateName))
         End If
 
         Return m_PowerShellHelper.ExecuteCommand(commandstring, False)
@@ -617,9 +618,9 @@ Partial Public Class MSHEnvironment
 
         Dim commandstring As String
         If IsTemplate Then
-            commandstring = String.Format(My.Resources.PSSC_Get_DVDDrivesOfTemplate_ByName, VMorTemplateName)
+            commandstring = String.Format(My.Resources.PSSC_Get_DVDDrivesOfTemplate_ByName, CodeGeneration.EscapeSingleQuotedStringContent(VMorTemplateName))
         Else
-            commandstring = String.Format(My.Resources.PSSC_Get_DVDDrivesOfVM_ByName, VMorTemplateName)
+            commandstring = String.Format(My.Resources.PSSC_Get_DVDDrivesOfVM_ByName, CodeGeneration.EscapeSingleQuotedStringContent(VMorTemplateName))
         End If
 
         Return m_PowerShellHelper.ExecuteCommand(commandstring, False)
@@ -634,9 +635,9 @@ Partial Public Class MSHEnvironment
     Private Function GetVirtualCOMPortsByVMName(ByVal VMorTemplateName As String, ByVal IsTemplate As Boolean) As Collection(Of PSObject)
         Dim commandstring As String
         If IsTemplate Then
-            commandstring = String.Format(My.Resources.PSSC_Get_COMPortsOfTemplate_ByName, VMorTemplateName)
+            commandstring = String.Format(My.Resources.PSSC_Get_COMPortsOfTemplate_ByName, CodeGeneration.EscapeSingleQuotedStringContent(VMorTemplateName))
         Else
-            commandstring = String.Format(My.Resources.PSSC_Get_COMPortsOfVM_ByName, VMorTemplateName)
+            commandstring = String.Format(My.Resources.PSSC_Get_COMPortsOfVM_ByName, CodeGeneration.EscapeSingleQuotedStringContent(VMorTemplateName))
         End If
 
         Return m_PowerShellHelper.ExecuteCommand(commandstring, False)

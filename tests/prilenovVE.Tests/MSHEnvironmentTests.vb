@@ -18,6 +18,8 @@ Public Class MSHEnvironmentTests
         "    </VirtualNetworkAdapters>" &
         "  </VM>" &
         "  <Template ID='0b8f4c2e-0000-4000-8000-000000000012' Name='win2019-template' Generation='2' />" &
+        "  <VM ID='0b8f4c2e-0000-4000-8000-000000000013' Name=""Bob's PC"" HostName='hv01.lab.local' HostId='6a1d7e3c-0000-4000-8000-000000000001' HostType='VMHost' Status='Running' />" &
+        "  <Template ID='0b8f4c2e-0000-4000-8000-000000000014' Name=""Bob's template"" Generation='2' />" &
         "</SCVMM>"
 
     Private Shared Function Connect(password As String) As MSHEnvironment
@@ -67,5 +69,17 @@ Public Class MSHEnvironmentTests
         web01 = msh.GetVirtualMachineOrTemplate(web01.Identifier, False)
         Assert.Equal(PowerState.PoweredOff, web01.PowerStatus)
         Assert.Equal(VEFunctionsResult.OperationNotPossible, msh.StopVM(web01, False))
+    End Sub
+
+    <Fact>
+    Public Sub MachinesAndTemplatesWithAQuoteInTheNameAreFoundAndStoppedByName()
+        Dim msh = Connect("secret")
+        Assert.Equal("0b8f4c2e-0000-4000-8000-000000000013", msh.GetVirtualMachineOrTemplateByName("Bob's PC", False).Identifier)
+        Assert.Equal("0b8f4c2e-0000-4000-8000-000000000014", msh.GetVirtualMachineOrTemplateByName("Bob's template", False).Identifier)
+
+        ' A machine known by name only is stopped through the by-name command.
+        Dim bobsPC As New VirtualMachine("Bob's PC", False) With {.PowerStatus = PowerState.PoweredOn}
+        Assert.Equal(VEFunctionsResult.Success, msh.StopVM(bobsPC, False))
+        Assert.Equal(PowerState.PoweredOff, msh.GetVirtualMachineOrTemplateByName("Bob's PC", False).PowerStatus)
     End Sub
 End Class
