@@ -1273,9 +1273,9 @@ namespace CloudAdminUI.Dialogs
         }
 
         /// <summary>
-        /// Applies the groups found by the merge analysis. For each parent item, property id and
-        /// XmlData held by more than one child, it deletes every child copy and writes one copy to
-        /// the parent. Example: children A and B both hold shared setting P with text "x". Both
+        /// Applies the groups found by the merge analysis. For each parent item and property id, the
+        /// first XmlData held by more than one child has every child copy deleted and one copy
+        /// written to the parent. Example: children A and B both hold shared setting P with text "x". Both
         /// copies are removed, their usage becomes InheritedOverrided, and the parent gets one
         /// shared P = "x".
         /// </summary>
@@ -1413,6 +1413,11 @@ namespace CloudAdminUI.Dialogs
                                         XmlData = xmlData
                                     });
                                 }
+
+                                // The parent holds one text per property id, so only this first
+                                // group moves up, as MergePropertiesAfterCheck counts it; the other
+                                // texts stay on their children.
+                                break;
                             }
                         }
                     }
