@@ -1336,7 +1336,7 @@ namespace CloudAdminUI.Dialogs
                                 }
 
                                 bool userAllreadyExist = false;
-                                Guid parentItemUserId = Guid.Empty;
+                                List<Guid> parentItemUserIds = new List<Guid>();
 
                                 // Each child copy is removed by item, property id and user. Only
                                 // those three keys are filled in on the object passed to
@@ -1367,10 +1367,9 @@ namespace CloudAdminUI.Dialogs
                                     else
                                     {
                                         // A personal child copy: usage switches from
-                                        // InheritedCredential to InheritedOverrided. If children
-                                        // of different users share the text, only the last user
+                                        // InheritedCredential to InheritedOverrided. Each user
                                         // seen here gets a personal copy on the parent.
-                                        parentItemUserId = itemUser.UserId;
+                                        parentItemUserIds.Add(itemUser.UserId);
 
                                         IPropertiesItemData toDelete = new PropertiesItemData();
                                         toDelete.ItemId = itemUser.ItemId;
@@ -1402,8 +1401,8 @@ namespace CloudAdminUI.Dialogs
                                 }
 
                                 // Written in addition to the shared copy when the group also held
-                                // personal copies.
-                                if (!parentItemUserId.Equals(Guid.Empty))
+                                // personal copies, one per user.
+                                foreach (Guid parentItemUserId in parentItemUserIds)
                                 {
                                     DataAccessor.PropertiesSet(new PropertiesItemData()
                                     {
