@@ -1582,8 +1582,9 @@ namespace CloudAdminUI.Dialogs
                     }
                 }
                      
-                // Property ids in ignoreIds are never grouped or merged.
-                if (!ignoreIds.Contains(props.PropertiesId))
+                // Property ids in ignoreIds, and settings with null text, are never grouped or
+                // merged.
+                if (!ignoreIds.Contains(props.PropertiesId) && props.XmlData != null)
                 {
                     // Both lookups test props.UserId, not cp.UserId. Whichever branch applies,
                     // each comes down to "the parent already holds some setting with this property
