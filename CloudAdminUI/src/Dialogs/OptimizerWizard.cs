@@ -147,7 +147,7 @@ namespace CloudAdminUI.Dialogs
         /// reporting is switched off first, because ReportProgress throws InvalidOperationException
         /// when WorkerReportsProgress is false. It also must not raise events outside
         /// RunWorkerAsync. The completed handlers, with their transaction commit and change-log
-        /// reset, do not run on this path.
+        /// reset, do not run on this path; the change log is switched back on at the end instead.
         /// </summary>
         public void StartOptimizer()
         {
@@ -269,6 +269,8 @@ namespace CloudAdminUI.Dialogs
                 BackgroundWorkerInvalidFavAnalyse_DoWork(null, new DoWorkEventArgs(System.Threading.Thread.CurrentThread.CurrentUICulture));
                 BackgroundWorkerInvalidFavFix_DoWork(null, new DoWorkEventArgs(System.Threading.Thread.CurrentThread.CurrentUICulture));
             }
+
+            DataAccessor.TurnOffChangeLog = false;
         }
 
         private void OptimizerWizard_HelpRequested(object sender, HelpEventArgs hlpevent)
