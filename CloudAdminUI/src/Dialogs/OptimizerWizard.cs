@@ -1842,6 +1842,16 @@ namespace CloudAdminUI.Dialogs
                     backgroundWorkerInvalidFavAnalyse.ReportProgress(0, info);
                 }
 
+                // Non-admins only get personal links listed, matching the "personal items only"
+                // note.
+                if (!DataAccessor.SecurityIsAdministrator())
+                {
+                    if (favItem.UserId.Equals(Guid.Empty))
+                    {
+                        continue;
+                    }
+                }
+
                 Predicate<IBaseItem> predi = delegate(IBaseItem cp)
                 {
                    return favItem.ExternalId.Equals(cp.ItemId.ToString());
