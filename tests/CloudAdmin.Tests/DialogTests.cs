@@ -141,6 +141,15 @@ namespace CloudAdmin.Tests
             using (MainFormHarness h = new MainFormHarness())
             {
                 Guid[] faults = AddOptimizerFaults();
+                // children of a folder: two texts each held twice, one text personal to two users, one setting with no text
+                Guid folder = Add("Merge", Root(NodeTypeIds.FolderConnections), NodeTypeIds.FolderConnections);
+                Guid[] children = new[] { "a", "b", "c", "d" }.Select(cp => Add(cp, folder, NodeTypeIds.Connection)).ToArray();
+                Guid[] users = { Guid.NewGuid(), Guid.NewGuid() };
+                for (int i = 0; i < 4; i++)
+                    SetProperties(children[i], NodeRolePropertyIds.BaseDisplay, i < 2 ? "x" : "y");
+                for (int i = 0; i < 2; i++)
+                    DataAccessor.PropertiesSet(new PropertiesItemData { ItemId = children[i], PropertiesId = NodeRolePropertyIds.RDP_Experience, UserId = users[i], XmlData = "p" });
+                SetProperties(children[2], NodeRolePropertyIds.RDP_Gateway, null);
                 // as Program.Main does for the optimizer switch
                 DataOptimizerOptions options = new DataOptimizerOptions { DeleteRecursion = true, InvalidFavorites = true, NoParentItem = true, PropsWithoutItem = true, SamePropsParentAndChild = true, SamePropsUseInheritParent = true };
                 new OptimizerWizard(options).StartOptimizer();
@@ -148,6 +157,26 @@ namespace CloudAdmin.Tests
                 Assert.False(HasProperties(faults[0]));
                 Assert.Null(DataAccessor.BaseItemGet(faults[1]));
                 Assert.False(HasProperties(faults[2]));
+                Assert.False(DataAccessor.TurnOffChangeLog);
+                // one text moves up to the folder, the other stays on its children; no user loses the personal one
+                Assert.Equal("x", DataAccessor.PropertiesGet(folder, NodeTypeIds.FolderConnections, NodeRolePropertyIds.BaseDisplay, PropertiesUsageTypes.Default));
+                Assert.Equal("y", DataAccessor.PropertiesGet(children[2], NodeTypeIds.Connection, NodeRolePropertyIds.BaseDisplay, PropertiesUsageTypes.Default));
+                Assert.All(users, user => Assert.Contains(DataAccessor.PropertiesGetAll(), cp => cp.UserId == user && cp.XmlData == "p"));
+
+                // a non-admin removes only personal favourites of no item
+                DataAccessor.SecurityGroupSet(new SecurityGroup { GroupId = Guid.NewGuid(), Groupname = "Operators" });
+                List<Guid> groups = DataAccessor.AssignedGroups;
+                Guid userId = DataAccessor.UserId;
+                DataAccessor.AssignedGroups = new List<Guid>();
+                DataAccessor.UserId = Guid.NewGuid();
+                Guid shared = Add("gone", Root(NodeTypeIds.FolderFavorites), NodeTypeIds.FavoritesLink, Guid.NewGuid().ToString());
+                BaseItem personal = new BaseItem { ItemId = Guid.NewGuid(), ParentItemId = Root(NodeTypeIds.FolderFavorites), NodeTypeId = NodeTypeIds.FavoritesLink, Text = "mine", ExternalId = Guid.NewGuid().ToString(), UserId = DataAccessor.UserId };
+                DataAccessor.BaseItemSet(personal);
+                new OptimizerWizard(new DataOptimizerOptions { InvalidFavorites = true }).StartOptimizer();
+                DataAccessor.AssignedGroups = groups;
+                DataAccessor.UserId = userId;
+                Assert.NotNull(DataAccessor.BaseItemGet(shared));
+                Assert.Null(DataAccessor.BaseItemGet(personal.ItemId));
             }
         }
 
