@@ -147,7 +147,7 @@ namespace CloudAdminUI.Dialogs
         /// reporting is switched off first, because ReportProgress throws InvalidOperationException
         /// when WorkerReportsProgress is false. It also must not raise events outside
         /// RunWorkerAsync. The completed handlers, with their transaction commit and change-log
-        /// reset, do not run on this path.
+        /// reset, do not run on this path; the change log is switched back on at the end instead.
         /// </summary>
         public void StartOptimizer()
         {
@@ -269,6 +269,8 @@ namespace CloudAdminUI.Dialogs
                 BackgroundWorkerInvalidFavAnalyse_DoWork(null, new DoWorkEventArgs(System.Threading.Thread.CurrentThread.CurrentUICulture));
                 BackgroundWorkerInvalidFavFix_DoWork(null, new DoWorkEventArgs(System.Threading.Thread.CurrentThread.CurrentUICulture));
             }
+
+            DataAccessor.TurnOffChangeLog = false;
         }
 
         private void OptimizerWizard_HelpRequested(object sender, HelpEventArgs hlpevent)
@@ -1273,9 +1275,9 @@ namespace CloudAdminUI.Dialogs
         }
 
         /// <summary>
-        /// Applies the groups found by the merge analysis. For each parent item, property id and
-        /// XmlData held by more than one child, it deletes every child copy and writes one copy to
-        /// the parent. Example: children A and B both hold shared setting P with text "x". Both
+        /// Applies the groups found by the merge analysis. For each parent item and property id, the
+        /// first XmlData held by more than one child has every child copy deleted and one copy
+        /// written to the parent. Example: children A and B both hold shared setting P with text "x". Both
         /// copies are removed, their usage becomes InheritedOverrided, and the parent gets one
         /// shared P = "x".
         /// </summary>
@@ -1336,7 +1338,7 @@ namespace CloudAdminUI.Dialogs
                                 }
 
                                 bool userAllreadyExist = false;
-                                Guid parentItemUserId = Guid.Empty;
+                                List<Guid> parentItemUserIds = new List<Guid>();
 
                                 // Each child copy is removed by item, property id and user. Only
                                 // those three keys are filled in on the object passed to
@@ -1367,10 +1369,9 @@ namespace CloudAdminUI.Dialogs
                                     else
                                     {
                                         // A personal child copy: usage switches from
-                                        // InheritedCredential to InheritedOverrided. If children
-                                        // of different users share the text, only the last user
+                                        // InheritedCredential to InheritedOverrided. Each user
                                         // seen here gets a personal copy on the parent.
-                                        parentItemUserId = itemUser.UserId;
+                                        parentItemUserIds.Add(itemUser.UserId);
 
                                         IPropertiesItemData toDelete = new PropertiesItemData();
                                         toDelete.ItemId = itemUser.ItemId;
@@ -1402,8 +1403,8 @@ namespace CloudAdminUI.Dialogs
                                 }
 
                                 // Written in addition to the shared copy when the group also held
-                                // personal copies.
-                                if (!parentItemUserId.Equals(Guid.Empty))
+                                // personal copies, one per user.
+                                foreach (Guid parentItemUserId in parentItemUserIds)
                                 {
                                     DataAccessor.PropertiesSet(new PropertiesItemData()
                                     {
@@ -1413,6 +1414,11 @@ namespace CloudAdminUI.Dialogs
                                         XmlData = xmlData
                                     });
                                 }
+
+                                // The parent holds one text per property id, so only this first
+                                // group moves up, as MergePropertiesAfterCheck counts it; the other
+                                // texts stay on their children.
+                                break;
                             }
                         }
                     }
@@ -1578,8 +1584,9 @@ namespace CloudAdminUI.Dialogs
                     }
                 }
                      
-                // Property ids in ignoreIds are never grouped or merged.
-                if (!ignoreIds.Contains(props.PropertiesId))
+                // Property ids in ignoreIds, and settings with null text, are never grouped or
+                // merged.
+                if (!ignoreIds.Contains(props.PropertiesId) && props.XmlData != null)
                 {
                     // Both lookups test props.UserId, not cp.UserId. Whichever branch applies,
                     // each comes down to "the parent already holds some setting with this property
@@ -1833,6 +1840,16 @@ namespace CloudAdminUI.Dialogs
                 if (backgroundWorkerInvalidFavAnalyse.WorkerReportsProgress)
                 {
                     backgroundWorkerInvalidFavAnalyse.ReportProgress(0, info);
+                }
+
+                // Non-admins only get personal links listed, matching the "personal items only"
+                // note.
+                if (!DataAccessor.SecurityIsAdministrator())
+                {
+                    if (favItem.UserId.Equals(Guid.Empty))
+                    {
+                        continue;
+                    }
                 }
 
                 Predicate<IBaseItem> predi = delegate(IBaseItem cp)
