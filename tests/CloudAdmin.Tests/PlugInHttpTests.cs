@@ -439,10 +439,15 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
-        public void PropertiesDialog_EditsTheHttpPage_ParsesTheCurrentPage_AndSavesToTheDataFile()
+        public void PropertiesDialog_EditsTheHttpPage_ParsesTheCurrentPage_AndSavesToTheDataFile_AMultiEditAppliesTheTickedFields()
         {
-            Guid itemId = Guid.Empty;
-            UserSteps.Run(() => itemId = AddWeb("web", "login", new HttpConnectionProperties()), h =>
+            Guid itemId = Guid.Empty, multi1 = Guid.Empty, multi2 = Guid.Empty;
+            UserSteps.Run(() =>
+            {
+                itemId = AddWeb("web", "login", new HttpConnectionProperties());
+                multi1 = AddWeb("multi1", "first", new HttpConnectionProperties());
+                multi2 = AddWeb("multi2", "first", new HttpConnectionProperties());
+            }, h =>
             {
                 CustomPropertiesDialog dialog = UserSteps.Properties(h, "web");
                 DataGridView grid = null;
@@ -467,6 +472,29 @@ namespace CloudAdmin.Tests
                 Assert.Equal(HttpAuthTypes.FormBased, stored.AuthType);
                 Assert.True(stored.AutoSubmit);
                 Assert.Equal("username|%Username% password|%Password% submit|", string.Join(" ", stored.Arguments.Select(r => r.FieldId + "|" + r.FieldContent)));
+
+                // A multi-edit of two items with only the authentication's box ticked changes the
+                // authentication and leaves the standard-browser flag.
+                h.Run(() =>
+                {
+                    h.Form.NavigationTree.SelectedNode = ProgramUi.Find(h.Form.NavigationTree.Nodes, multi1);
+                    h.Form.NavigationTree.SelectedNodes.Add(ProgramUi.Find(h.Form.NavigationTree.Nodes, multi2));
+                });
+                dialog = UserSteps.Dialog<CustomPropertiesDialog>(h, () => UserSteps.Click(h.Form, "buttonItemProperties"));
+                h.Run(() =>
+                {
+                    Control page = UserSteps.Page(dialog, NodeRolePropertyIds.HTTP_General);
+                    UserSteps.Find<CheckBox>(page, "checkBoxStandardBrowser").Checked = false;
+                    UserSteps.Find<ComboBox>(page, "comboBoxExAuthentication").SelectedIndex = 1;
+                    UserSteps.Find<CheckBox>(page, "checkBoxX3").Checked = true;
+                });
+                UserSteps.Ok(h, dialog);
+                foreach (Guid multi in new[] { multi1, multi2 })
+                {
+                    stored = UserSteps.FromFile<HttpConnectionProperties>(h, multi, NodeRolePropertyIds.HTTP_General);
+                    Assert.Equal(HttpAuthTypes.FormBased, stored.AuthType);
+                    Assert.True(stored.UseStandardBrowser);
+                }
             });
         }
 

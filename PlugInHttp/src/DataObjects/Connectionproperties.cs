@@ -85,7 +85,7 @@ namespace PlugInHttp.DataObjects
                     BrowserType = customized.BrowserType;
                 }
 
-                if (multiEditTags.Contains("HttpUseStandardBrowser"))
+                if (multiEditTags.Contains("HttpAuth"))
                 {
                     AuthType = customized.AuthType;
                 }
