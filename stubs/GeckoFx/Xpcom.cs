@@ -1,4 +1,4 @@
-// Stand-in for GeckoFx's runtime services (Xpcom, prompt service, certificate overrides, script context); no XULRunner is loaded.
+// Stand-in for GeckoFx's runtime services (Xpcom, prompt service, request channel, certificate overrides, script context); no XULRunner is loaded.
 using System;
 using System.Collections.Generic;
 using System.Security.Cryptography.X509Certificates;
@@ -80,6 +80,25 @@ namespace Gecko
         }
 
         public Uri Uri { get; }
+    }
+
+    namespace Net
+    {
+        /// <summary>The managed view of a request's channel: the address it loads.</summary>
+        public class Channel
+        {
+            private Channel(Uri uri)
+            {
+                Uri = uri;
+            }
+
+            public Uri Uri { get; }
+
+            public static Channel Wrap(nsIChannel channel)
+            {
+                return new Channel(((RequestChannel)channel).Uri);
+            }
+        }
     }
 
     internal class AuthInformation : nsIAuthInformation

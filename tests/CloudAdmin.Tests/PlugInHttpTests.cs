@@ -177,6 +177,8 @@ namespace CloudAdmin.Tests
         {
             readonly HttpListener m_Listener = new HttpListener();
             public readonly string Address;
+            /// <summary>The same site by another host name.</summary>
+            public readonly string OtherHost;
             public readonly List<string> Posts = new List<string>();
             public readonly List<string> Served = new List<string>();
 
@@ -187,7 +189,9 @@ namespace CloudAdmin.Tests
                 int port = ((IPEndPoint)probe.LocalEndpoint).Port;
                 probe.Stop();
                 Address = "http://127.0.0.1:" + port + "/";
+                OtherHost = "http://localhost:" + port + "/";
                 m_Listener.Prefixes.Add(Address);
+                m_Listener.Prefixes.Add(OtherHost);
                 m_Listener.Start();
                 new Thread(Serve) { IsBackground = true }.Start();
             }
@@ -331,7 +335,7 @@ namespace CloudAdmin.Tests
         }
 
         [Fact]
-        public void BasicAuthentication_WithTheStoredCredential_ReachesTheProtectedPage_AWrongOneStaysAtThe401()
+        public void BasicAuthentication_WithTheStoredCredential_ReachesTheProtectedPage_AWrongOneOrAnotherHostStaysAtThe401()
         {
             UserSteps.Run(() =>
             {
@@ -351,6 +355,19 @@ namespace CloudAdmin.Tests
                 Assert.True(h.WaitUntil(() => Address(wrong) == m_Site.Address + "basic"), "wrong");
                 Assert.Equal(2, m_Site.Count("/basic 200"));
                 Assert.True(m_Site.Count("/basic 401") > 3);
+
+                // The same page by another host name, typed in the address box, gets no stored credential.
+                foreach (IConnectionDocument tab in new[] { gecko, chromium })
+                {
+                    h.Run(() =>
+                    {
+                        var address = (ToolStripTextBox)UserSteps.TabItem(tab, "txtHttpUrl");
+                        address.Text = m_Site.OtherHost + "basic";
+                        typeof(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(address.TextBox, new object[] { new KeyEventArgs(Keys.Return) });
+                    });
+                    Assert.True(h.WaitUntil(() => Client(tab).CurrentUrl == m_Site.OtherHost + "basic"), "other host");
+                }
+                Assert.Equal(2, m_Site.Count("/basic 200"));
             });
         }
 

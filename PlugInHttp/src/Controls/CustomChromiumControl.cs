@@ -342,7 +342,13 @@ namespace PlugInHttp.Controls
 
         public void AuthenticateUsernamePwd(string username, string password)
         {
-            chromiumBrowser.RequestHandler = new MyRequestHandler(username, password);
+            // The credentials go only to the host of the connection's address (Url, else
+            // Destination; an address without a scheme is taken as http).
+            string url = string.IsNullOrEmpty(m_ConnectionParams.ConnectionProperties.Url) ? m_ConnectionParams.ConnectionProperties.Destination : m_ConnectionParams.ConnectionProperties.Url;
+            Uri uri;
+            if (!Uri.TryCreate(url, UriKind.Absolute, out uri))
+                Uri.TryCreate("http://" + url, UriKind.Absolute, out uri);
+            chromiumBrowser.RequestHandler = new MyRequestHandler(uri == null ? null : uri.Host, username, password);
         }
 
         public HtmlRowData GetActiveElement()
@@ -762,10 +768,11 @@ namespace PlugInHttp.Controls
 
     public class MyRequestHandler : IRequestHandler
     {
-        private string userName, password;
+        private string host, userName, password;
 
-        public MyRequestHandler(String userName, String password)
+        public MyRequestHandler(String host, String userName, String password)
         {
+            this.host = host;
             this.userName = userName;
             this.password = password;
         }
@@ -797,8 +804,10 @@ namespace PlugInHttp.Controls
 
         public bool GetAuthCredentials(IWebBrowser chromiumWebBrowser, IBrowser browser, string originUrl, bool isProxy, string host, int port, string realm, string scheme, IAuthCallback callback)
         {
-            // Sends the stored credentials to every server or proxy challenge, whatever the host,
-            // realm or scheme.
+            // Sends the stored credentials only to a challenge of the connection's own host, whatever
+            // the realm or scheme; any other host gets none.
+            if (!string.Equals(host, this.host, StringComparison.OrdinalIgnoreCase))
+                return false;
             callback.Continue(userName, password);
             return true;
         }

@@ -52,8 +52,8 @@ namespace PlugInHttp.Helper
                 Xpcom.ProfileDirectory = profilePath;
 
                 Gecko.Xpcom.Initialize(Path.Combine(Application.StartupPath, "Firefox"));
-                // All Gecko prompts go through the one shared service, so its credentials apply to
-                // every embedded browser.
+                // All Gecko prompts go through the one shared service; its credentials go, in every
+                // embedded browser, only to the host they were set for.
                 Gecko.PromptFactory.PromptServiceCreator = () => ThePromptService;
 
                 m_GeckoInitialized = true;
@@ -82,21 +82,26 @@ namespace PlugInHttp.Helper
 
     public class MyPromptService : PromptService, nsIAuthPrompt2
     {
+        public string Host;
         public string User;
         public string Pass;
 
-        public void SetUserAndPassword(string aUser, string aPassword)
+        public void SetUserAndPassword(string aHost, string aUser, string aPassword)
         {
+            Host = aHost;
             User = aUser;
             Pass = aPassword;
         }
 
         /// <summary>
-        /// Stored credentials are filled into every auth request, whatever the channel. At flags 16
-        /// or below it accepts them without prompting; otherwise the base prompt is shown.
+        /// Stored credentials are filled in only when the channel's host is the host they were set
+        /// for; any other host gets the base prompt. At flags 16 or below it accepts them without
+        /// prompting; otherwise the base prompt is shown.
         /// </summary>
         public new bool PromptAuth(nsIChannel aChannel, uint level, nsIAuthInformation authInfo)
         {
+            if (!string.Equals(Gecko.Net.Channel.Wrap(aChannel).Uri.Host, Host, StringComparison.OrdinalIgnoreCase))
+                return base.PromptAuth(aChannel, level, authInfo);
             nsString.Set(authInfo.SetUsernameAttribute, User);
             nsString.Set(authInfo.SetPasswordAttribute, Pass);
             return authInfo.GetFlagsAttribute() <= 16 || base.PromptAuth(aChannel, level, authInfo);
