@@ -469,9 +469,9 @@ namespace PlugInHttp.Controls
 
             mainFrames.EvaluateScriptAsync(scriptFindByName).ContinueWith(x =>
             {
-                JavascriptResponse response = x.Result;
+                JavascriptResponse response = x.Status == TaskStatus.RanToCompletion ? x.Result : null;
 
-                if (response.Success && response.Result != null)
+                if (response != null && response.Success && response.Result != null)
                 {
                     object myValue = response.Result;
                     fieldId = myValue.ToString();
