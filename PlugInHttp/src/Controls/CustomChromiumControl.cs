@@ -560,9 +560,9 @@ namespace PlugInHttp.Controls
 
             mainFrames.EvaluateScriptAsync(scriptFindByName).ContinueWith(x =>
             {
-                JavascriptResponse response = x.Result;
+                JavascriptResponse response = x.Status == TaskStatus.RanToCompletion ? x.Result : null;
 
-                if (response.Success && response.Result != null)
+                if (response != null && response.Success && response.Result != null)
                 {
                     // The script always returns a string; with no matches it is empty, and Split
                     // then yields one empty entry, so the list is never empty.
