@@ -365,9 +365,9 @@ namespace PlugInHttp.Controls
             // until it sets finish.
             chromiumFrame.EvaluateScriptAsync(script).ContinueWith(x =>
             {
-                JavascriptResponse response = x.Result;
+                JavascriptResponse response = x.Status == TaskStatus.RanToCompletion ? x.Result : null;
 
-                if (response.Success && response.Result != null)
+                if (response != null && response.Success && response.Result != null)
                 {
                     object myValue = response.Result;
                     field.FieldId = myValue.ToString();
@@ -677,7 +677,7 @@ namespace PlugInHttp.Controls
 
                 chromiumBrowser.EvaluateScriptAsync(command).ContinueWith(t =>
                 {
-                    if (!t.IsFaulted)
+                    if (t.Status == TaskStatus.RanToCompletion)
                     {
                         var response = t.Result;
 
@@ -696,7 +696,7 @@ namespace PlugInHttp.Controls
                     System.Windows.Forms.Application.DoEvents();
                 }
 
-                // A faulted task leaves javascriptResult null, so the method returns 0.
+                // A faulted or canceled task leaves javascriptResult null, so the method returns 0.
                 if (javascriptResult != null)
                     return Convert.ToInt32(javascriptResult);
             }
@@ -717,7 +717,7 @@ namespace PlugInHttp.Controls
 
                 chromiumBrowser.EvaluateScriptAsync(command).ContinueWith(t =>
                 {
-                    if (!t.IsFaulted)
+                    if (t.Status == TaskStatus.RanToCompletion)
                     {
                         var response = t.Result;
 
