@@ -342,7 +342,13 @@ namespace PlugInHttp.Controls
 
         public void AuthenticateUsernamePwd(string username, string password)
         {
-            chromiumBrowser.RequestHandler = new MyRequestHandler(username, password);
+            // The credentials go only to the host of the connection's address (Url, else
+            // Destination; an address without a scheme is taken as http).
+            string url = string.IsNullOrEmpty(m_ConnectionParams.ConnectionProperties.Url) ? m_ConnectionParams.ConnectionProperties.Destination : m_ConnectionParams.ConnectionProperties.Url;
+            Uri uri;
+            if (!Uri.TryCreate(url, UriKind.Absolute, out uri))
+                Uri.TryCreate("http://" + url, UriKind.Absolute, out uri);
+            chromiumBrowser.RequestHandler = new MyRequestHandler(uri == null ? null : uri.Host, username, password);
         }
 
         public HtmlRowData GetActiveElement()
@@ -359,9 +365,9 @@ namespace PlugInHttp.Controls
             // until it sets finish.
             chromiumFrame.EvaluateScriptAsync(script).ContinueWith(x =>
             {
-                JavascriptResponse response = x.Result;
+                JavascriptResponse response = x.Status == TaskStatus.RanToCompletion ? x.Result : null;
 
-                if (response.Success && response.Result != null)
+                if (response != null && response.Success && response.Result != null)
                 {
                     object myValue = response.Result;
                     field.FieldId = myValue.ToString();
@@ -463,9 +469,9 @@ namespace PlugInHttp.Controls
 
             mainFrames.EvaluateScriptAsync(scriptFindByName).ContinueWith(x =>
             {
-                JavascriptResponse response = x.Result;
+                JavascriptResponse response = x.Status == TaskStatus.RanToCompletion ? x.Result : null;
 
-                if (response.Success && response.Result != null)
+                if (response != null && response.Success && response.Result != null)
                 {
                     object myValue = response.Result;
                     fieldId = myValue.ToString();
@@ -554,9 +560,9 @@ namespace PlugInHttp.Controls
 
             mainFrames.EvaluateScriptAsync(scriptFindByName).ContinueWith(x =>
             {
-                JavascriptResponse response = x.Result;
+                JavascriptResponse response = x.Status == TaskStatus.RanToCompletion ? x.Result : null;
 
-                if (response.Success && response.Result != null)
+                if (response != null && response.Success && response.Result != null)
                 {
                     // The script always returns a string; with no matches it is empty, and Split
                     // then yields one empty entry, so the list is never empty.
@@ -671,7 +677,7 @@ namespace PlugInHttp.Controls
 
                 chromiumBrowser.EvaluateScriptAsync(command).ContinueWith(t =>
                 {
-                    if (!t.IsFaulted)
+                    if (t.Status == TaskStatus.RanToCompletion)
                     {
                         var response = t.Result;
 
@@ -690,7 +696,7 @@ namespace PlugInHttp.Controls
                     System.Windows.Forms.Application.DoEvents();
                 }
 
-                // A faulted task leaves javascriptResult null, so the method returns 0.
+                // A faulted or canceled task leaves javascriptResult null, so the method returns 0.
                 if (javascriptResult != null)
                     return Convert.ToInt32(javascriptResult);
             }
@@ -711,7 +717,7 @@ namespace PlugInHttp.Controls
 
                 chromiumBrowser.EvaluateScriptAsync(command).ContinueWith(t =>
                 {
-                    if (!t.IsFaulted)
+                    if (t.Status == TaskStatus.RanToCompletion)
                     {
                         var response = t.Result;
 
@@ -762,10 +768,11 @@ namespace PlugInHttp.Controls
 
     public class MyRequestHandler : IRequestHandler
     {
-        private string userName, password;
+        private string host, userName, password;
 
-        public MyRequestHandler(String userName, String password)
+        public MyRequestHandler(String host, String userName, String password)
         {
+            this.host = host;
             this.userName = userName;
             this.password = password;
         }
@@ -797,8 +804,10 @@ namespace PlugInHttp.Controls
 
         public bool GetAuthCredentials(IWebBrowser chromiumWebBrowser, IBrowser browser, string originUrl, bool isProxy, string host, int port, string realm, string scheme, IAuthCallback callback)
         {
-            // Sends the stored credentials to every server or proxy challenge, whatever the host,
-            // realm or scheme.
+            // Sends the stored credentials only to a challenge of the connection's own host, whatever
+            // the realm or scheme; any other host gets none.
+            if (!string.Equals(host, this.host, StringComparison.OrdinalIgnoreCase))
+                return false;
             callback.Continue(userName, password);
             return true;
         }
