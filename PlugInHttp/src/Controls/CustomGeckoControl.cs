@@ -341,13 +341,8 @@ namespace PlugInHttp.Controls
 
         public void AuthenticateUsernamePwd(string username, string password)
         {
-            // The credentials go only to the host of the connection's address (Url, else
-            // Destination; an address without a scheme is taken as http).
-            string url = string.IsNullOrEmpty(m_ConnectionParams.ConnectionProperties.Url) ? m_ConnectionParams.ConnectionProperties.Destination : m_ConnectionParams.ConnectionProperties.Url;
-            Uri uri;
-            if (!Uri.TryCreate(url, UriKind.Absolute, out uri))
-                Uri.TryCreate("http://" + url, UriKind.Absolute, out uri);
-            GeckoFxHelper.ThePromptService.SetUserAndPassword(uri == null ? null : uri.Host, username, password);
+            // The credentials go only to the host of the connection's address.
+            GeckoFxHelper.ThePromptService.SetUserAndPassword(ConnectionHostHelper.GetHost(m_ConnectionParams), username, password);
         }
 
         public HtmlRowData GetActiveElement()
