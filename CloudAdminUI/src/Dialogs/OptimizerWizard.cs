@@ -1844,12 +1844,9 @@ namespace CloudAdminUI.Dialogs
 
                 // Non-admins only get personal links listed, matching the "personal items only"
                 // note.
-                if (!DataAccessor.SecurityIsAdministrator())
+                if (!m_IsAdmin && favItem.UserId.Equals(Guid.Empty))
                 {
-                    if (favItem.UserId.Equals(Guid.Empty))
-                    {
-                        continue;
-                    }
+                    continue;
                 }
 
                 Predicate<IBaseItem> predi = delegate(IBaseItem cp)
