@@ -270,6 +270,14 @@ namespace CloudAdmin.Tests
             return UserSteps.TabItem(tab, "txtHttpUrl").Text;
         }
 
+        /// <summary>Types the address into the tab's address box and presses Return.</summary>
+        static void TypeAddress(IConnectionDocument tab, string url)
+        {
+            var address = (ToolStripTextBox)UserSteps.TabItem(tab, "txtHttpUrl");
+            address.Text = url;
+            typeof(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(address.TextBox, new object[] { new KeyEventArgs(Keys.Return) });
+        }
+
         [Fact]
         public void OpenItem_TheTabShowsThePageWithTheEngineItsPropertiesChoose()
         {
@@ -359,12 +367,7 @@ namespace CloudAdmin.Tests
                 // The same page by another host name, typed in the address box, gets no stored credential.
                 foreach (IConnectionDocument tab in new[] { gecko, chromium })
                 {
-                    h.Run(() =>
-                    {
-                        var address = (ToolStripTextBox)UserSteps.TabItem(tab, "txtHttpUrl");
-                        address.Text = m_Site.OtherHost + "basic";
-                        typeof(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(address.TextBox, new object[] { new KeyEventArgs(Keys.Return) });
-                    });
+                    h.Run(() => TypeAddress(tab, m_Site.OtherHost + "basic"));
                     Assert.True(h.WaitUntil(() => Client(tab).CurrentUrl == m_Site.OtherHost + "basic"), "other host");
                 }
                 Assert.Equal(2, m_Site.Count("/basic 200"));
@@ -388,12 +391,7 @@ namespace CloudAdmin.Tests
                     Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "first" && m_Site.Count("/first 200") == homes), item);
 
                     // Return in the address box goes to the address typed.
-                    h.Run(() =>
-                    {
-                        var address = (ToolStripTextBox)button("txtHttpUrl");
-                        address.Text = m_Site.Address + "second";
-                        typeof(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(address.TextBox, new object[] { new KeyEventArgs(Keys.Return) });
-                    });
+                    h.Run(() => TypeAddress(tab, m_Site.Address + "second"));
                     Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "second" && button("btnHttpBack").Enabled && !button("btnHttpForward").Enabled), item + " address box");
                     h.Run(() => button("btnHttpBack").PerformClick());
                     Assert.True(h.WaitUntil(() => Address(tab) == m_Site.Address + "first" && button("btnHttpForward").Enabled), item + " back");
